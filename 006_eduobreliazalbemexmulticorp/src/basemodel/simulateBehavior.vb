@@ -1,0 +1,20 @@
+Imports edu.obrelia.zalbemex.modeling.basemodel
+
+
+Namespace basemodel
+''' <summary>
+''' Run-control operations a model provides for preparing, running and ending a simulation.
+''' </summary>
+Public Interface simulateBehavior
+
+    Function prepareSimulation() As Boolean
+    Sub starSimulation()
+    Sub pauseSimulation()
+    Sub continueSimulation()
+    Sub stopSimulation()
+    Sub abortSimulation()
+    Sub simulationFihished()
+    Sub updateStatesWhenSimulation()
+
+End Interface
+End Namespace
