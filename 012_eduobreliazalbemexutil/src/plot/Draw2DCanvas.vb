@@ -414,7 +414,7 @@ Public Class Draw2DCanvas
                         ' matrix. This makes the comparison with RADIUS work on screen-sized
                         ' offsets rather than data units. For example, scales 50 and 2 turn a data
                         ' offset of (0.1, 1) into (5, 2).
-                        Dim dist As Double = ViewObject.distance(New PointF(nearestP.X * Math.Abs(.viewTransform(plotIndex).Elements(0)), _
+                        Dim dist As Double = Point2D.distance(New PointF(nearestP.X * Math.Abs(.viewTransform(plotIndex).Elements(0)), _
                                       nearestP.Y * Math.Abs(.viewTransform(plotIndex).Elements(3))), _
                                  New PointF(newPoint.X * Math.Abs(.viewTransform(plotIndex).Elements(0)), _
                                       newPoint.Y * Math.Abs(.viewTransform(plotIndex).Elements(3))))

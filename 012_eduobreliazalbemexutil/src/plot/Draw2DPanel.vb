@@ -98,7 +98,7 @@ Public Class Draw2DPanel : Inherits FlowLayoutPanel : Implements Drawable2D
     ''' <summary>
     ''' This reads and writes the first plot only. With no plots it throws.
     ''' </summary>
-    Public Property title As String
+    Public Property title As String Implements Drawable2D.title
         Get
             Return targetList.Item(0).title
         End Get
@@ -106,7 +106,7 @@ Public Class Draw2DPanel : Inherits FlowLayoutPanel : Implements Drawable2D
             targetList.Item(0).title = value
         End Set
     End Property
-    Public Property XAxisName As String
+    Public Property XAxisName As String Implements Drawable2D.XAxisName
         Get
             Return targetList.Item(0).XAxisName
         End Get
@@ -114,7 +114,7 @@ Public Class Draw2DPanel : Inherits FlowLayoutPanel : Implements Drawable2D
             targetList.Item(0).XAxisName = value
         End Set
     End Property
-    Public Property YAxisName As String
+    Public Property YAxisName As String Implements Drawable2D.YAxisName
         Get
             Return targetList.Item(0).YAxisName
         End Get
@@ -122,6 +122,12 @@ Public Class Draw2DPanel : Inherits FlowLayoutPanel : Implements Drawable2D
             targetList.Item(0).YAxisName = value
         End Set
     End Property
+    Public Function getXAxisName() As String Implements Drawable2D.getXAxisName
+        Return XAxisName
+    End Function
+    Public Function getYAxisName() As String Implements Drawable2D.getYAxisName
+        Return YAxisName
+    End Function
 
     Public Property GraphFileName() As String
         Get

@@ -84,6 +84,14 @@ Public Interface Drawable2D
     Function getGraphFont() As FontFamily
 #End Region
 
+#Region "title and axis names"
+    Property title() As String
+    Property XAxisName() As String
+    Property YAxisName() As String
+    Function getXAxisName() As String
+    Function getYAxisName() As String
+#End Region
+
 #Region "public Color getAxisColor()"
     ''' <summary>
     ''' Accessor for the axis color

@@ -26,7 +26,7 @@ Public Class ViewObject
 #Region "accessors"
     '-------High level accessors and setters this may be expanded--
 
-    Public Property title() As String
+    Public Property title() As String Implements Drawable2D.title
         Get
             Return mTitle
         End Get
@@ -35,7 +35,7 @@ Public Class ViewObject
         End Set
     End Property
 
-    Public Property XAxisName() As String
+    Public Property XAxisName() As String Implements Drawable2D.XAxisName
         Get
             Return mXaxisName
         End Get
@@ -44,7 +44,7 @@ Public Class ViewObject
         End Set
     End Property
 
-    Public Property YAxisName() As String
+    Public Property YAxisName() As String Implements Drawable2D.YAxisName
         Get
             Return mYaxisName
         End Get
@@ -52,6 +52,14 @@ Public Class ViewObject
             mYaxisName = value
         End Set
     End Property
+
+    Public Function getXAxisName() As String Implements Drawable2D.getXAxisName
+        Return mXaxisName
+    End Function
+
+    Public Function getYAxisName() As String Implements Drawable2D.getYAxisName
+        Return mYaxisName
+    End Function
 
     '---------Low level accessors- these really shouldn't be used----------
 
