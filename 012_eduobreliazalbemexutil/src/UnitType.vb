@@ -43,8 +43,8 @@ Namespace units
         Public Shared GAS_FLOW_RATE As UnitType = New UnitType("gas flow rate", Nothing)
         Public Shared LIQUID_FLOW_RATE As UnitType = New UnitType("liquid flow rate", Nothing)
         ''' <summary>
-        ''' Only this type passes a third constructor argument. What Percent does with 100 is
-        ''' defined in that class.
+        ''' Only this type passes a third constructor argument. Percent stores the 100; its
+        ''' conversions take the percent units' factors from the factor list.
         ''' </summary>
         Public Shared PERCENT As UnitType = New Percent("percent", Nothing, 100)
         Public Shared PPMVUNIT As UnitType = New PPMVUnit("ppm(v)", Nothing)
@@ -82,10 +82,11 @@ Namespace units
 #Region "setFactorList()"
         ''' <summary>
         ''' Each factor reads as the amount of the unit in one base unit of its type, e.g. 1 m =
-        ''' 1000 mm. Hashtable.Add throws on a key already present, so this must run once only; a
-        ''' second call fails at the first entry.
+        ''' 1000 mm. It runs at every start and for every SimulationController; once the list is
+        ''' filled, later calls leave it as it is.
         ''' </summary>
         Public Shared Sub setFactorList()
+            If factorList.Count > 0 Then Return
 
             'LENGTH
             factorList.Add(Unit.MILLIMETER, New UnitFactor(New Double() {1000}, New String() {"*"}))
@@ -111,8 +112,8 @@ Namespace units
             'PRESSURE
             factorList.Add(Unit.BAR, New UnitFactor(New Double() {1}, New String() {"*"}))
             factorList.Add(Unit.PSI, New UnitFactor(New Double() {14.5}, New String() {"*"}))
-            factorList.Add(Unit.PA, New UnitFactor(New Double() {1}, New String() {"*"}))
-            factorList.Add(Unit.KPA, New UnitFactor(New Double() {0.001}, New String() {"*"}))
+            factorList.Add(Unit.PA, New UnitFactor(New Double() {100000}, New String() {"*"}))
+            factorList.Add(Unit.KPA, New UnitFactor(New Double() {100}, New String() {"*"}))
 
             'PRESSURE_GRAD
             factorList.Add(Unit.PASCAL_PER_METER, New UnitFactor(New Double() {1.0}, New String() {"*"}))
@@ -242,7 +243,7 @@ Namespace units
             UnitType.ROTATIONAL_VELOCITY.baseUnit = Unit.RevolutionsperMinute
             UnitType.TIME.baseUnit = Unit.HOUR
             UnitType.NULLTYPE.baseUnit = Unit.NULL
-            UnitType.GAS_CONCENTRATION.baseUnit = Unit.BAR
+            UnitType.GAS_CONCENTRATION.baseUnit = Unit.PPMG
             UnitType.CONCENTRATION.baseUnit = Unit.PPMW
             UnitType.ALKALINITY_TYPE.baseUnit = Unit.ALKALINITY_UNIT
             UnitType.VISCOSITY.baseUnit = Unit.PAS

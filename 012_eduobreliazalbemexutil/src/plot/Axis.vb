@@ -3,8 +3,10 @@ Imports System.Drawing.Drawing2D
 Namespace plot
 ''' <summary>
 ''' One axis of a Coordinate: a line at linePos (pixels across the axis) that runs along the axis
-''' inside the coordinate's 70-pixel margins, with NumberOfTicks labelled ticks from min to max,
-''' evenly spaced in value (in log10 of the value on a log axis). A vertical axis grows upward.
+''' inside the coordinate's 70-pixel margins, with NumberOfTicks evenly spaced labelled ticks.
+''' min and max are the values at the two ends of the whole length (start to start + length, the
+''' canvas edges the view range is read at), so each label is the value under its tick,
+''' interpolated in log10 of the value on a log axis. A vertical axis grows upward.
 ''' </summary>
 Public Class Axis
     Private Const MARGIN As Double = 70
@@ -59,18 +61,20 @@ Public Class Axis
         If NumberOfTicks < 2 Then Return g
         For i As Integer = 0 To NumberOfTicks - 1
             Dim frac As Double = i / (NumberOfTicks - 1)
+            Dim pos As Double = If(mIsVertical, last - frac * (last - first), first + frac * (last - first))
+            Dim valueFrac As Double = If(mIsVertical, mStart + mLength - pos, pos - mStart) / mLength
             Dim value As Double
             If mIsLog Then
-                value = 10 ^ (Math.Log10(mMin) + frac * (Math.Log10(mMax) - Math.Log10(mMin)))
+                value = 10 ^ (Math.Log10(mMin) + valueFrac * (Math.Log10(mMax) - Math.Log10(mMin)))
             Else
-                value = mMin + frac * (mMax - mMin)
+                value = mMin + valueFrac * (mMax - mMin)
             End If
             ' A tick on a horizontal axis is a vertical mark, and the other way round.
             Dim t As New Tick(mLinePos, TICK_SIZE, Not mIsVertical)
             t.setSecondary(mIsSecondary)
             t.setTickFont(mFont)
             t.setTickValue(Double.Parse(value.ToString("G4")))
-            t.setTickDist(If(mIsVertical, last - frac * (last - first), first + frac * (last - first)))
+            t.setTickDist(pos)
             g.AddPath(t.getDrawList(), False)
         Next
         Return g

@@ -678,13 +678,13 @@ Public Class Draw2DCanvas
                     mCoordinate.xAxisName = CType(parentPanel.targetList(index), ScatterPlot).getXAxisName
                     mCoordinate.yAxisName = CType(parentPanel.targetList(index), ScatterPlot).getYAxisName
                 End If
+                ' viewRange(1) is the bottom-right pixel, which maps to the lower Y value. The Y
+                ' range is therefore passed bottom first.
                 If parentPanel.IsCanvasLogScale Then
                     mCoordinate.setXValueRange(10 ^ newVRange(0).X, 10 ^ newVRange(1).X)
-                    mCoordinate.setYValueRange(10 ^ newVRange(0).Y, 10 ^ newVRange(1).Y)
+                    mCoordinate.setYValueRange(10 ^ newVRange(1).Y, 10 ^ newVRange(0).Y)
                 Else
                     mCoordinate.setXValueRange(newVRange(0).X, newVRange(1).X)
-                    ' viewRange(1) is the bottom-right pixel, which maps to the lower Y value. The
-                    ' linear Y range is therefore passed bottom first.
                     mCoordinate.setYValueRange(newVRange(1).Y, newVRange(0).Y)
                 End If
 

@@ -57,8 +57,8 @@ Public Class LegendBar
         gp = New Drawing2D.GraphicsPath
         gp.AddRectangle(frame)
 
-        g.DrawRectangle(Pens.Black, frame)
         g.FillRectangle(Brushes.White, frame)
+        g.DrawRectangle(Pens.Black, frame)
 
         pos = frame.Y + 3
 

@@ -30,14 +30,14 @@ Public Class LognormalDistribution
     ''' Typically, the lower bound is given by the mean 3 sigma
     ''' </summary>
     Public Overrides Function calLowerBound() As Double
-        Return Math.Exp(mLogSD * (mLogMean - 3.0 * mLogSD)) + mOffset
+        Return Math.Exp(mLogMean - 3.0 * mLogSD) + mOffset
     End Function
     Public Overrides Function calUpperBound() As Double
-        Return Math.Exp(mLogSD * (mLogMean + 3.0 * mLogSD)) + mOffset
+        Return Math.Exp(mLogMean + 3.0 * mLogSD) + mOffset
     End Function
 
     Public Overrides Function nextDouble() As Double
-        Dim rand As New Random(mSeed)  'randomseed is set so that the random number is the same every time
+        Static rand As New Random(mSeed)  'seeded once, so a given seed gives the same sequence every run
         Dim x1 As Double
         Dim x2 As Double
         Dim w As Double = 3

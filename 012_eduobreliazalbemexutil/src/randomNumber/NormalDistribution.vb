@@ -35,9 +35,9 @@ Public Class NormalDistribution
     End Function
 
     Public Overrides Function nextDouble() As Double
-        ' A new generator is seeded from mSeed on every call, so repeated calls return the same
-        ' value. mSeed must fit in an Integer or the conversion throws.
-        Dim rand As New Random(mSeed)
+        ' The generator is seeded from mSeed on the first call and kept, so repeated calls walk
+        ' one sequence. mSeed must fit in an Integer or the conversion throws.
+        Static rand As New Random(mSeed)
         Dim x1 As Double
         Dim x2 As Double
         Dim w As Double = 3

@@ -29,7 +29,7 @@ Public Class TriangularDistribution
     End Function
 
     Public Overrides Function nextDouble() As Double
-        Dim d As Random = New Random(mSeed)
+        Static d As Random = New Random(mSeed)
         Dim x As Double
         Dim result As Double
         x = d.NextDouble()

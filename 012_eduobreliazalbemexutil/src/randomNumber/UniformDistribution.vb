@@ -21,7 +21,7 @@ Public Class UniformDistribution
     End Function
 
     Public Overrides Function nextDouble() As Double
-        Dim rand As New Random(Me.mSeed)
+        Static rand As New Random(Me.mSeed)
         ' NextDouble lies in [0, 1), so results fall in [min, max). For example, 2 to 6 with a
         ' draw of 0.25 gives 3.
         Return mMin + (mMax - mMin) * rand.NextDouble

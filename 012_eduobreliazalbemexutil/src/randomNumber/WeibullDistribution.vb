@@ -25,7 +25,7 @@ Public Class WeibullDistribution
     End Function
 
     Public Overrides Function nextDouble() As Double
-        Dim rand As New Random(Me.mSeed)
+        Static rand As New Random(Me.mSeed)
         ' Inverse CDF of the Weibull distribution, shifted by mOffset.
         Return mOffset + mBeta * (-Math.Log(rand.NextDouble())) ^ (1 / mAlpha)
     End Function

@@ -10,9 +10,9 @@ Public Class Percent
 
     Public Overrides Function convertFrom(ByVal value As Double, ByRef fromUnit As Unit, ByRef toUnit As Unit, ByVal parameter As Double, Optional ByVal isIntervalValue As Boolean = False) As Double
         Dim result As Double
-        ' parameter scales the value to the base unit. A parameter of 0 gives Infinity or NaN
-        ' rather than an exception.
-        Dim toBaseResult As Double = value / parameter
+        ' The source value in its type's base unit (bar for pressures) over parameter gives the
+        ' base fraction. A parameter of 0 gives Infinity or NaN rather than an exception.
+        Dim toBaseResult As Double = fromUnit.getUnitType.getBaseUnit.convertFrom(value, fromUnit) / parameter
         If toUnit.Equals(Me.getBaseUnit) Then
             result = toBaseResult
         Else
@@ -23,9 +23,10 @@ Public Class Percent
 
     Public Overrides Function convertTo(ByVal value As Double, ByRef fromUnit As Unit, ByRef toUnit As Unit, ByVal parameter As Double, Optional ByVal isIntervalValue As Boolean = False) As Double
         Dim percentValue As Double
-        ' For example, scaleFactor 100 and parameter 5 turn 50 into 0.5 * 5 = 2.5.
-        percentValue = value / scaleFactor
-        Return percentValue * parameter
+        ' The source as a fraction times parameter, in toUnit. For example, 50 %Mol and parameter
+        ' 5 bar give 0.5 * 5 = 2.5 bar.
+        percentValue = Me.getBaseUnit.convertFrom(value, fromUnit)
+        Return toUnit.convertFrom(percentValue * parameter, toUnit.getUnitType.getBaseUnit)
     End Function
 
 

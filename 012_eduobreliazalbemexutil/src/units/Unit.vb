@@ -48,11 +48,11 @@ Public Class Unit
     Public Shared PSI As Unit = New Unit("psi", UnitType.PRESSURE)
     Public Shared PPMV As Unit = New Unit("ppm(v)", UnitType.PPMVUNIT)
     ''' <summary>
-    ''' PA and KPA are STRESS, not PRESSURE, so converting them from BAR or PSI goes through the
-    ''' dependPara overload.
+    ''' PA and KPA are PRESSURE units, so they convert to and from BAR and PSI directly. STRESS
+    ''' takes PA as its base unit.
     ''' </summary>
-    Public Shared PA As Unit = New Unit("Pa", UnitType.STRESS)
-    Public Shared KPA As Unit = New Unit("kPa", UnitType.STRESS)
+    Public Shared PA As Unit = New Unit("Pa", UnitType.PRESSURE)
+    Public Shared KPA As Unit = New Unit("kPa", UnitType.PRESSURE)
     Public Shared stress_units As Unit() = {Unit.PA, Unit.KPA}
 
     'percent related
@@ -180,11 +180,8 @@ Public Class Unit
     Public Shared conductivity_units As Unit() = {Unit.W_M_K}
 
     'corrosion rate
-    Public Shared MM_PER_YEAR As Unit = New Unit("mm/year", UnitType.VELOCITY)
-    ''' <summary>
-    ''' Corrosion rates share the VELOCITY type with m/s, so they convert to and from it directly.
-    ''' </summary>
-    Public Shared MIL_PER_YEAR As Unit = New Unit("mpy", UnitType.VELOCITY)
+    Public Shared MM_PER_YEAR As Unit = New Unit("mm/year", UnitType.CORROSION_RATE)
+    Public Shared MIL_PER_YEAR As Unit = New Unit("mpy", UnitType.CORROSION_RATE)
     Public Shared corrosion_rate_units As Unit() = {Unit.MM_PER_YEAR, Unit.MIL_PER_YEAR}
 
     'condensation rate
@@ -237,7 +234,7 @@ Public Class Unit
             If unit.Equals(mType.getBaseUnit) Then
                 result = mType.getFactor(Me).getNewvalueFrom(value, isIntervalValue)
             Else
-                result = Me.convertFrom(convertTo(value, unit), mType.getBaseUnit(), isIntervalValue)
+                result = Me.convertFrom(convertTo(value, unit, isIntervalValue), mType.getBaseUnit(), isIntervalValue)
             End If
         Else
             result = Double.NaN
@@ -267,10 +264,12 @@ Public Class Unit
         Dim result As Double
         Dim f As UnitFactor = New UnitFactor()
 
-        ' Source to base unit: the base unit passes through unchanged, and other units run their
-        ' factor chain backwards.
+        ' Source to base unit: the base unit passes through unchanged, a mol/L source uses its
+        ' molecular weight, and other units run their factor chain backwards.
         If unit.Equals(mType.getBaseUnit()) Then
             result = value
+        ElseIf TypeOf unit Is MolPerLiter Then
+            result = DirectCast(unit, MolPerLiter).convertTo(value, mType.getBaseUnit())
         Else
             result = mType.getFactor(unit).getNewvalueTo(value, isIntervalValue)
         End If
