@@ -40,17 +40,19 @@ Public Class SliceModel
         Dim ph2s As Double = getParameter(NameList.H2S_GAS_CONTENT_THERMOCORP).getDoubleValue()
         If ph2s = 0 Then ph2s = 1.0E-20
         Dim param As Parameter = CType(Me.getParameter(NameList.FE3PLUS), Parameter)
-        ' The fixed Fe3+ setting is converted to mol/L before use. A zero value becomes 1e-20.
-        Dim pfe3p As Double = Unit.MOL_PER_LITER.convertFrom(param.getDoubleValue(), param.getCurrentUnit(), False)
+        ' The fixed Fe3+ setting is converted to mol/L before use, with iron's molar mass (Fe3+ has
+        ' no entry in the water species table). A zero value becomes 1e-20, as for Fe2+.
+        WaterSpecs.setupFactorsTable()
+        MolPerLiter.molecular_weight = WaterSpecs.get_molecular_weight(NameList.FE2PLUS)
+        Dim pfe3p As Double = Unit.MOL_PER_LITER.convertFrom(param.getDoubleValue(), param.getParameterBaseUnit(), False)
 
         If pfe3p = 0 Then pfe3p = 1.0E-20
-        param = CType(Me.getParameter(NameList.FE2PLUS), Parameter)
-        Dim pfe2p As Double = Unit.MOL_PER_LITER.convertFrom(param.getDoubleValue(), param.getCurrentUnit(), False)
+        Dim pfe2p As Double = Me.getParameter(NameList.FE2PLUS).getModelValue(Unit.MOL_PER_LITER)
+        If pfe2p = 0 Then pfe2p = 1.0E-20
 
-        param = CType(Me.getParameter(NameList.TEMPERATURE), Parameter)
         ' The fixed temperature is converted to Kelvin to match the 273.15 shift applied to axis
         ' values.
-        Dim ptemperature As Double = Unit.KELVIN.convertFrom(param.getDoubleValue(), param.getCurrentUnit(), False)
+        Dim ptemperature As Double = Me.getParameter(NameList.TEMPERATURE).getModelValue(Unit.KELVIN)
         Dim pPotential As Double = getParameter(NameList.POTENTIAL).getDoubleValue
         Dim pPH As Double = getParameter(NameList.PH_THERMOCORP).getDoubleValue
 
@@ -107,8 +109,8 @@ Public Class SliceModel
 
             Dim paramX As String
             Dim paramY As String
-            paramX = CType(getParameter(NameList.X_AXIS_PARAMETER), OptionParameter).getOptionText()
-            paramY = CType(getParameter(NameList.Y_AXIS_PARAMETER), OptionParameter).getOptionText()
+            paramX = CType(getParameter(NameList.X_AXIS_PARAMETER), OptionParameter).getStringValue()
+            paramY = CType(getParameter(NameList.Y_AXIS_PARAMETER), OptionParameter).getStringValue()
 
             For a As Integer = 0 To m
 
@@ -272,7 +274,8 @@ Public Class SliceModel
 
         End If
 
-        If hasParamValue(NameList.H2S_GAS_CONTENT_THERMOCORP) And pH2S > 0 Then
+        ' A gas on an axis competes by its axis value; otherwise by its fixed content.
+        If (hasParamValue(NameList.H2S_GAS_CONTENT_THERMOCORP) Or isAxisParameter(NameList.H2S_GAS_CONTENT)) And pH2S > 0 Then
             ' With H2S in play, magnetite (row 4) is pushed out of the minimum.
             stabArry(4) = 10000000.0
             stabArry(6) = -G1 - G2 - G3 - G4 - G5 + G6 - G7 - G8 - G9 - G10
@@ -283,7 +286,7 @@ Public Class SliceModel
                 ' row should fall below.
                 stabArry(7) = 10000000.0
             End If
-            If hasParamValue(NameList.GREGITE) Then
+            If hasParamValue(NameList.GREIGITE) Then
                 stabArry(8) = -G1 - G2 - G3 - G4 - G5 - G6 - G7 + G8 - G9 - G10
             Else
                 stabArry(8) = 10000000.0
@@ -300,14 +303,22 @@ Public Class SliceModel
             stabArry(9) = 10000000.0
         End If
 
-        ' FeCO3 competes only when a CO2 content is set and is above zero; otherwise it is
-        ' excluded with the same 1e7 value.
-        If hasParamValue(NameList.CO2_GAS_CONTENT_THERMOCORP) And pCO2 > 0 Then stabArry(10) = -G1 - G2 - G3 - G4 - G5 - G6 - G7 - G8 - G9 + G10 Else stabArry(10) = 10000000.0
+        ' FeCO3 competes only when a CO2 content is set (or CO2 is on an axis) and is above zero;
+        ' otherwise it is excluded with the same 1e7 value.
+        If (hasParamValue(NameList.CO2_GAS_CONTENT_THERMOCORP) Or isAxisParameter(NameList.CO2_GAS_CONTENT)) And pCO2 > 0 Then stabArry(10) = -G1 - G2 - G3 - G4 - G5 - G6 - G7 - G8 - G9 + G10 Else stabArry(10) = 10000000.0
 
         Dim minValue As Double
         minValue = stabArry.Min()
         Return Array.IndexOf(stabArry, minValue)
 
+    End Function
+
+    ''' <summary>
+    ''' True when the slice parameter of that name is on the X or the Y axis.
+    ''' </summary>
+    Private Function isAxisParameter(ByVal name As String) As Boolean
+        Return CType(getParameter(NameList.X_AXIS_PARAMETER), OptionParameter).getStringValue() = name Or
+            CType(getParameter(NameList.Y_AXIS_PARAMETER), OptionParameter).getStringValue() = name
     End Function
 
     Public Overrides Function newClone(ByRef parent As AbstractModel) As AbstractModel
@@ -335,11 +346,11 @@ Public Class SliceModel
 
 
     Public Overrides Function getXAxisLabel() As String
-        Return CType(getParameter(NameList.X_AXIS_PARAMETER), OptionParameter).getOptionText()
+        Return CType(getParameter(NameList.X_AXIS_PARAMETER), OptionParameter).getStringValue()
     End Function
 
     Public Overrides Function getYAxisLabel() As String
-        Return CType(getParameter(NameList.Y_AXIS_PARAMETER), OptionParameter).getOptionText()
+        Return CType(getParameter(NameList.Y_AXIS_PARAMETER), OptionParameter).getStringValue()
     End Function
 
     ''' <summary>

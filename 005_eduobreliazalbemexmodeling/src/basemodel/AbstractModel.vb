@@ -14,7 +14,7 @@ Namespace basemodel
 <Serializable()> _
 Public MustInherit Class AbstractModel
     Implements IInputFileWritable, IInputFileReadable, INotifier, ModelStateListener, PrereqModelStateListener, ICloneable
-    Private isInstanceDisposed As Boolean = False
+    Protected isInstanceDisposed As Boolean = False
     Protected Shared modelCount As Integer = 0
     Public Shared ReadOnly LicenseDate As Date = New Date(2021, 12, 31, 23, 59, 59)
     Protected Shared license As LicenseManager
@@ -110,6 +110,26 @@ Public MustInherit Class AbstractModel
         Paused
         NotApplicable
         Idle
+        ' Names the callers use for the same markers: 0 not started, 1 needs input, 2 done,
+        ' 3 running, 4 paused.
+        NO_START = Locked
+        NO_DONE = InProgress
+        FINISHED = Done
+        NOT_FINISHED = InProgress
+        Complete = Done
+        Incomplete = InProgress
+        DATA_LOADED = Done
+        DATA_UNLOADED = InProgress
+        Ready = Done
+        ParameterReady = InProgress
+        State_Success = Done
+        FLOW_CALC_SUCCEEDED = Done
+        VALID = Done
+        EDITABLE = Done
+        [READONLY] = Locked
+        [OPTIONAL] = NotApplicable
+        Pause = Paused
+        Stopped = Idle
     End Enum
     Public Enum ShowInTableOptions
         ''' <summary>
@@ -120,13 +140,15 @@ Public MustInherit Class AbstractModel
         [true]
         [false]
         NOT_GIVEN
+        ' A row shown inside its table's row (a pipe section), not as a table of its own.
+        IS_SUB_ROW
     End Enum
     Public Enum DefaultInputSyncFlag
         NOT_IN_INPUT
         NOT_IN_DEFAULT
     End Enum
 
-    Private mInstanceIndex As Integer = 0
+    Protected mInstanceIndex As Integer = 0
 
     Protected Shared mInstancesCurrentCount As Integer = 0
     Protected Shared mInstancesAbsoluteCount As Integer = 0
@@ -220,7 +242,7 @@ Public MustInherit Class AbstractModel
             Return mParent.getParentModel
         End If
     End Function
-    Private Property setInstancesCurrentCount As Integer
+    Protected Property setInstancesCurrentCount As Integer
         Get
             Return mInstancesCurrentCount
         End Get
@@ -280,6 +302,14 @@ Public MustInherit Class AbstractModel
     ''' </summary>
     Public Sub New(ByRef cc As AggregateModel)
         Me.New(cc, "Unknown Model")
+    End Sub
+
+    ''' <summary>
+    ''' A model with no parent and no name yet; the subclass sets them.
+    ''' </summary>
+    Public Sub New()
+        mParamHashTable = New Hashtable
+        mParamGroupsHashTable = New Hashtable
     End Sub
 
     ''' <summary>
@@ -1871,7 +1901,7 @@ Public MustInherit Class AbstractModel
     Public Overridable Function getDescId() As String
         Return ""
     End Function
-    Public Function getInstructionText() As String
+    Public Overridable Function getInstructionText(Optional ByVal tabName As String = Nothing) As String
         Return Translator.lookupDict(getDescId())
     End Function
     Shared Sub writeInFile(ByVal text As String)

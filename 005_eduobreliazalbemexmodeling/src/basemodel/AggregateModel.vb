@@ -37,7 +37,7 @@ Public MustInherit Class AggregateModel : Inherits AbstractModel
     Public Function getCultureInfo() As System.Globalization.CultureInfo
         ' Builds a new CultureInfo on every call. If readLanguage has not run yet, language is
         ' Nothing and the constructor throws.
-        Return New Globalization.CultureInfo(language)
+        Return New System.Globalization.CultureInfo(language)
     End Function
 
     Public Sub setLanguage(ByRef name As String)
@@ -64,6 +64,8 @@ Public MustInherit Class AggregateModel : Inherits AbstractModel
         Unknown = -1
         [New] = 1
         Existing = 2
+        ' An opened case given a model it did not have when it was saved.
+        OldCase_NewModel = 3
     End Enum
 
     ''' <summary>

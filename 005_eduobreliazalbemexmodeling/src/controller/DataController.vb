@@ -177,10 +177,11 @@ Public Class DataController
         mSettings.readDefaultValue_Settings(settingsManager.Data)
 
         ' The language option is set from the current thread culture, which replaces the stored
-        ' value. FindIndex gives -1 when the culture is not in LANGUAGE_OPTIONS, and that -1 is
-        ' passed to setOption.
-        CType(mSettings.getParameter(NameList.LANGUAGE), OptionParameter).setOption(Array.FindIndex(NameList.LANGUAGE_OPTIONS, _
-                                                                                                      Function(s) s = CultureInfo.CurrentCulture.Name))
+        ' value. A culture not in LANGUAGE_OPTIONS (the invariant culture of LANG=C is named "")
+        ' falls back to DEFAULT_CULTURE.
+        Dim languageIndex As Integer = Array.FindIndex(NameList.LANGUAGE_OPTIONS, Function(s) s = CultureInfo.CurrentCulture.Name)
+        If languageIndex < 0 Then languageIndex = Array.IndexOf(NameList.LANGUAGE_OPTIONS, DEFAULT_CULTURE.Name)
+        CType(mSettings.getParameter(NameList.LANGUAGE), OptionParameter).setOption(languageIndex)
     End Sub
     Public Shared Function loadConfiguration() As XDocument
         Return XDocument.Load(USER_CONFIGURATION_PATH)
@@ -205,14 +206,16 @@ Public Class DataController
 
     Public Shared Sub saveConfiguration(ByVal configDoc As XDocument)
         configDoc.Save(USER_CONFIGURATION_PATH)
+        ' The saved document replaces the cached one, so it is what applyConfiguration reads next.
+        configDocument = configDoc
 
     End Sub
 
 
     Public Shared Sub applyConfiguration(ByRef param As AbstractParameter)
 
-        ' Does nothing when no configuration file exists. The file is loaded once and cached, so
-        ' later changes on disk, including those from saveConfiguration, are not reread.
+        ' Does nothing when no configuration file exists. The file is loaded once and cached
+        ' (saveConfiguration replaces the cache), so other changes on disk are not reread.
         If IO.File.Exists(USER_CONFIGURATION_PATH) Then
             If configDocument Is Nothing Then
                 configDocument = XDocument.Load(USER_CONFIGURATION_PATH)

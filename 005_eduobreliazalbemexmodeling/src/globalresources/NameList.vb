@@ -268,6 +268,7 @@ Namespace globalresources
         Public Shared MODEL_NAME_STEADYSTATE_MODEL_RESULT As String = "SteadyState Model Result"
         Public Shared MODEL_TYPE_POURBAIX_MODEL As String = "PourbaixModel"
         Public Shared MODEL_TYPE_SLICE_MODEL As String = "SliceModel"
+        Public Shared MODEL_TYPE_THERMOCORP_MODEL As String = "ThermocorpModel"
         Public Shared MODEL_NAME_THERMOCORP_MODEL As String = "ThermocorpModel"
         Public Shared MODEL_NAME_POURBAIX_MODEL As String = "PourbaixModel"
         Public Shared MODEL_NAME_SLICE_MODEL As String = "SliceModel"
@@ -698,6 +699,10 @@ Namespace globalresources
         '######################################################
         Public Shared ENVIRONMENT_TYPE As String = "Environment Type"
         Public Shared ENVIRONMENT_TYPE_OPTIONS() As String = {"Sea", "River", "Air"}
+        ' The surroundings by option position, as HeatLossModel reads the option (0 water, 1 soil, 2 air).
+        Public Shared ENV_WATER As String = ENVIRONMENT_TYPE_OPTIONS(0)
+        Public Shared ENV_SOIL As String = ENVIRONMENT_TYPE_OPTIONS(1)
+        Public Shared ENV_AIR As String = ENVIRONMENT_TYPE_OPTIONS(2)
         Public Shared MEG_DEG As String = "MEG at bottom of line"
         Public Shared OUTSIDE_TEMPERATURE As String = "Outside Temperature"
         Public Shared CURRENT_WIND_VELOCITY As String = "Current/Wind Velocity"
@@ -927,6 +932,35 @@ Namespace globalresources
         Public Shared FLOW_REGIME_MAP As String = "Flow Regime Map"
         Public Shared FLOW_REGIME As String = "Flow Regime"
         Public Shared LABEL_PHASE_WETTING As String = "Phase wetting"
+
+        ' Names the flow models of 010 use (oil-water phase wetting, glass cell, solids transport).
+        Public Shared OIL_PROPERTIES_INPUT As String = "Oil Properties Input"
+        Public Shared OIL_WATER_REYNOLDS_NUMBER As String = "Oil-Water Reynolds Number"
+        Public Shared OIL_WATER_FROUDE_NUMBER As String = "Oil-Water Froude Number"
+        Public Shared PHASE_WETTING_MAP As String = "Phase Wetting Map"
+        Public Shared WATER_TO_MODERATE_OIL_WETTING As String = "Water to Moderate Oil Wetting"
+        Public Shared MODERATE_OIL_TO_OIL_WETTING As String = "Moderate Oil to Oil Wetting"
+        Public Shared WATER_TO_OIL_WETTING As String = "Water to Oil Wetting"
+        Public Shared CONTROL_POINT As String = "Control Point"
+        Public Shared FLOW_MAP_READY_MESSAGE As String = "Flow map is ready."
+        Public Shared MODEL_NAME_GLASSCELL_FLOW As String = "GlassCellFlow"
+        Public Shared MODEL_NAME_GLASSCELL_FLOW_DISP As String = "Glass Cell Flow"
+        Public Shared MODEL_NAME_OIL_WATER_SOLID_WW_TALVAVIK As String = "OilWaterSolidWWPRCI"
+        Public Shared OIL_WATER_FLOW_DESC_TALVAVIK As String = "Desc_OilWaterSolidFlow"
+        Public Shared TALVAVIK_FLOW_MODEL As String = "Flow Model"
+        Public Shared SOLID_TRANSPORT_MAP As String = "Solid Transport Map"
+        Public Shared SOLIDS_DENSITY As String = "Solids Density"
+        Public Shared SOLIDS_SIZE As String = "Solids Size"
+        Public Shared SOLIDS_CONCENTRATION As String = "Solids Concentration"
+        Public Shared SOLIDS_TRANSPORT As String = "Solids Transport"
+        Public Shared SOLIDS_DEPOSITION As String = "Solids Deposition"
+        Public Shared SOLIDS_ENTRAINMENT As String = "Solids Entrainment"
+        Public Shared SOLIDS_MIXTURE As String = "Solids Mixture"
+        Public Shared SOLIDS_CARRIER_FLUID As String = "Solids Carrier Fluid"
+        Public Shared PIPE_TYPE As String = "Pipe Type"
+        Public Shared BEND_ANGLE As String = "Bend Angle"
+        Public Shared CRITICAL_VELOCITY_RATIO_WATERWETTING As String = "Critical Velocity Ratio (Water Wetting)"
+        Public Shared CRITICAL_VELOCITY_RATIO_SOLIDS As String = "Critical Velocity Ratio (Solids)"
 
         '########################################
         '##### SIMULATION RELATED STRINGS #######

@@ -44,13 +44,12 @@ Public Class CSVReader
             End While
         Next
 
-        'Read the rest of the file
-        Dim valuesLines() As String = sr.ReadToEnd.Split(vbCr.ToCharArray)
+        'Read the rest of the file, whose lines end in CRLF, CR or LF
+        Dim valuesLines() As String = sr.ReadToEnd.Split(New String() {vbCrLf, vbCr, vbLf}, StringSplitOptions.None)
 
         'Add new data
         For Each valueLine As String In valuesLines
 
-            ' Lines are split on CR only, and any LF left over from CRLF endings is removed here.
             Dim valueLine2() As String = valueLine.ToString.Replace(Chr(34), "").Replace(vbCr, "").Replace(vbLf, "").Split(delimiter.ToCharArray)
             ' Reading stops at the first line with one field or none, including the empty piece
             ' after a final CR. Any later lines are ignored.

@@ -10,8 +10,8 @@ Public Class CSVWriter
     End Sub
 
     ''' <summary>
-    ''' Values are written without quoting, so a comma inside a value shifts the columns. TrimEnd
-    ''' removes only whitespace, so every line keeps a trailing comma.
+    ''' Values are written without quoting, so a comma inside a value shifts the columns. The comma
+    ''' after the last value of a line is dropped.
     ''' </summary>
     Public Sub Write(ByVal mFile As String, ByVal mDataset As DataSet, ByVal mTablename As String)
         ' An existing file at mFile is overwritten.
@@ -22,14 +22,14 @@ Public Class CSVWriter
         For Each col As DataColumn In mDataset.Tables(mTablename).Columns
             stmp = stmp & col.ColumnName + ","
         Next
-        sw.WriteLine(stmp.TrimEnd)
+        sw.WriteLine(stmp.Remove(stmp.Length - 1))
 
         For Each iRow As DataRow In mDataset.Tables(mTablename).Rows
             stmp = ""
             For Each col As DataColumn In mDataset.Tables(mTablename).Columns
                 stmp = stmp & iRow.Item(col).ToString + ","
             Next
-            sw.WriteLine(stmp.TrimEnd)
+            sw.WriteLine(stmp.Remove(stmp.Length - 1))
         Next
 
         sw.Close()

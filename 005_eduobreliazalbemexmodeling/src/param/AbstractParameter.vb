@@ -52,6 +52,25 @@ Namespace param
         'For validation 
         Protected checkLimit As Boolean = True
 
+        ''' <summary>
+        ''' Backs checkLimit. Parameter.setValue(Double, Unit) honours it, but setValue(Object) does
+        ''' not.
+        ''' </summary>
+        Public Property CheckHardLimit As Boolean
+            Get
+                Return checkLimit
+            End Get
+            Set(value As Boolean)
+                checkLimit = value
+            End Set
+        End Property
+
+        ''' <summary>
+        ''' False when the model does not use this parameter (default attribute isUsed); such a
+        ''' parameter can be hidden.
+        ''' </summary>
+        Public Property IsUsed As Boolean = True
+
         Public Enum TextLocation
             Prefix
             Infix
@@ -422,6 +441,9 @@ Namespace param
                 If mXMLNode.Attribute("saveResult") IsNot Nothing Then
                     Me.SaveResult = Boolean.Parse(mXMLNode.Attribute("saveResult").Value)
                 End If
+                If mXMLNode.Attribute("isUsed") IsNot Nothing Then
+                    Me.IsUsed = Boolean.Parse(mXMLNode.Attribute("isUsed").Value)
+                End If
 
             Else
                 Throw New Exception("Parameter object for '" + Me.ParamName + "' does not exist! Cannot load attributes.")
@@ -655,7 +677,7 @@ Namespace param
         Public Overridable Function getModelValue(ByRef un As Unit, Optional ByVal isIntervalValue As Boolean = False) As Double
             Return Nothing
         End Function
-        Public Overridable Sub setAsOutput(ByVal hasResult As Boolean)
+        Public Overridable Sub setAsOutput(Optional ByVal hasResult As Boolean = False)
             Me.IsOutput = True
             Me.HasResult = hasResult
             notifyParamTypeChangeListeners()
@@ -682,6 +704,24 @@ Namespace param
 
         Public Overridable Sub setValue(ByVal v As Object, Optional ByVal calculate As Boolean = True, Optional ByVal checkHardLimit As Boolean = True, Optional ByVal checkSoftLimit As Boolean = False)
             'For overriding
+        End Sub
+
+        ''' <summary>
+        ''' isResult True sets a value worked out by the program (a result copied in from another
+        ''' model) the way an output's value is set: stored and announced even when unchanged, with
+        ''' no autoCalculate. False is the four-argument call.
+        ''' </summary>
+        Public Sub setValue(ByVal v As Object, ByVal calculate As Boolean, ByVal checkHardLimit As Boolean, ByVal checkSoftLimit As Boolean, ByVal isResult As Boolean)
+            If isResult And Not IsOutput Then
+                IsOutput = True
+                Try
+                    setValue(v, calculate, checkHardLimit, checkSoftLimit)
+                Finally
+                    IsOutput = False
+                End Try
+            Else
+                setValue(v, calculate, checkHardLimit, checkSoftLimit)
+            End If
         End Sub
 
         Public Sub setModel(ByRef model As AbstractModel)

@@ -66,19 +66,6 @@ Namespace param
             End Get
         End Property
 
-        ''' <summary>
-        ''' This backs the inherited checkLimit field. setValue(Double, Unit) honours it, but
-        ''' setValue(Object) does not.
-        ''' </summary>
-        Public Property CheckHardLimit As Boolean
-            Get
-                Return checkLimit
-            End Get
-            Set(value As Boolean)
-                checkLimit = value
-            End Set
-        End Property
-
         Sub New(ByRef user As AbstractModel, ByVal name As String)
             MyBase.New(user, name)
             ' A parameter created with no user is not registered with any model.
@@ -259,7 +246,7 @@ Namespace param
                         User.setModified(True)
                         notifyListeners("")
                     Catch e As OutOfHardLimitsException
-                        controller.DataController.TraceManager.getTraceListener("MulticorpTraceListener").WriteLine("ERROR: Can not change value of " & mParamName & " to " & CStr(doubleValue) & " because: " & vbNewLine & e.Message, TraceEventType.Error.ToString)
+                        controller.DataController.TraceManager.getTraceListener("ArchiveListener").WriteLine("ERROR: Can not change value of " & mParamName & " to " & CStr(doubleValue) & " because: " & vbNewLine & e.Message, TraceEventType.Error.ToString)
                         mParamValue = mOldValue
                         notifyListeners("")
                     End Try
@@ -275,7 +262,7 @@ Namespace param
             End If
         End Sub
 
-        Sub setValue(ByVal value As Double, ByVal currentUnit As Unit, Optional ByVal calculate As Boolean = True, Optional ByVal checkLimit As Boolean = True)
+        Overloads Sub setValue(ByVal value As Double, ByVal currentUnit As Unit, Optional ByVal calculate As Boolean = True, Optional ByVal checkLimit As Boolean = True)
             'GUI calls this method when wants to change the value of this parameter
 
             If Not CheckHardLimit Then

@@ -114,12 +114,12 @@ Public Class CalculateNode
     Public Overrides Sub identifyNodeState()
         ' mModel must be set here. The constructor accepts Nothing, but this line would then
         ' throw.
-        If mModel.CurrentState = basemodel.AbstractModel.State.INIT Then
+        If mModel.CurrentState = basemodel.AbstractModel.ModelState.Locked Then
             setState(0)
         ElseIf mModel.IsCalculationDone = False Then
-            setState(observer.ProcessStateListener.InProgress)
+            setState(basemodel.AbstractModel.ModelState.InProgress)
         Else
-            setState(observer.ProcessStateListener.IsDone)
+            setState(basemodel.AbstractModel.ModelState.Done)
         End If
     End Sub
 End Class
@@ -144,9 +144,9 @@ Public Class ParamNode
     End Sub
     Public Overrides Sub identifyNodeState()
         If mParam.HasUseInput Then
-            setState(observer.ProcessStateListener.IsDone)
+            setState(basemodel.AbstractModel.ModelState.Done)
         Else
-            setState(observer.ProcessStateListener.InProgress)
+            setState(basemodel.AbstractModel.ModelState.InProgress)
         End If
     End Sub
     Public Overrides Sub setNodeValue()

@@ -115,9 +115,9 @@ Public Class ProcessNode
             Me.ToolTipText = NodeName
         End If
         Select Case getState()
-            Case observer.ProcessStateListener.IsDone
+            Case basemodel.AbstractModel.ModelState.Done
                 Me.ToolTipText = Me.ToolTipText & " is done"
-            Case observer.ProcessStateListener.InProgress
+            Case basemodel.AbstractModel.ModelState.InProgress
                 Me.ToolTipText = Me.ToolTipText & " is in progress"
             Case 0
                 Me.ToolTipText = Me.ToolTipText & " is locked"

@@ -126,7 +126,7 @@ Namespace multicorp.thermocorp
             'bicarbonate
             cCO2 = getParameter(NameList.CO2_GAS_CONTENT_THERMOCORP).getDoubleValue()
             ' A zero content is replaced by 1e-20 so GibbsEquations never receives an exact zero.
-            ' Fe3+ gets the same treatment below.
+            ' Fe3+ and Fe2+ get the same treatment below.
             If cCO2 = 0 Then
                 cCO2 = 0.00000000000000000001
             End If
@@ -137,22 +137,26 @@ Namespace multicorp.thermocorp
                 cH2S = 0.00000000000000000001
             End If
 
+            ' The molar masses for the mol/L conversions come from the water species table.
+            WaterSpecs.setupFactorsTable()
             With CType(getParameter(NameList.FE3PLUS), Parameter)
-                cFe3plus = UNIT.MOL_PER_LITER.convertFrom(.getDoubleValue(), .getCurrentUnit(), False)
+                ' Fe3+ has no entry in the water species table; iron's molar mass (that of Fe2+)
+                ' converts its base unit to mol/L.
+                MolPerLiter.molecular_weight = WaterSpecs.get_molecular_weight(NameList.FE2PLUS)
+                cFe3plus = UNIT.MOL_PER_LITER.convertFrom(.getDoubleValue(), .getParameterBaseUnit(), False)
             End With
             If cFe3plus = 0 Then
                 cFe3plus = 0.00000000000000000001
             End If
 
-            With CType(getParameter(NameList.FE2PLUS), Parameter)
-                cFe2plus = UNIT.MOL_PER_LITER.convertFrom(.getDoubleValue(), .getCurrentUnit(), False)
-            End With
+            cFe2plus = getParameter(NameList.FE2PLUS).getModelValue(UNIT.MOL_PER_LITER)
+            If cFe2plus = 0 Then
+                cFe2plus = 0.00000000000000000001
+            End If
 
-            With CType(getParameter(NameList.TEMPERATURE), Parameter)
-                ' The temperature passed to GibbsEquations is in kelvin, whatever unit the
-                ' parameter is set in.
-                y0D = UNIT.KELVIN.convertFrom(.getDoubleValue(), .getCurrentUnit(), False)
-            End With
+            ' The temperature passed to GibbsEquations is in kelvin, whatever unit the
+            ' parameter is set in.
+            y0D = getParameter(NameList.TEMPERATURE).getModelValue(UNIT.KELVIN)
 
             emin = getParameter(NameList.MIN_POTENTIAL).getDoubleValue()
             emax = getParameter(NameList.MAX_POTENTIAL).getDoubleValue()
@@ -332,7 +336,7 @@ Namespace multicorp.thermocorp
                     ' some enabled entry is below it.
                     stabArry(7) = 10000000000
                 End If
-                If (hasParamValue(NameList.GREGITE)) Then
+                If (hasParamValue(NameList.GREIGITE)) Then
                     stabArry(8) = -G1 - G2 - G3 - G4 - G5 - G6 - G7 + G8 - G9 - G10
                 Else
                     stabArry(8) = 10000000000
@@ -385,7 +389,7 @@ Namespace multicorp.thermocorp
             mSpeciesHashTable.Add("Fe304", New ThermocorpSpecies("Fe304", Color.Orange, False, False, 0))
             mSpeciesHashTable.Add("FeOH2", New ThermocorpSpecies("FeOH2", Color.Silver, False, False, 0))
             mSpeciesHashTable.Add("Mackinawite", New ThermocorpSpecies("Mackinawite", Color.MediumPurple, False, False, 0))
-            mSpeciesHashTable.Add("Pyrrhotite", New ThermocorpSpecies("Pyrrhotite", Color.Cornsilk, False, False, 0))
+            mSpeciesHashTable.Add("Pyrrhotite", New ThermocorpSpecies("Pyrrhotite", Color.Beige, False, False, 0))
             mSpeciesHashTable.Add("Gregite", New ThermocorpSpecies("Gregite", Color.Aqua, False, False, 0))
             mSpeciesHashTable.Add("Pyrite", New ThermocorpSpecies("Pyrite", Color.Brown, False, False, 0))
             mSpeciesHashTable.Add("FeCO3", New ThermocorpSpecies("FeCO3", Color.Pink, False, False, 0))

@@ -239,7 +239,7 @@ Public Class CorrosionCase
     ''' <returns>True: the current case is a new case. False: the current case is an opened existing case.</returns>
     ''' <remarks></remarks>
     Public Function isNewCase() As Boolean
-        Return Me.CASE_ACTION = AggregateModel.CaseAction.NEW_CASE
+        Return Me.CASE_ACTION = AggregateModel.CaseAction.[New]
     End Function
 
     ''' <summary>
@@ -248,7 +248,7 @@ Public Class CorrosionCase
     ''' <returns>A new corrosion case instance</returns>
     ''' <remarks></remarks>
     Public Shared Function createInstance() As CorrosionCase
-        Return New CorrosionCase("", AggregateModel.CaseAction.NEW_CASE)
+        Return New CorrosionCase("", AggregateModel.CaseAction.[New])
     End Function
 
     ''' <summary>

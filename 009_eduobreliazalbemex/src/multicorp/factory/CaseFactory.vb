@@ -48,7 +48,7 @@ Namespace multicorp.factory
 
 
             model.performPostInitializationTasks()
-            model.CASE_ACTION = AggregateModel.CaseAction.NEW_CASE
+            model.CASE_ACTION = AggregateModel.CaseAction.[New]
 
             'temporarily setting: Corrosion Type (for testing fc-corrosion only)
             CType(model.getParameter(NameList.CORROSION_TYPE), OptionParameter).setOptionEnabled(3, False)
@@ -103,7 +103,7 @@ Namespace multicorp.factory
             casemodel.identifyState()
 
             ' Set last so it replaces the NEW_CASE action set by createModel().
-            casemodel.CASE_ACTION = AggregateModel.CaseAction.OPEN_CASE
+            casemodel.CASE_ACTION = AggregateModel.CaseAction.Existing
             Trace.WriteLine("Loaded case file successfully", TraceEventType.Information.ToString)
             Return casemodel
         End Function

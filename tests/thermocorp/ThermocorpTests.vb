@@ -1,0 +1,83 @@
+Imports edu.obrelia.zalbemex
+Imports edu.obrelia.zalbemex.modeling.controller
+Imports edu.obrelia.zalbemex.modeling.globalresources
+Imports edu.obrelia.zalbemex.modeling.param
+Imports edu.obrelia.zalbemex.multicorp.thermocorp
+Imports edu.obrelia.zalbemex.util.units
+
+Public Class ThermocorpTests
+    ' Built as ProtoManager builds a prototype: defaults from the default input, then a clone.
+    Private Shared Function Make(ByVal model As PourbaixModel) As PourbaixModel
+        DataController.setupUnitSystem()
+        model.readDefaultValue()
+        Return CType(model.Clone(), PourbaixModel)
+    End Function
+
+    Private Shared Function Run(ByVal m As PourbaixModel, ByVal png As String) As HashSet(Of String)
+        Dim view As New ThermocorpChartView(m, Path.Combine(Path.GetTempPath(), png))
+        m.doCalculation()
+        Assert.Equal(400, m.mSeriesList.Count)
+        ' Every point is coloured by a species of the legend.
+        Dim colours = m.getLegends().Select(Function(s) s.SpeciesColor.ToArgb()).ToList()
+        Assert.All(m.mSeriesList.SelectMany(Function(s) s.Points), Sub(p) Assert.Contains(p.MarkerColor.ToArgb(), colours))
+        Return New HashSet(Of String)(m.getLegends().Select(Function(s) s.SpeciesName))
+    End Function
+
+    ' Potential at pH 2 (column 342) where iron (crimson) starts, from the top.
+    Private Shared Function IronEdge(ByVal m As PourbaixModel) As Double
+        Return m.mSeriesList.Select(Function(s) s.Points(342)).First(Function(p) p.MarkerColor = Color.Crimson).YValues(0)
+    End Function
+
+    <Fact>
+    Public Sub PourbaixOfCo2WaterAtTwoTemperatures()
+        Dim edges As New List(Of Double)
+        For Each fahrenheit In {77.0, 176.0} ' 25 and 80 °C, entered in °F
+            Dim m = Make(New PourbaixModel())
+            Dim t = CType(m.getParameter("Temperature"), Parameter)
+            t.CurrentUnitIndex = Array.IndexOf(t.getParameterUnits(), Unit.FAHRENHEIT)
+            t.setValue(fahrenheit, Unit.FAHRENHEIT, False)
+            Dim species = Run(m, "pourbaix.png")
+            Assert.Contains("FeCO3", species)
+            Assert.Contains("Fe2+", species)
+            edges.Add(IronEdge(m))
+        Next
+        ' Fe / Fe2+ with 1 ppm(w) Fe2+ (1.79e-5 M) at 25 °C: -0.474 V + RT/2F ln(1.79e-5) = -0.615 V.
+        Assert.InRange(edges(0), -0.622, -0.61)
+        ' Hotter, the line falls (about 25 mV at 80 °C).
+        Assert.True(edges(1) < edges(0) - 0.015, String.Join(" ", edges))
+
+        ' No CO2: no siderite; the chart image holds the colours of the species.
+        Dim noCo2 = Make(New PourbaixModel())
+        noCo2.getParameter(NameList.CO2_GAS_CONTENT_THERMOCORP).setValue(0.0, False)
+        Dim found = Run(noCo2, "pourbaix-noco2.png")
+        Assert.DoesNotContain("FeCO3", found)
+        Assert.Contains("Fe", found)
+        Using img As New Bitmap(Path.Combine(Path.GetTempPath(), "pourbaix-noco2.png"))
+            Dim seen As New HashSet(Of Integer)
+            For x = 0 To img.Width - 1 Step 5
+                For y = 0 To img.Height - 1 Step 5
+                    seen.Add(img.GetPixel(x, y).ToArgb())
+                Next
+            Next
+            For Each s In noCo2.getLegends()
+                Assert.Contains(s.SpeciesColor.ToArgb(), seen)
+            Next
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SliceOverH2SAndPh()
+        Dim m = Make(New SliceModel())
+        CType(m.getParameter(NameList.X_AXIS_PARAMETER), OptionParameter).setValue(Array.IndexOf(NameList.SLICE_PARAMETERS, NameList.H2S_GAS_CONTENT), False)
+        CType(m.getParameter(NameList.Y_AXIS_PARAMETER), OptionParameter).setValue(Array.IndexOf(NameList.SLICE_PARAMETERS, NameList.PH), False)
+        m.getParameter(NameList.PYRRHOTITE).setValue(CheckState.Checked, False)
+        ' The fixed H2S content stays 0: on an axis, H2S counts by its axis values.
+        Dim species = Run(m, "slice.png")
+        Assert.Contains("Pyrrhotite", species)
+        Assert.Contains("Fe2+", species)
+        Assert.Equal(NameList.H2S_GAS_CONTENT, m.getXAxisLabel())
+        Dim pts = m.mSeriesList.SelectMany(Function(s) s.Points).ToList()
+        Assert.Equal(m.getXAxisMin(), pts.Min(Function(p) p.XValue), 9)
+        Assert.Equal(m.getYAxisMax(), pts.Max(Function(p) p.YValues(0)), 9)
+    End Sub
+End Class
