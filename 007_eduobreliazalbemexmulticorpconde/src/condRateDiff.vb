@@ -7,7 +7,7 @@ Imports edu.obrelia.zalbemex.multicorp.basemodel
 
 <Serializable()>
 Public Class condRateDiff
-	Inherits Solvable
+	Implements Solvable
 	'Variables Needed
 	Protected mCorrosionCase As AbstractCase
 	Private mCondensationModel As CondensationModel
@@ -130,7 +130,7 @@ Public Class condRateDiff
 		If PartialPressureAtTBulk(1) < 0 Then PartialPressureAtTBulk(1) = 0
 	End Sub
 
-	Public Function getFunctionValue(ByVal x As Double, ByVal p() As Double, ByVal inputName As String) As Double
+	Public Function getFunctionValue(ByVal x As Double, ByVal p() As Double, ByVal inputName As String) As Double Implements Solvable.getFunctionValue
 		getFunctionValue = calcCondRateDiff(x, p)
 	End Function
 
@@ -264,7 +264,7 @@ Public Class condRateDiff
 
 		Dim MassFractionAtTi(MolecularWeight.Length - 1) As Double
 		For i As Integer = 0 To MassFractionAtTi.Length - 1
-			MassFractionAtTi(i) = yAtTi(i) * MolecularWeight(i) / MeanMolecularWeightAtTb
+			MassFractionAtTi(i) = yAtTi(i) * MolecularWeight(i) / meanMolecularWeightAtTi
 		Next
 
 		densityMixedAtTi = GasDensityCalc.CalcGasDensity(Ti, TotalPressure, yAtTi)
@@ -1053,7 +1053,7 @@ Public Class condRateDiff
 	End Function
 	'Generic function 105 - Modified Rackett equation - Used in fitting saturated liquid volume
 	Public Function eq105(ByVal T As Double, ByVal A As Double, Optional ByVal B As Double = 0.0, Optional ByVal C As Double = 0.0, Optional ByVal D As Double = 0.0) As Double
-		If T > 1.0 Then T = 1.0
+		If T > C Then T = C
 		eq105 = A / (B ^ (1 + (1 - T / C) ^ D))
 	End Function
 	'Generic function 106 - Watson Equation - Used for calculating heat of vaporization

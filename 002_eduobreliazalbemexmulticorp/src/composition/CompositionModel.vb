@@ -21,6 +21,11 @@ Namespace composition
             mModelName = NameList.MODEL_NAME_COMPOSITION
 
         End Sub
+
+        Public Sub New(ByRef cc As AbstractCase)
+            MyBase.New(cc)
+            mModelName = NameList.MODEL_NAME_COMPOSITION
+        End Sub
         ''' <summary>
         ''' Corrosion types other than 1 and 2 leave result at its default of 0.0.
         ''' </summary>
@@ -162,7 +167,7 @@ Namespace composition
         ''' </summary>
         Public Sub TLCCalculate()
             Try
-                Me.getParameter(NameList.WATER_SPEC_HAC_AC).setValue(Me.Top_HAcAc_Concentration, True, True, False)
+                Me.getParameter(NameList.WATER_SPEC_HAC_AC).setValue(Me.get_Top_HAcAc_Concentration(), True, True, False)
 
                 Me.getParameter(NameList.PH_TYPE).setValue(pHType.Condensing_Water_Unknown_pH, True, True, False)
                 Me.getParameter(NameList.ALKALINITY).setValue(0.0, True, False, False)
@@ -346,7 +351,7 @@ Namespace composition
         Private Sub calculate_species_concentration_unknown_pH()
             ' CO2 is only refreshed when there is CO2 in the gas. Otherwise the value already in
             ' the working array is used.
-            If Me.getParameter(NameList.CO2_GAS_CONTENT).getDoubleValue <> 0 Then setTempConc(NameList.WATER_SPEC_CO2, specs_CO2l)
+            If Me.getParameter(NameList.CO2_GAS_CONTENT).getDoubleValue <> 0 Then setTempConc(NameList.WATER_SPEC_CO2, get_specs_CO2l)
             setTempConc(NameList.WATER_SPEC_H2CO3, get_specs_H2CO3(getTempConc(NameList.WATER_SPEC_CO2)))
             setTempConc(NameList.WATER_SPEC_H, get_specs_H(getTempConc(NameList.WATER_SPEC_H2CO3), getTempConc(NameList.WATER_SPEC_HCO3)))
             mPH = get_pH(getTempConc(NameList.WATER_SPEC_H))
@@ -360,7 +365,7 @@ Namespace composition
             mPH = Me.getParameter(NameList.PH).getDoubleValue
             ' pH 4 gives [H+] = 1e-4 mol/L.
             setTempConc(NameList.WATER_SPEC_H, 10 ^ (-mPH)) 'VBASIC can handle extreme number.
-            setTempConc(NameList.WATER_SPEC_CO2, specs_CO2l)
+            setTempConc(NameList.WATER_SPEC_CO2, get_specs_CO2l)
             setTempConc(NameList.WATER_SPEC_OH, get_specs_OH(getTempConc(NameList.WATER_SPEC_H)))
             setTempConc(NameList.WATER_SPEC_H2CO3, get_specs_H2CO3(getTempConc(NameList.WATER_SPEC_CO2)))
             setTempConc(NameList.WATER_SPEC_HCO3, get_specs_HCO3(getTempConc(NameList.WATER_SPEC_H2CO3), getTempConc(NameList.WATER_SPEC_H)))
@@ -370,7 +375,7 @@ Namespace composition
         End Sub
 
         Private Sub calculate_species_concentration_H2S_HAc()
-            setTempConc(NameList.WATER_SPEC_H2S, specs_H2Sl)
+            setTempConc(NameList.WATER_SPEC_H2S, get_specs_H2Sl)
             setTempConc(NameList.WATER_SPEC_HS, get_specs_HS(getTempConc(NameList.WATER_SPEC_H2S), getTempConc(NameList.WATER_SPEC_H)))
             setTempConc(NameList.WATER_SPEC_S2, CDbl(get_specs_S(getTempConc(NameList.WATER_SPEC_HS), getTempConc(NameList.WATER_SPEC_H))))
             setTempConc(NameList.WATER_SPEC_AC, CDbl(get_specs_Ac_HAcl_HAcPressure(mTotalHAcAc, getTempConc(NameList.WATER_SPEC_H))))
@@ -416,7 +421,7 @@ Namespace composition
             ' always fails: 0.9 / 1.
             While Not (Math.Abs(mIonicStrength - icTemp) / icTemp < 0.01)
                 Trace.WriteLine("strength: " + mIonicStrength.ToString + ", temp: " + icTemp.ToString)
-                setTempConc(NameList.WATER_SPEC_CO2, specs_CO2l)
+                setTempConc(NameList.WATER_SPEC_CO2, get_specs_CO2l)
                 setTempConc(NameList.WATER_SPEC_H2CO3, get_specs_H2CO3(getTempConc(NameList.WATER_SPEC_CO2)))
 
                 solve_charge_balance_equation()
@@ -530,7 +535,7 @@ Namespace composition
                         result += NameList.WATER_SPECS_LIST(i) + "," + WaterSpecs.getWaterSpecCharge(NameList.WATER_SPECS_LIST(i)).ToString + "," + CType(Me.getParameter(NameList.WATER_SPECS_LIST(i)), Parameter).getViewValue(Unit.MOL_PER_LITER, False, caseFileNumberFormat)
                         result = result + "," + WaterSpecs.getWaterSpecDiffCoef(NameList.WATER_SPECS_LIST(i)).ToString(caseFileNumberFormat)
                         For j = 0 To mReactions.Count - 1
-                            result += "," + mReactions.Item(j).getColInStoichMx(NameList.WATER_SPECS_LIST(i)).ToString(caseFileNumberFormat)
+                            result += "," + mReactions.Item(j).getSpecStoichPos(NameList.WATER_SPECS_LIST(i)).ToString(caseFileNumberFormat)
                         Next
                         result += vbCrLf
                     End If
@@ -593,7 +598,7 @@ Namespace composition
             Return NameList.COMPOSITION_DESC
         End Function
 
-        Public Sub markOutOfSoftLimits(ByVal resultOfCheck As String)
+        Public Sub markOutOfSoftLimits(ByVal resultOfCheck As String) Implements ParameterValueChangeListener.markOutOfSoftLimits
 
         End Sub
 

@@ -27,6 +27,11 @@ Namespace supercorp
         Public Const RUN_MULTIFLASH As String = "Run Multiflash"
         Private Property mMFThcond As Double
         Private Property mMFCp As Double
+        ' Results of the last Multiflash run: CO2 and H2S in solution (mol/L), water in the gas
+        ' (mole fraction).
+        Private mCO2Concentration As Double
+        Private mH2SConcentration As Double
+        Private mH2OGasContent As Double
 
         ' species names list to request the oil and gas composition from the multiflash calculation
         Dim multiflashNames As String() = {"water", "N2", "CO2", "H2S", "CH4", "Ethane", "Propane", "Butane", _
@@ -432,14 +437,14 @@ Namespace supercorp
             If mUseMultiflashSolubility Then
                 Return mCO2Concentration
             Else
-                Return MyBase.specs_CO2l
+                Return MyBase.get_specs_CO2l()
             End If
         End Function
         Protected Overrides Function get_specs_H2Sl() As Double
             If mUseMultiflashSolubility Then
                 Return mH2SConcentration
             Else
-                Return MyBase.specs_H2Sl
+                Return MyBase.get_specs_H2Sl()
             End If
         End Function
         Public Overrides Sub assignH2OGasContent()

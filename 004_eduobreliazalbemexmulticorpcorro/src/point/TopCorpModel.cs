@@ -49,7 +49,7 @@ namespace edu.obrelia.zalbemex.multicorp.corrosion.point
 
         public override edu.obrelia.zalbemex.modeling.param.Parameter getTemperatureParameter()
         {
-            return ((mCorrosionCase.getModel(NameList.MODEL_TYPE_CONDENSATION)) as AbstractCondensationModel).getParameter(NameList.INTERFACE_TEMPERATURE);
+            return (edu.obrelia.zalbemex.modeling.param.Parameter)((mCorrosionCase.getModel(NameList.MODEL_TYPE_CONDENSATION)) as AbstractCondensationModel).getParameter(NameList.INTERFACE_TEMPERATURE);
         }
 
         public override bool collectDataForCorrSim()

@@ -20,6 +20,51 @@ Namespace basemodel
 			MODEL_ACTION = -1
 		End Sub
 
+		''' <summary>What the user did last to the case's models (1: changed a type option).</summary>
+		Public Shared MODEL_ACTION As Integer
+		''' <summary>The case's models by model type.</summary>
+		Protected modelMap As Dictionary(Of String, AbstractModel)
+		Protected useDefaultValues As Boolean
+		''' <summary>The pipe section and the point on it the single-point models work at.</summary>
+		Protected mCurrentSection As linetopography.PipeSection
+		Protected mCurrentPoint As Integer
+		Protected simuTypeOptions As String()
+
+		''' <summary>Corrosion types in NameList.CORROSION_TYPE_OPTIONS order.</summary>
+		Public Enum CorrosionType
+			FREE_CORPv1 = 1
+			FREE_CORPv2 = 2
+			TLC = 2
+			TOP_CORP = 3
+			MIC_CORP = 4
+		End Enum
+
+		''' <summary>Flow types in NameList.FLOW_TYPE_OPTIONS order.</summary>
+		Public Enum FlowTypeEnum
+			NONE = 0
+			Free_Flow = 1
+			Liquid_Liquid_flow = 2
+			Gas_Liquid_Flow = 3
+			Three_Phase_Water_Flow = 4
+			OilWaterWWflow = 5
+			ThreePhaseWWflow = 6
+			WetCO2flow = 7
+			WallWettingFmg = 8
+			ThreePhase_Wall_Wetting = 9
+			OilWaterWWflowPRCI = 10
+			SaturatedProppantPackFlow = 11
+		End Enum
+
+		''' <summary>Simulation types in NameList.SIMU_TYPE_OPTIONS order.</summary>
+		Public Shadows Enum ModelType
+			NONE = 0
+			POINT = 1
+			BATCH = 2
+			LINE = 3
+			FREE_CORP_STEADY_STEADY = 4
+			FREE_CORP = 5
+		End Enum
+
 		Private Property setInstancesCurrentCount() As Integer
 			Get
 				Return AbstractModel.mInstancesCurrentCount
@@ -185,6 +230,26 @@ Namespace basemodel
 		End Sub
 
 		Public Overridable Sub useCompositionModel(ByVal useEmptyModel As Boolean)
+		End Sub
+
+		''' <summary>The input document of the case as it stands.</summary>
+		Public Overridable Function generateInputXMLDoc() As XDocument
+			Return mFileManager.generateInputFile()
+		End Function
+
+		Public Overridable Function getOutputXMLPath() As String
+			Return mFileManager.getInputFilePath()
+		End Function
+
+		''' <summary>The point model a multiplex run uses for each of its runs; none by default.</summary>
+		Public Overridable Function makeNewPointModel() As PointModel
+			Return Nothing
+		End Function
+
+		Public Overridable Sub performPreInitializationTasks()
+		End Sub
+
+		Public Overridable Sub performPostInitializationTasks()
 		End Sub
 
 		Public Overridable Sub useCondensation(ByVal corrosionType As Integer, ByVal useEmptyModel As Boolean)
@@ -358,6 +423,9 @@ Namespace basemodel
 	Partial Public Class EmptyComposition
 		Inherits ChemistryModel
 
+		Public Sub New(ByRef cc As AggregateModel)
+			MyBase.New(cc)
+		End Sub
 
 		Public Overrides Sub setupParamsDependency()
 			' CO2 and H2S gas contents depend on total pressure.
@@ -381,6 +449,9 @@ Namespace basemodel
 	Partial Public Class EmptyGasLiquidFlow
 		Inherits FlowModel
 
+		Public Sub New(ByRef cc As AggregateModel)
+			MyBase.New(cc)
+		End Sub
 		Public Overrides Function getFlowType() As Integer
 			Return 99
 		End Function
@@ -434,6 +505,28 @@ Namespace basemodel
 		Public Overridable Function getPlotTitle() As String
 			Return Nothing
 		End Function
+
+		' The sections of the line, in display order, and the walk along them during a line run.
+		Public MustOverride Function getSectionTable() As Hashtable
+		Public MustOverride Function getAllSections() As ParamGroup()
+		Public MustOverride Function getSection(ByVal index As Integer) As linetopography.PipeSection
+		Public MustOverride Function getPipeSection(ByVal secName As String) As ParamGroup
+		Public MustOverride Function genSectionName() As String
+		Public MustOverride Sub changeSectionName(ByVal modelName As String, ByVal displayName As String)
+		Public MustOverride Sub copySection(ByVal selectedSec As linetopography.PipeSection)
+		Public MustOverride Sub removeSection(ByVal p As linetopography.PipeSection, Optional ByVal notify As Boolean = True)
+		Public MustOverride Sub removeAllSections()
+		Public MustOverride Sub setSelectedPipeSection(ByVal secName As String)
+		Public MustOverride Function getSelectionPipeSection() As linetopography.PipeSection
+		Public MustOverride Sub addInsulationLayer()
+		Public MustOverride Sub removeInsulationLayer()
+		Public MustOverride Sub updateState()
+		Public MustOverride Function getPlotSeries() As ArrayList
+		Public MustOverride Function getTotalPointCount() As Double
+		Public MustOverride Function getCurrentLength() As Double
+		Public MustOverride Sub resetPipeLine()
+		Public MustOverride Function getNextSection(ByRef section As linetopography.PipeSection) As linetopography.PipeSection
+		Public MustOverride Function isLastSection(ByRef section As linetopography.PipeSection) As Boolean
 
 	End Class
 End Namespace

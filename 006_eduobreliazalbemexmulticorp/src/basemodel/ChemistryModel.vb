@@ -28,6 +28,13 @@ Namespace basemodel
         ''' </summary>
         '===========================================================================
 
+        ''' <summary>The pH calculation modes, in NameList.PH_TYPE_OPTIONS order.</summary>
+        Public Enum pHType
+            Known_pH = 0
+            Known_Alkalinity = 1
+            Condensing_Water_Unknown_pH = 2
+        End Enum
+
 #Region "Data Fields Declaration"
         Protected mReactions As List(Of Reaction)
 
@@ -55,7 +62,7 @@ Namespace basemodel
         Protected mNameIndex As Integer() = New Integer(19) {}
 
         '''<summary> the number of primary and consequent species in composition </summary>       
-        Private mSpecSize As Integer = 0
+        Protected mSpecSize As Integer = 0
 
         Protected mMFDensity As Double
         Protected mMFViscosity As Double
@@ -116,19 +123,19 @@ Namespace basemodel
         Public Overrides Sub setupParamsDependency()
             ' These registrations are what updatePartialPressure looks for. A gas left out here
             ' keeps its old partial pressure when the total pressure changes.
-            getParameter(NameList.CO2_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.H2S_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.N2_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.H2O_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.HAC_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.CH4_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.C2H6_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.C3H8_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.C4H10_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.C5H12_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.C6H14_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.C7H16_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
-            getParameter(NameList.C8H18_GAS_CONTENT).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.CO2_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.H2S_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.N2_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.H2O_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.HAC_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.CH4_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.C2H6_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.C3H8_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.C4H10_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.C5H12_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.C6H14_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.C7H16_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
+            CType(getParameter(NameList.C8H18_GAS_CONTENT), Parameter).setDependingParam(NameList.TOTAL_PRESSURE)
         End Sub
 
         '*******************************************************************************
@@ -331,13 +338,13 @@ Namespace basemodel
         ''' <returns>mol/L of the specie that relates to the input value in ppm</returns>
         ''' <remarks></remarks>
         Protected Function getSpeciesConcentrationinMOLperL(ByVal speciesName As String, ByVal valueinPPM As Double) As Double
-            Dim mw As Double = WaterSpecs.molecular_weight(speciesName)
+            Dim mw As Double = WaterSpecs.get_molecular_weight(speciesName)
             'ppm(mg/L) to m/L
             Return valueinPPM / (1000.0 * mw)
         End Function
 
         Protected Function getSpeciesConcentrationinPPM(ByVal speciesName As String, ByVal valueInM As Double) As Double
-            Dim mw As Double = WaterSpecs.molecular_weight(speciesName)
+            Dim mw As Double = WaterSpecs.get_molecular_weight(speciesName)
             ' This is the exact inverse of getSpeciesConcentrationinMOLperL.
             Return valueInM * (1000.0 * mw)
         End Function

@@ -184,7 +184,7 @@ Namespace basemodel
         End Function
 
         ''' Inform listeners that simulation is starting
-        Public Overridable Sub starSimulation() Implements simulateBehavior.starSimulation
+        Public Overridable Sub startSimulation() Implements simulateBehavior.startSimulation
 
             Try
 
@@ -249,7 +249,7 @@ Namespace basemodel
         End Sub
 
         ''' Change model state to simulation finished
-        Public Overridable Sub simulationFihished() Implements simulateBehavior.simulationFihished
+        Public Overridable Sub simulationfinished() Implements simulateBehavior.simulationfinished
             ' Both state fields are set to DONE before listeners run. identifyState is not called,
             ' so prerequisites are not rechecked here.
             mSimuState = SIMULATION_STATE.DONE
@@ -336,7 +336,7 @@ Namespace basemodel
 
         End Sub
 
-        Public Overloads Sub markOutOfSoftLimits(ByVal resultOfCheck As String)
+        Public Overloads Sub markOutOfSoftLimits(ByVal resultOfCheck As String) Implements ParameterValueChangeListener.markOutOfSoftLimits
 
         End Sub
 
@@ -447,7 +447,7 @@ Namespace basemodel
         ''' all subprocess done?        
         Public Overrides Function areSubProcsDone() As Boolean 'AS
 
-            ' True only after simulationFihished. A paused, resumed or stopped run counts as not
+            ' True only after simulationfinished. A paused, resumed or stopped run counts as not
             ' done.
             If mSimuState <> SIMULATION_STATE.DONE Then
                 Return False
@@ -611,7 +611,7 @@ Namespace basemodel
 
         Private Function simulateTask() As Boolean
 
-            starSimulation()
+            startSimulation()
 
             ' Blocks the caller until wasSimulationSuccess returns True; it never returns False.
             Do

@@ -317,7 +317,7 @@ Namespace basemodel
             PointModel.setCaseDirAndName_F(caseDirAndName, caseDirAndName.Length)
 
         End Sub
-        Public Overrides Sub starSimulation()
+        Public Overrides Sub startSimulation()
             'multi point models run one by one within one cluster
 
             If isReadyForSimulation(True) Then

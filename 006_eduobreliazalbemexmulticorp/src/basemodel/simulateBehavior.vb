@@ -8,12 +8,12 @@ Namespace basemodel
 Public Interface simulateBehavior
 
     Function prepareSimulation() As Boolean
-    Sub starSimulation()
+    Sub startSimulation()
     Sub pauseSimulation()
     Sub continueSimulation()
     Sub stopSimulation()
     Sub abortSimulation()
-    Sub simulationFihished()
+    Sub simulationfinished()
     Sub updateStatesWhenSimulation()
 
 End Interface

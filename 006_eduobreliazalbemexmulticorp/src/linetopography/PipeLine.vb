@@ -347,17 +347,15 @@ Namespace linetopography
 
             Try
 
-                Dim copyingDefaultLine1 As Boolean = False
-
-
                 ' 1.1 Create a section {section 1}
                 If (isOverWritten) Then
                     ' When overwriting and only the default section exists, the first row renames
                     ' "Section 0" instead of adding a new section. addSection turns a "Section 0"
-                    ' request into a rename when that section exists.
-                    If getAllSections().Count = 1 And (copyingDefaultLine1 = False) Then
+                    ' request into a rename when that section exists. section1Added is reset at
+                    ' the start of each import, so later rows add sections.
+                    If getAllSections().Count = 1 And (section1Added = False) Then
                         addSection("Section 0", sectionInfo(0))
-                        copyingDefaultLine1 = True
+                        section1Added = True
                     Else
                         addSection(genSectionName(), sectionInfo(0))
                     End If
@@ -645,7 +643,7 @@ Namespace linetopography
         End Sub
 
         Overrides Sub addSection(ByVal modelName As String, Optional ByVal displayName As String = Nothing)
-            addSection(modelName, Nothing, ParamTable.Placement.append, displayName)
+            addSection(modelName, Nothing, ParamTable.Placement.Last, displayName)
         End Sub
 
         Overloads Sub addSection(ByVal modelName As String, ByVal selectedSec As PipeSection, ByVal pos As ParamTable.Placement, _

@@ -17,7 +17,7 @@ Public MustInherit Class CorrosionResult
     ''' Shared, so this flag is common to every result instance even though it is exposed as an
     ''' instance property.
     ''' </summary>
-    Private Shared mIsDisplayed As Boolean = False
+    Protected Shared mIsDisplayed As Boolean = False
     Public Property IsGraphDisplayed() As Boolean
         Get
             Return CorrosionResult.mIsDisplayed
@@ -30,7 +30,7 @@ Public MustInherit Class CorrosionResult
     ''' <summary>
     ''' Shared across all instances, like the graph-displayed flag.
     ''' </summary>
-    Private Shared mIsDataSet As Boolean = False
+    Protected Shared mIsDataSet As Boolean = False
     Public Property IsDataSelected() As Boolean
         Get
             Return CorrosionResult.mIsDataSet
@@ -43,6 +43,18 @@ Public MustInherit Class CorrosionResult
 
     'Members
     Protected mHasData As Boolean = False
+    Protected mCorrosionResultName As String
+    ''' <summary>The reader of the output file being loaded.</summary>
+    <NonSerialized()> Protected outputFileReader As System.IO.StreamReader
+    <NonSerialized()> Protected progress As SimulationProgressListener
+    ''' <summary>Output file the result was loaded from.</summary>
+    Protected _outputPath As String
+    ''' <summary>One LoopResult per time step, the species names and the layer positions of a point run.</summary>
+    Protected dataOfLoops As ArrayList
+    Protected speciesNames As String()
+    Protected mLayer As Double()
+    ''' <summary>The result rows of a steady-state run.</summary>
+    Protected data As ArrayList
     ''' <summary>
     ''' Unlike the two flags above, this one is kept per instance.
     ''' </summary>
@@ -58,6 +70,9 @@ Public MustInherit Class CorrosionResult
     Public Enum ANALYSIS_TYPE
         Deterministic
         Dynamic
+        History
+        Profile
+        STEADY_STATE
     End Enum
     Private currAnalysisType As ANALYSIS_TYPE
     Public Property CurrentAnalysisType() As ANALYSIS_TYPE
@@ -87,6 +102,17 @@ Public MustInherit Class CorrosionResult
         mModelType = NameList.MODEL_TYPE_CORROSION_RESULT
         Me.identifyState()
     End Sub
+
+    ''' <summary>Reads the result data from an output file.</summary>
+    Public MustOverride Sub doLoadData(ByVal newPath As String)
+
+    ''' <summary>Markers of the post-processing steps: data loaded, parameters selected, graph shown.</summary>
+    Public MustOverride Function getLoadState() As AbstractModel.ModelState
+    Public MustOverride Function getParameterSelectionState() As AbstractModel.ModelState
+    Public MustOverride Function getDisplayState() As AbstractModel.ModelState
+
+    ''' <summary>Writes the result as a flow-tools report file at path.</summary>
+    Public MustOverride Sub generateFlotoolsReport(ByVal path As String)
 
     Public Overridable Function hasData() As Boolean
 

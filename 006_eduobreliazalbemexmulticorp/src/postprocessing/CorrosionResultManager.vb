@@ -6,6 +6,9 @@ Imports edu.obrelia.zalbemex.multicorp.basemodel
 Namespace postprocessing
 
     Partial Public NotInheritable Class CorrosionResultManager
+        ''' <summary>The case's one corrosion result.</summary>
+        Private Shared cr As CorrosionResult
+
         Public Sub New()
 
         End Sub

@@ -58,11 +58,11 @@ Namespace postprocessing
             sheet.Cells(iPosition(0), iPosition(1) + 1).Value = NameList.CORROSION_RATE
 
 
-            sheet.Cells(iPosition(0), iPosition(1) + 3).Value = NameList.PH
+            sheet.Cells(iPosition(0), iPosition(1) + 2).Value = NameList.PH
             sheet.Range("C1:E1").Merge()
             sheet.Range("C1:E1").HorizontalAlignment = Excel.Constants.xlCenter
 
-            sheet.Cells(iPosition(0), iPosition(1) + 6).Value = NameList.POROSITY
+            sheet.Cells(iPosition(0), iPosition(1) + 5).Value = NameList.POROSITY
             sheet.Range("F1:H1").Merge()
             sheet.Range("F1:H1").HorizontalAlignment = Excel.Constants.xlCenter
 
@@ -70,7 +70,7 @@ Namespace postprocessing
             ' setSpecies must be called before this, since the species count sizes every column
             ' group.
             For iIndex As Integer = 0 To speciesNames.Count() - 1
-                sheet.Cells(iPosition(0), iPosition(1) + 9 + 3 * iIndex).Value = speciesNames(iIndex)
+                sheet.Cells(iPosition(0), iPosition(1) + 8 + 3 * iIndex).Value = speciesNames(iIndex)
                 sheet.Range(sheet.Cells(iPosition(0), iPosition(1) + 8 + 3 * iIndex), _
                 sheet.Cells(iPosition(0), iPosition(1) + 10 + 3 * iIndex)).Merge()
                 sheet.Range(sheet.Cells(iPosition(0), iPosition(1) + 8 + 3 * iIndex), _

@@ -355,7 +355,7 @@ Namespace postprocessing
                 Dim p As Parameter = CType(getCorrosionCase.getParameter(dataNames(1)), Parameter)
                 ' Series i is labelled with secondaryValues(i). This matches because buildIds
                 ' makes its outer lists in that same order.
-                datasets(i) = New Series(points, p.toGraphString(" = " & secondaryValues(i).ToString & " ", AbstractParameter.TextLocation.AFTER))
+                datasets(i) = New Series(points, p.toGraphString(" = " & secondaryValues(i).ToString & " ", AbstractParameter.TextLocation.Suffix))
             Else
                 datasets(i) = New Series(points, dataNames(0))
             End If

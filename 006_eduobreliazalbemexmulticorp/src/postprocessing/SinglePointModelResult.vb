@@ -70,6 +70,12 @@ Namespace postprocessing
         dataOfLoops = New ArrayList
     End Sub
 
+    Public Sub New(ByVal cc As AbstractCase)
+        MyBase.New(cc)
+        mCorrosionResultName = NameList.MODEL_NAME_SINGLE_POINT_MODEL_RESULT
+        dataOfLoops = New ArrayList
+    End Sub
+
     Public Overrides Function hasData() As Boolean
         ' This is based on the loop list alone. getLoadState uses mHasData instead, which is set
         ' only when a load finishes, and unloadData resets both.

@@ -14,6 +14,22 @@ Namespace postprocessing
             data = New ArrayList()
         End Sub
 
+        Public Sub New(ByVal cc As AggregateModel)
+            MyBase.New(cc)
+            mCorrosionResultName = NameList.MODEL_NAME_STEADYSTATE_MODEL_RESULT
+            data = New ArrayList()
+        End Sub
+
+        ''' <summary>The clone shares this result's case and rows.</summary>
+        Public Overrides Function newClone(ByRef parent As AbstractModel) As AbstractModel
+            Dim clone As New SteadyStateModelResult()
+            clone.setCorrosionCase(Me.getCorrosionCase())
+            clone.mCorrosionResultName = Me.mCorrosionResultName
+            clone.data = CType(data.Clone(), ArrayList)
+            clone.mHasData = mHasData
+            Return clone
+        End Function
+
         ''' <summary>
         ''' Stores the given list itself, so later changes by the caller show up here. Nothing is
         ''' accepted; hasData and getDataset treat it as empty.

@@ -6,6 +6,8 @@ Namespace process
     Partial Public Class CondensationProcNode
         Inherits ModelNode
 
+        ''' <summary>The condensation model whose state the node shows.</summary>
+        Private mCorrosionCase As AbstractModel
         Private mInputs As ProcessNode
         Private mCalculate As ProcessNode
 

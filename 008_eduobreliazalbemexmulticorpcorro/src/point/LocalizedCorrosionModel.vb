@@ -163,7 +163,8 @@ Namespace point
 
             Dim Grad As Random       'represents the extremely randomness to select the outer cells to be corrode
 
-            Dim Prev_Time(0 To (DefaultAnimationHeight - 1)), Prev_Num_of_Corroded_Grain(0 To (DefaultAnimationHeight - 1)) As Long, Prev_Depth(0 To (DefaultAnimationHeight - 1)) As Integer
+            ' The sample windows shift slots 1 to 400 whatever the grid size.
+            Dim Prev_Time(0 To 400), Prev_Num_of_Corroded_Grain(0 To 400) As Long, Prev_Depth(0 To 400) As Integer
             Dim Count As Integer, Corr_Rate(3500000) As Double, Pen_Rate(3500000) As Double
             Dim Num_Corroded_Gr, Np, Nm, Grains_To_Be_Corroded, Num_Unexposed_Cl_Rem, wsheet_Num As Long
             Dim X1, Num_Ex_Cl_Pr_Co, Num_Unex_Cl_Pr_Co As Long
@@ -197,7 +198,9 @@ Namespace point
                 UpdateStatus("Simulation running...")
 
                 n = DefaultAnimationWidth
-                For Count = 0 To (DefaultAnimationWidth - 1)
+                ' Columns run 1..DefaultAnimationWidth and the outer list 1..n, as the picks and
+                ' the edge tests below use them.
+                For Count = 1 To DefaultAnimationWidth
                     exx(Count) = Count
                     ' The surface is row 1. Row 0 holds no cells and acts as the open top
                     ' boundary.
@@ -205,7 +208,7 @@ Namespace point
                 Next
 
                 Dim i As Double
-                For i = 0 To (DefaultAnimationWidth - 1)
+                For i = 1 To DefaultAnimationWidth
                     Dim j As Integer
                     For j = 1 To (DefaultAnimationHeight)
                         ' Each cell starts with Speed_Up_Rep (10) units of iron. The same 10 marks
@@ -220,7 +223,7 @@ Namespace point
                     Next j
                 Next i
 
-                For i = 0 To (DefaultAnimationWidth - 1)
+                For i = 1 To DefaultAnimationWidth
                     sides(i, 1) = 1
                 Next i
 
@@ -230,7 +233,7 @@ Namespace point
                     Prev_Depth(Count) = 0
                 Next Count
 
-                NotifyAnimationToDrawString("Steel Specimen", New Point(DefaultAnimationWidth * 0.33, DefaultAnimationHeight * 0.85))
+                NotifyAnimationToDrawString("Steel Specimen", New System.Drawing.Point(DefaultAnimationWidth * 0.33, DefaultAnimationHeight * 0.85))
                 Grad = New Random()
 
                 ' t0 is set only on the first pass and stays 1. Every pass restarts at Time 1 and
@@ -849,8 +852,10 @@ end_time_loops:
                         Trace.WriteLine("Scaling tendency set to 1.", TraceEventType.Information.ToString)
                     End If
                     ' Both values are read at damage depth 5. The corrosion rate becomes
-                    ' CorrodedSpeed, the numerator of Initial_Corr_Rate.
+                    ' CorrodedSpeed, the numerator of Initial_Corr_Rate, and the uniform rate that
+                    ' the automaton's baseline rate of 260 stands for.
                     CorrodedSpeed = DirectCast(DataController.getCorrosionCase.getModel(NameList.MODEL_TYPE_CORROSION_RESULT), SinglePointModelResult).getCorrosionRate(DepthOfDamage)
+                    _Default_Corroded_Speed = CorrodedSpeed
                     Me.getParameter(NameList.CORROSION_RATE).setValue(CorrodedSpeed, True, True, False)
                     clearData()
                 Case CorrosionModel.SIMULATION_STATE.DEPARTED, CorrosionModel.SIMULATION_STATE.PAUSE, CorrosionModel.SIMULATION_STATE.RUNNING, CorrosionModel.SIMULATION_STATE.IDLE
@@ -1015,7 +1020,7 @@ end_time_loops:
             Next
         End Sub
 
-        Private Sub NotifyAnimationToDrawString(ByVal s As String, ByVal p As Point, Optional ByVal f As Font = Nothing, Optional ByVal b As Brush = Nothing)
+        Private Sub NotifyAnimationToDrawString(ByVal s As String, ByVal p As System.Drawing.Point, Optional ByVal f As Font = Nothing, Optional ByVal b As Brush = Nothing)
             For Each listener As IListener In mModelListener
                 If TypeOf listener Is LocalizedCorrosionListener Then
                     DirectCast(listener, LocalizedCorrosionListener).DrawString(s, p, f, b)

@@ -1,0 +1,90 @@
+Imports edu.obrelia.zalbemex.modeling.basemodel
+Imports edu.obrelia.zalbemex.modeling.controller
+Imports edu.obrelia.zalbemex.modeling.globalresources
+Imports edu.obrelia.zalbemex.modeling.observer
+Imports edu.obrelia.zalbemex.multicorp.basemodel
+Imports edu.obrelia.zalbemex.multicorp.corrosion.point
+Imports edu.obrelia.zalbemex.multicorp.postprocessing
+
+Public Class LocalizedCorrosionTests
+
+    Private Class PointCase
+        Inherits AbstractCase
+        Public Overrides Function getCurrentSection() As ParamRow
+            Return Nothing
+        End Function
+        Public Overrides Function getCurrentPoint() As Integer
+            Return 0
+        End Function
+        Public Overrides Sub selectFlowType(t As Integer, e As Boolean)
+        End Sub
+        Public Overrides Sub setCurrentSection(ByRef s As ParamRow)
+        End Sub
+        Public Overrides Sub setCurrentPoint(ByRef p As Integer)
+        End Sub
+        Public Overrides Sub addSection()
+        End Sub
+        Public Overrides Sub addSection(n As String, Optional d As String = Nothing)
+        End Sub
+    End Class
+
+    Private Class Canvas
+        Implements LocalizedCorrosionListener
+        Public Ratios As New List(Of Double)
+        Public Sub Draw(b As Brush, r As Rectangle) Implements LocalizedCorrosionListener.Draw
+        End Sub
+        Public Sub DrawString(s As String, p As Point, Optional f As Font = Nothing, Optional b As Brush = Nothing) Implements LocalizedCorrosionListener.DrawString
+        End Sub
+        Public Sub UpdatePlot(pr As Double, t As Double) Implements LocalizedCorrosionListener.UpdatePlot
+            Ratios.Add(pr)
+        End Sub
+        Public Function getAnimationHeight() As Integer Implements LocalizedCorrosionListener.getAnimationHeight
+            Return 400
+        End Function
+        Public Function getAnimationWidth() As Integer Implements LocalizedCorrosionListener.getAnimationWidth
+            Return 20
+        End Function
+        Public Sub RefreshAnimation() Implements LocalizedCorrosionListener.RefreshAnimation
+        End Sub
+        Public Sub clearChart() Implements LocalizedCorrosionListener.clearChart
+        End Sub
+    End Class
+
+    ' The uniform run's engine output gives 2 mm/y after 10 h; the automaton (20 x 400 grid) then
+    ' plots finite ratios and names the condition of the maximum ratio.
+    <Fact>
+    Public Sub AutomatonGivesPittingRatioAndConditionFromUniformRate()
+        Dim cc As New PointCase()
+        DataController.setCorrosionCase(cc)
+        Dim uniform As New MultiCorpModel()
+        uniform.readDefaultValue()
+        uniform.setCorrosionCase(cc)
+        Dim output As String = Path.GetTempFileName()
+        File.WriteAllLines(output, {"#Species Names", "Fe++", "#Loop", "10,2,100,1,0.1", "0.5", "6", "1", "0"})
+        Dim result As New SinglePointModelResult()
+        result.setCorrosionCase(cc)
+        result.doLoadData(output)
+        File.Delete(output)
+
+        Dim pitting As New LocalizedCorrosionModel()
+        pitting.readDefaultValue()
+        pitting.setCorrosionCase(cc)
+        pitting.DefaultAnimationWidth = 20
+        pitting.DefaultAnimationHeight = 400
+        uniform.registerListener(pitting)
+        Dim canvas As New Canvas()
+        pitting.registerListener(canvas)
+        uniform.changeSimulationState(CorrosionModel.SIMULATION_STATE.SUCCESS)
+        pitting.simulate()
+
+        Assert.NotEmpty(canvas.Ratios)
+        Assert.All(canvas.Ratios, Sub(r) Assert.True(r >= 1 AndAlso r < 1000, "ratio " & r))
+        Dim maxRatio As Double = pitting.getParameter(NameList.MAX_PITTING_RATIO).getDoubleValue()
+        Assert.Equal(canvas.Ratios.Max(), maxRatio)
+        Dim expected As String = If(maxRatio < 3, "No Pitting Expected", If(maxRatio <= 5, "Pitting Possible", "Pitting Probable"))
+        Assert.Equal(expected, pitting.getParameter(NameList.PITTING_CONDITION).getStringValue())
+        ' early rates are floored at the uniform rate
+        Assert.True(pitting.getParameter(NameList.CORROSION_RATE).getDoubleValue() >= 2)
+    End Sub
+
+End Class

@@ -1,0 +1,103 @@
+Imports edu.obrelia.zalbemex.modeling.basemodel
+Imports edu.obrelia.zalbemex.modeling.globalresources
+Imports edu.obrelia.zalbemex.multicorp.basemodel
+Imports edu.obrelia.zalbemex.multicorp.postprocessing
+Imports Excel = Microsoft.Office.Interop.Excel
+
+Public Class PostProcessingTests
+
+    Public Sub New()
+        ' Set up at start and by the case's composition in the program.
+        edu.obrelia.zalbemex.util.units.UnitType.setFactorList()
+        edu.obrelia.zalbemex.util.units.UnitType.populateBases()
+        WaterSpecs.setupFactorsTable()
+    End Sub
+
+    ''' <summary>The case's corrosion model, which a result listens to.</summary>
+    Private Class IdlePoint
+        Inherits PointModel
+        Public Overrides Function newClone(ByRef parent As AbstractModel) As AbstractModel
+            Return New IdlePoint()
+        End Function
+    End Class
+
+    Private Shared Function caseWithModel() As MulticorpCase
+        Dim cc As New MulticorpCase()
+        Call New IdlePoint().setCorrosionCase(cc)
+        Return cc
+    End Function
+
+    Private Shared Function sheet() As Excel.Worksheet
+        Return New Excel.Application().Workbooks.Add().Sheets(1)
+    End Function
+
+    <Fact>
+    Public Sub SinglePointOutputFileIsRead()
+        Dim result As New SinglePointModelResult(caseWithModel())
+        CorrosionResultManager.setCorrosionResult(result)
+        Dim f As String = Path.GetTempFileName()
+        ' Two loops of the 8-field format, two species on two layers (a concentration and a flux line each).
+        File.WriteAllLines(f, {"#Species Names", "Fe2+,H+", "#Layers", "0,0.00001",
+            "#Loop", "1440,1.5,0.2,3,0,1E-09,0,30", "1,0.9", "5.5,6", "0.001,0.002", "1E-06,2E-06", "1E-05,1E-06", "3E-06,4E-06",
+            "#Loop", "2880,1.2,0.3,4,0,2E-09,0,30", "1,0.8", "5.6,6.1", "0.001,0.003", "1E-06,2E-06", "1E-05,1E-06", "3E-06,4E-06"})
+        result.doLoadData(f)
+        Assert.Equal(2, result.getNumOfLoops())
+        Assert.Equal(2, result.getNumOfLayers())
+        ' Time in days against corrosion rate; concentrations come back in ppm (mol/L * M * 1000).
+        Assert.Equal(New Object() {1.0, 2.0}, result.getCorrosionRate().getXValues().ToArray())
+        Assert.Equal(New Object() {1.5, 1.2}, result.getCorrosionRate().getYValues().ToArray())
+        Assert.Equal(6.1, result.getLoopResult(1).PHValue(1))
+        Assert.Equal(168.0, CDbl(result.getConcentrationOnLayer(1, "Fe2+").getYValues()(1)), 6)
+    End Sub
+
+    <Fact>
+    Public Sub LineRunOutputFileIsRead()
+        Dim result As New LineModelResult(caseWithModel())
+        CorrosionResultManager.setCorrosionResult(result)
+        Dim f As String = Path.GetTempFileName()
+        File.WriteAllLines(f, {"#Culture", "de-DE", "#",
+            NameList.SECTION_NAME & ";" & NameList.SECTION_POINT & ";" & NameList.SECTION_LENGTH & ";" & NameList.CORROSION_RATE & ";" & NameList.FLOW_PATTERN,
+            "Section 0;0;0;1,5;Stratified", "Section 0;1;100;2,25;Slug"})
+        result.doLoadData(f)
+        Assert.Equal(2, result.getLineRunData().Count)
+        Assert.Equal(New Object() {1.5, 2.25}, result.getSeries(NameList.SECTION_LENGTH, NameList.CORROSION_RATE).getYValues().ToArray())
+        Assert.Equal("Slug", result.getFlowPatterns()(1))
+    End Sub
+
+    <Fact>
+    Public Sub SteadyStateCurvesGoToSeriesAndSheet()
+        Dim result As New SteadyStateModelResult()
+        Dim rows As New ArrayList
+        For Each e In {-0.6, -0.5}
+            rows.Add(New SteadyStateResult With {.YValue = e, .NetAnodicCurve = 10 * (e + 0.7), .NetCathodicCurve = 1})
+        Next
+        result.setData(rows)
+        Dim anodic = result.getDataset(NameList.STEADYSTATE_OPTION_NODE_NET_ANODIC_CURVE, 0, CorrosionResult.ANALYSIS_TYPE.STEADY_STATE)
+        Assert.Equal(New Object() {-0.6, -0.5}, anodic.getYValues().ToArray())
+        Assert.Equal(2.0, CDbl(anodic.getXValues()(1)), 9)
+        Dim ws = sheet()
+        result.writeInExcel(ws, 1, 1)
+        Assert.Equal(NameList.STEADYSTATE_OPTION_NODE_NET_ANODIC_CURVE, CStr(ws.Cells(1, 22).Value))
+        Assert.Equal(-0.5, CDbl(ws.Cells(4, 22).Value))
+        Assert.Equal(2.0, CDbl(ws.Cells(4, 23).Value), 9)
+    End Sub
+
+    <Fact>
+    Public Sub TransientResultGoesToSeriesAndSheet()
+        Dim result As New FreePostProcessingResult()
+        result.setSpecies({"Fe2+"})
+        Dim rows As New ArrayList
+        For Each t In {60.0, 120.0}
+            rows.Add(New LoopResult With {.Simulation_Time = t, .Corrosion_Rate = t / 60, .PHValue = {5, 5.5, 6}, .Porosity = {1, 1, 1},
+                                          .Species_Concentration = {New Double() {0.1, 0.2, 0.3}}})
+        Next
+        result.setData(rows)
+        Assert.Equal(New Object() {1.0, 2.0}, result.getCorrosionRate().getYValues().ToArray())
+        Dim ws = sheet()
+        result.writeInExcel(ws, 1, 1)
+        Assert.Equal("Fe2+", CStr(ws.Cells(1, 9).Value))
+        Assert.Equal(120.0, CDbl(ws.Cells(5, 1).Value))
+        Assert.Equal(6.0, CDbl(ws.Cells(5, 5).Value))
+        Assert.Equal(0.3, CDbl(ws.Cells(5, 11).Value))
+    End Sub
+End Class
