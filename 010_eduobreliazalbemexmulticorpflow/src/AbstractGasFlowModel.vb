@@ -13,6 +13,10 @@ Public MustInherit Class AbstractGasFlowModel
         MyBase.New()
     End Sub
 
+    Protected Sub New(ByVal cc As AbstractCase)
+        MyBase.New(cc)
+    End Sub
+
 
     Public Overrides Function IsLogScale() As Boolean
         Return True

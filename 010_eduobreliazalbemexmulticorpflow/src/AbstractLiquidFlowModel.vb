@@ -16,6 +16,10 @@ Partial Public MustInherit Class AbstractLiquidFlowModel
         MyBase.New()
     End Sub
 
+    Protected Sub New(ByVal cc As AbstractCase)
+        MyBase.New(cc)
+    End Sub
+
     Public Overrides Function IsLogScale() As Boolean
         Return False
     End Function

@@ -99,7 +99,7 @@ Imports System.Math
         Loop
 
         getSeries = New Series(mPointList, Name)
-        getSeries.LineColor = Colors.Blue
+        getSeries.LineColor = System.Drawing.Color.Blue
     End Function
     Public Overrides Function getValue(input As Double, inputName As String) As Double
 

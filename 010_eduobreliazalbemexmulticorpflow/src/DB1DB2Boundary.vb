@@ -141,7 +141,7 @@ Imports System.Math
         Loop
 
         getSeries = New Series(list, Name)
-        getSeries.LineColor = Colors.Red
+        getSeries.LineColor = System.Drawing.Color.Red
     End Function
     ''' <summary>
     ''' DB1 applies for VSG below the intersection X and DB2 at or above it. For VSL input, the

@@ -79,7 +79,7 @@ Imports edu.obrelia.zalbemex.util.plot
             vsl += vsl2
         End While
         Dim s1 = New Series(points, CType(Name, String))
-        s1.LineColor = Colors.Brown
+        s1.LineColor = System.Drawing.Color.Brown
         Return s1
     End Function
 

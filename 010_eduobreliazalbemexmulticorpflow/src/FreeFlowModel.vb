@@ -93,7 +93,7 @@ Public Class FreeFlowModel
     Return modeling.globalresources.NameList.FREE_FLOW_DESC
   End Function
 
-  Public Sub markOutOfSoftLimits(resultOfCheck As String)
+  Public Sub markOutOfSoftLimits(resultOfCheck As String) Implements modeling.observer.ParameterValueChangeListener.markOutOfSoftLimits
 
   End Sub
 
@@ -101,7 +101,7 @@ Public Class FreeFlowModel
 
   End Function
 
-  Public Sub onParamValueChanged(ByRef sender As modeling.param.AbstractParameter) Implements modeling.observer.ParameterValueChangeListener.onParameterChanged
+  Public Sub onParamValueChanged(ByRef sender As modeling.param.AbstractParameter) Implements modeling.observer.ParameterValueChangeListener.onParamValueChanged
     If TypeOf (sender) Is modeling.param.CheckBoxParameter Then
       Dim cbp As modeling.param.CheckBoxParameter = sender
       ' A checkbox value of 1 hides unused parameters and the oil and gas groups. Any other value

@@ -7,8 +7,13 @@ Public MustInherit Class GasLiquidFlowCharacteristics
 
 
     ''' <summary>
-    ''' This base never assigns it; subclasses hold their gas-liquid model here.
+    ''' The gas-liquid model whose parameters and geometry functions the subclasses use.
     ''' </summary>
     Protected mGasLiquidModel As GasLiquidFlow
+
+    Public Sub New(ByVal glf As GasLiquidFlow, ByRef section As linetopography.PipeSection)
+        MyBase.New(glf, section)
+        mGasLiquidModel = glf
+    End Sub
 
 End Class

@@ -196,7 +196,7 @@ Public Class I1Boundary
             End While
         End If
         Dim ret As Series = New Series(Points, Name)
-        ret.LineColor = Colors.YellowGreen
+        ret.LineColor = System.Drawing.Color.YellowGreen
         Return ret
 
   End Function

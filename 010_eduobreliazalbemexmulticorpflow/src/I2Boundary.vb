@@ -108,7 +108,7 @@ Public Class I2Boundary
         End While
 
         Dim ret As Series = New Series(points, Name)
-        ret.LineColor = Colors.YellowGreen
+        ret.LineColor = System.Drawing.Color.YellowGreen
         Return ret
     End Function
 

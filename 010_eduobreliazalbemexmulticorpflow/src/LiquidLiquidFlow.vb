@@ -1112,13 +1112,13 @@ Imports edu.obrelia.zalbemex.util.plot
             waslow.Add(New Point2D(0.001, 99.99))
         End If
         'put the water-in-oil case in the plot series
-        plotSer = New Series(foilastc, NameList.W_IN_O, Series.SeriesStyle.LINE)
-        plotSer.LineColor = Colors.Green
+        plotSer = New Series(foilastc, NameList.W_IN_O, Series.SeriesStyle.Line_Only)
+        plotSer.LineColor = System.Drawing.Color.Green
         plotSeries.Add(plotSer)
 
         'put the oil-in-water case in the plot series 
-        plotSer = New Series(waslow, NameList.O_IN_W, Series.SeriesStyle.LINE)
-        plotSer.LineColor = Colors.Red
+        plotSer = New Series(waslow, NameList.O_IN_W, Series.SeriesStyle.Line_Only)
+        plotSer.LineColor = System.Drawing.Color.Red
         plotSeries.Add(plotSer)
 
         ' changing the water cut to inversion (dynamically) 
@@ -1149,8 +1149,8 @@ Imports edu.obrelia.zalbemex.util.plot
             Next
         End If
 
-        plotSer = New Series(criticalvelpara, NameList.O_IN_W_W_IN_O, Series.SeriesStyle.LINE)
-        plotSer.LineColor = Colors.Blue
+        plotSer = New Series(criticalvelpara, NameList.O_IN_W_W_IN_O, Series.SeriesStyle.Line_Only)
+        plotSer.LineColor = System.Drawing.Color.Blue
         plotSeries.Add(plotSer)
 
 
@@ -1172,8 +1172,8 @@ Imports edu.obrelia.zalbemex.util.plot
         Else
             operpoint.Add(New Point2D(Me.getMixtureVelocity, Me.getWaterCut * 100))
         End If
-        plotSer = New Series(operpoint, NameList.OPERATING_CONDITION, Series.SeriesStyle.POINT)
-        plotSer.LineColor = Colors.Black
+        plotSer = New Series(operpoint, NameList.OPERATING_CONDITION, Series.SeriesStyle.Discrete_Points)
+        plotSer.LineColor = System.Drawing.Color.Black
         plotSeries.Add(plotSer)
 
         Return plotSeries
@@ -1232,7 +1232,7 @@ Imports edu.obrelia.zalbemex.util.plot
         End If
     End Sub
 
-    Public Sub markOutOfSoftLimits(ByVal resultOfCheck As String)
+    Public Sub markOutOfSoftLimits(ByVal resultOfCheck As String) Implements edu.obrelia.zalbemex.modeling.observer.ParameterValueChangeListener.markOutOfSoftLimits
 
     End Sub
 

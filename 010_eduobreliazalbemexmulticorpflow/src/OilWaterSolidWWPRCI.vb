@@ -211,19 +211,19 @@ Public Class OilWaterSolidWWPRCI
 				' The row index makes each series name unique. A row may add up to three
 				' series.
 				Dim s As New Series(xDep, NameList.SOLIDS_DEPOSITION + y.ToString)
-				s.LineColor = Colors.Crimson
+				s.LineColor = System.Drawing.Color.Crimson
 				listOffSeries.Add(s)
 			End If
 
 			If xEnt.Count > 0 Then
 				Dim s As New Series(xEnt, NameList.SOLIDS_ENTRAINMENT + y.ToString)
-				s.LineColor = Colors.YellowGreen
+				s.LineColor = System.Drawing.Color.YellowGreen
 				listOffSeries.Add(s)
 			End If
 
 			If xMixture.Count > 0 Then
 				Dim s As New Series(xMixture, NameList.SOLIDS_MIXTURE + y.ToString)
-				s.LineColor = Colors.MediumPurple
+				s.LineColor = System.Drawing.Color.MediumPurple
 				listOffSeries.Add(s)
 			End If
 		Next
@@ -238,7 +238,7 @@ Public Class OilWaterSolidWWPRCI
 			Dim pos As New ArrayList
 			pos.Add(New Point2D(tempsca, tempusL))
 			Dim ps As New Series(pos, CType(NameList.CONTROL_POINT, String))
-			ps.LineColor = Colors.DarkSlateGray
+			ps.LineColor = System.Drawing.Color.DarkSlateGray
 			listOffSeries.Add(ps)
 		End If
 

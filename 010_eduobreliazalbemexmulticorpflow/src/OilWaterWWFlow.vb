@@ -389,44 +389,44 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
         notifyFlowMapProgressListenerToUpdate(1, 1)
 
         If p_WiO_SSD.Count > 0 Then
-            Dim WiO_SSD As New Series(p_WiO_SSD, CStr(NameList.W_IN_O_SDD), Series.SeriesStyle.scatter)
-            WiO_SSD.LineColor = Colors.HotPink
+            Dim WiO_SSD As New Series(p_WiO_SSD, CStr(NameList.W_IN_O_SDD), Series.SeriesStyle.Discrete_Points)
+            WiO_SSD.LineColor = System.Drawing.Color.HotPink
             ss.Add(WiO_SSD)
         End If
 
         If p_WiO_FSD.Count > 0 Then
-            Dim WiO_FSD As New Series(p_WiO_FSD, CStr(NameList.W_IN_O_SSD), Series.SeriesStyle.scatter)
-            WiO_FSD.LineColor = Colors.Green
+            Dim WiO_FSD As New Series(p_WiO_FSD, CStr(NameList.W_IN_O_SSD), Series.SeriesStyle.Discrete_Points)
+            WiO_FSD.LineColor = System.Drawing.Color.Green
             ss.Add(WiO_FSD)
         End If
 
         If p_WiO_SD.Count > 0 Then
-            Dim WiO_SD As New Series(p_WiO_SD, CStr(NameList.W_IN_O_SD), Series.SeriesStyle.scatter)
-            WiO_SD.LineColor = Colors.Red
+            Dim WiO_SD As New Series(p_WiO_SD, CStr(NameList.W_IN_O_SD), Series.SeriesStyle.Discrete_Points)
+            WiO_SD.LineColor = System.Drawing.Color.Red
             ss.Add(WiO_SD)
         End If
 
         If p_WiO_CD.Count > 0 Then
-            Dim WiO_CD As New Series(p_WiO_CD, CStr(NameList.W_IN_O_CD), Series.SeriesStyle.scatter)
-            WiO_CD.LineColor = Colors.Brown
+            Dim WiO_CD As New Series(p_WiO_CD, CStr(NameList.W_IN_O_CD), Series.SeriesStyle.Discrete_Points)
+            WiO_CD.LineColor = System.Drawing.Color.Brown
             ss.Add(WiO_CD)
         End If
 
         If p_OiW.Count > 0 Then
-            Dim OiW As New Series(p_OiW, CStr(NameList.O_IN_W), Series.SeriesStyle.scatter)
-            OiW.LineColor = Colors.Gray
+            Dim OiW As New Series(p_OiW, CStr(NameList.O_IN_W), Series.SeriesStyle.Discrete_Points)
+            OiW.LineColor = System.Drawing.Color.Gray
             ss.Add(OiW)
         End If
 
         If p_OiW_C.Count > 0 Then
-            Dim OiW_C As New Series(p_OiW_C, CStr(NameList.O_IN_W_C), Series.SeriesStyle.scatter)
-            OiW_C.LineColor = Colors.Orange
+            Dim OiW_C As New Series(p_OiW_C, CStr(NameList.O_IN_W_C), Series.SeriesStyle.Discrete_Points)
+            OiW_C.LineColor = System.Drawing.Color.Orange
             ss.Add(OiW_C)
         End If
 
         If p_lineIP.Count > 0 Then
-            Dim IPline As New Series(p_lineIP, CStr(NameList.O_IN_W_W_IN_O), Series.SeriesStyle.scatter)
-            IPline.LineColor = Colors.Blue
+            Dim IPline As New Series(p_lineIP, CStr(NameList.O_IN_W_W_IN_O), Series.SeriesStyle.Discrete_Points)
+            IPline.LineColor = System.Drawing.Color.Blue
             ss.Add(IPline)
         End If
 
@@ -436,8 +436,8 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
             ocpList.Add(New Point2D(getSuperficialWaterVelocity(), getSuperficialOilVelocity()))
         Else : ocpList.Add(New Point2D(getWaterCut() * 100.0, getMixtureVelocity()))
         End If
-        ocp = New Series(ocpList, CStr(NameList.OPERATING_CONDITION), Series.SeriesStyle.current)
-        ocp.LineColor = Colors.Black
+        ocp = New Series(ocpList, CStr(NameList.OPERATING_CONDITION), Series.SeriesStyle.Discrete_Points)
+        ocp.LineColor = System.Drawing.Color.Black
         ss.Add(ocp)
 
         getPlotSeriesforFlowMap = ss

@@ -497,40 +497,40 @@ Public Class OilWaterWWPRCI
             Next
             If PWWa.Count > 0 Then
                 Dim series1 As New Series(PWWa, PHASE_WETTING_WATERWETTING + j.ToString)
-                series1.LineColor = Colors.Crimson
+                series1.LineColor = System.Drawing.Color.Crimson
                 SArray.Add(series1)
             End If
 
             If PWWma.Count > 0 Then
                 Dim series2 As New Series(PWWma, PHASE_WETTING_MODERATE_WATERWETTING + j.ToString)
-                series2.LineColor = Colors.Yellow
+                series2.LineColor = System.Drawing.Color.Yellow
                 SArray.Add(series2)
             End If
             If PWOa.Count > 0 Then
                 Dim series3 As New Series(PWOa, PHASE_WETTING_OILWETTING + j.ToString)
-                series3.LineColor = Colors.YellowGreen
+                series3.LineColor = System.Drawing.Color.YellowGreen
                 SArray.Add(series3)
             End If
 
             If WtoMOWa.Count > 0 Then
                 Dim series4 As New Series(WtoMOWa, WATER_TO_MODERATE_OIL_WETTING + j.ToString)
-                series4.LineColor = Colors.DarkOrange
+                series4.LineColor = System.Drawing.Color.DarkOrange
                 SArray.Add(series4)
             End If
             If MOtoOWa.Count > 0 Then
                 Dim series5 As New Series(MOtoOWa, MODERATE_OIL_TO_OIL_WETTING + j.ToString)
-                series5.LineColor = Colors.PaleTurquoise
+                series5.LineColor = System.Drawing.Color.PaleTurquoise
                 SArray.Add(series5)
             End If
             If OWWa.Count > 0 Then
                 Dim series6 As New Series(OWWa, WATER_TO_OIL_WETTING + j.ToString)
-                series6.LineColor = Colors.MediumPurple
+                series6.LineColor = System.Drawing.Color.MediumPurple
                 SArray.Add(series6)
             End If
 
             If outOfBound.Count > 0 Then
                 Dim series7 As New Series(outOfBound, "Error" + j.ToString)
-                series7.LineColor = Colors.DarkSlateGray
+                series7.LineColor = System.Drawing.Color.DarkSlateGray
                 SArray.Add(series7)
             End If
 
@@ -545,7 +545,7 @@ Public Class OilWaterWWPRCI
             Dim controlSeriesArray As New ArrayList
             controlSeriesArray.Add(New Point2D(wcc, Umc))
             Dim controlSeries As New Series(controlSeriesArray, CONTROL_POINT)
-            controlSeries.LineColor = Colors.DarkSlateGray
+            controlSeries.LineColor = System.Drawing.Color.DarkSlateGray
             SArray.Add(controlSeries)
         End If
 
@@ -634,7 +634,7 @@ Public Class OilWaterWWPRCI
         Dim dwm As Double = 0.01
         Dim dos As Double = 0.01
 
-        Trace.WriteLine("Calculation Of phase wetting bound In oil-water flow has started", TraceEventType.Information.ToString)
+        System.Diagnostics.Trace.WriteLine("Calculation Of phase wetting bound In oil-water flow has started", TraceEventType.Information.ToString)
 
         ' With IP = 0.4 this visits 0.0025, 0.0125 and so on up to 0.3925, which is 40 cuts.
         ' With IP at or below 0.005 there are no iterations.
@@ -644,7 +644,7 @@ Public Class OilWaterWWPRCI
             If FlowModel.StopFlowMapCalculation Then
                 FlowModel.StopFlowMapCalculation = False
                 Me.notifyFlowMapStatusListenerToShow("Flow map calculation Is stopped! Choose a Flow map To recalculate.", FlowCalculationStause.PHASE_WETTING_BOUND_CALCULATION_STOPPED)
-                Trace.Write("Flow map calculation Is stopped! Choose a Flow map To recalculate.", TraceEventType.Warning.ToString)
+                System.Diagnostics.Trace.Write("Flow map calculation Is stopped! Choose a Flow map To recalculate.", TraceEventType.Warning.ToString)
                 Return New ArrayList
             End If
             Me.notifyFlowMapProgressListenerToUpdate(Ews, 1)
@@ -700,7 +700,7 @@ Public Class OilWaterWWPRCI
             If FlowModel.StopFlowMapCalculation Then
                 FlowModel.StopFlowMapCalculation = False
                 Me.notifyFlowMapStatusListenerToShow("Flow map calculation Is stopped! Choose a Flow map To recalculate.", FlowCalculationStause.PHASE_WETTING_BOUND_CALCULATION_STOPPED)
-                Trace.Write("Flow map calculation Is stopped! Choose a Flow map To recalculate.", TraceEventType.Warning.ToString)
+                System.Diagnostics.Trace.Write("Flow map calculation Is stopped! Choose a Flow map To recalculate.", TraceEventType.Warning.ToString)
                 Return New ArrayList
             End If
             Me.notifyFlowMapProgressListenerToUpdate(Ews, 1)
@@ -746,38 +746,38 @@ Public Class OilWaterWWPRCI
         notifyFlowMapProgressListenerToUpdate(1, 1)
         If SDD.Count > 0 Then
 
-            Dim seriesSDD As New Series(SDD, W_IN_O_SDD, Series.SeriesStyle.Points)
-            seriesSDD.LineColor = Colors.HotPink
+            Dim seriesSDD As New Series(SDD, W_IN_O_SDD, Series.SeriesStyle.Discrete_Points)
+            seriesSDD.LineColor = System.Drawing.Color.HotPink
             seriesList.Add(seriesSDD)
         End If
         If SSD.Count > 0 Then
-            Dim seriesSSD As New Series(SSD, W_IN_O_SSD, Series.SeriesStyle.Points)
-            seriesSSD.LineColor = Colors.Green
+            Dim seriesSSD As New Series(SSD, W_IN_O_SSD, Series.SeriesStyle.Discrete_Points)
+            seriesSSD.LineColor = System.Drawing.Color.Green
             seriesList.Add(seriesSSD)
         End If
         If SD.Count > 0 Then
-            Dim seriesSD As New Series(SD, W_IN_O_SD, Series.SeriesStyle.Points)
-            seriesSD.LineColor = Colors.Red
+            Dim seriesSD As New Series(SD, W_IN_O_SD, Series.SeriesStyle.Discrete_Points)
+            seriesSD.LineColor = System.Drawing.Color.Red
             seriesList.Add(seriesSD)
         End If
         If CD.Count > 0 Then
-            Dim seriesCD As New Series(CD, W_IN_O_CD, Series.SeriesStyle.Points)
-            seriesCD.LineColor = Colors.Brown
+            Dim seriesCD As New Series(CD, W_IN_O_CD, Series.SeriesStyle.Discrete_Points)
+            seriesCD.LineColor = System.Drawing.Color.Brown
             seriesList.Add(seriesCD)
         End If
         If ODW.Count > 0 Then
-            Dim seriesO_in_W As New Series(ODW, O_IN_W, Series.SeriesStyle.Points)
-            seriesO_in_W.LineColor = Colors.Gray
+            Dim seriesO_in_W As New Series(ODW, O_IN_W, Series.SeriesStyle.Discrete_Points)
+            seriesO_in_W.LineColor = System.Drawing.Color.Gray
             seriesList.Add(seriesO_in_W)
         End If
         If WISD.Count > 0 Then
-            Dim seriesW_in_O As New Series(WISD, O_IN_W_C, Series.SeriesStyle.Points)
-            seriesW_in_O.LineColor = Colors.DarkGray
+            Dim seriesW_in_O As New Series(WISD, O_IN_W_C, Series.SeriesStyle.Discrete_Points)
+            seriesW_in_O.LineColor = System.Drawing.Color.DarkGray
             seriesList.Add(seriesW_in_O)
         End If
         If OWWa.Count > 0 Then
-            Dim seriesOW_WO As New Series(OWWa, O_IN_W_W_IN_O, Series.SeriesStyle.Points)
-            seriesOW_WO.LineColor = Colors.Blue
+            Dim seriesOW_WO As New Series(OWWa, O_IN_W_W_IN_O, Series.SeriesStyle.Discrete_Points)
+            seriesOW_WO.LineColor = System.Drawing.Color.Blue
             seriesList.Add(seriesOW_WO)
         End If
         'Plot Operating Condition Point.
@@ -789,8 +789,8 @@ Public Class OilWaterWWPRCI
         Else
             POCp.Add(New Point2D(getWaterCut() * 100, getMixtureVelocity))
         End If
-        Dim POI As New Series(POCp, OPERATING_CONDITION, Series.SeriesStyle.Points)
-        POI.LineColor = Colors.Black
+        Dim POI As New Series(POCp, OPERATING_CONDITION, Series.SeriesStyle.Discrete_Points)
+        POI.LineColor = System.Drawing.Color.Black
         seriesList.Add(POI)
         Return seriesList
     End Function
@@ -1143,7 +1143,7 @@ Public Class OilWaterWWPRCI
                                 ByVal rhow As Double, ByVal muw As Double, ByVal E As Double, ByVal Ew As Double) As Double
         Dim dmax As Double
         Dim dmax_bot As Double
-        Dim droplet_factor As Double = getParameter(DROPLET_FACTOR).getDoubleValue
+        Dim droplet_factor As Double = getParameter(NameList.DROPLET_FACTOR).getDoubleValue
 
         Dim dcrit As Double 'Calculate critical sweetening off diameters
         dcrit = (muo / rhoo) ^ 3 / E
@@ -2777,7 +2777,7 @@ Public Class OilWaterWWPRCI
         Me.checkOilWaterDensity()
 
         MyBase.calculating()
-        Trace.WriteLine("Calculation of oil-water flow started.", TraceEventType.Start.ToString)
+        System.Diagnostics.Trace.WriteLine("Calculation of oil-water flow started.", TraceEventType.Start.ToString)
 
         Dim regoption As Integer = getParameter("Inversion Point Input").getIntegerValue
 
@@ -2852,8 +2852,8 @@ Public Class OilWaterWWPRCI
         ' output as well as invisible output
         afterCalculation()
         Dim aTextBuffer As String = String.Format(Messages.TRACE_MODEL_CALCULATION_DONE, DisplayName)
-        Trace.WriteLine(aTextBuffer, TraceEventType.Stop.ToString)
-        Trace.WriteLine(aTextBuffer, TraceEventType.Information.ToString)
+        System.Diagnostics.Trace.WriteLine(aTextBuffer, TraceEventType.Stop.ToString)
+        System.Diagnostics.Trace.WriteLine(aTextBuffer, TraceEventType.Information.ToString)
     End Sub
 
     Public Overrides Sub afterCalculation()
@@ -2876,7 +2876,7 @@ Public Class OilWaterWWPRCI
 
     End Sub
 
-    Public Sub markOutOfSoftLimits(ByVal resultOfCheck As String)
+    Public Sub markOutOfSoftLimits(ByVal resultOfCheck As String) Implements ParameterValueChangeListener.markOutOfSoftLimits
 
     End Sub
 #End Region

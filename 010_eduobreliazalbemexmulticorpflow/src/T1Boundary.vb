@@ -212,7 +212,7 @@ Imports System.Math
         End If
 
         returnSeries = New Series(pointList, Name)
-        returnSeries.LineColor = Colors.Purple
+        returnSeries.LineColor = System.Drawing.Color.Purple
 
         Return returnSeries
 

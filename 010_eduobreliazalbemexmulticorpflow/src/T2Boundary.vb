@@ -159,7 +159,7 @@ Public Overrides Function getSeries() As Series
     End While
 
     Dim t As New Series(vsgArrayList, Name)
-    t.LineColor = Colors.Coral
+    t.LineColor = System.Drawing.Color.Coral
     Return t
 
 End Function

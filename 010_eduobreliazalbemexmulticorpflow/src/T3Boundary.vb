@@ -156,7 +156,7 @@ Public Overrides Function getSeries() As Series
     End While
 
     Dim t As New Series(vslArrayList, Name)
-    t.LineColor = Colors.Gold
+    t.LineColor = System.Drawing.Color.Gold
     Return t
 
 End Function

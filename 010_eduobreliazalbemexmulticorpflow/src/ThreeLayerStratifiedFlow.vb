@@ -146,6 +146,11 @@ Imports edu.obrelia.zalbemex.modeling.basemodel
 		Dhl = cw
 	End Sub
 
+	Public Sub New(ByVal flow As FlowModel, ByRef section As linetopography.PipeSection)
+		MyBase.New(flow, section)
+		calculate()
+	End Sub
+
 	Public Overrides Sub calculate()
 		calFlowCharacteristic()
 	End Sub

@@ -49,6 +49,11 @@ Imports edu.obrelia.zalbemex.modeling.globalresources
         End Set
     End Property
 
+    Public Sub New(ByVal flow As FlowModel, ByRef section As linetopography.PipeSection)
+        MyBase.New(flow, section)
+        calculate()
+    End Sub
+
     Public Overrides Sub calculate()
         calFlowCharacteristic()
     End Sub

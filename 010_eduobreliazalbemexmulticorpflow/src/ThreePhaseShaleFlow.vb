@@ -84,7 +84,7 @@ Public Class ThreePhaseShaleFlow
 
     Private Sub configureGasWaterModel()
 
-        Trace.WriteLine("Calculation of gas-water model in three-phase flow is started.", TraceEventType.Start.ToString)
+        System.Diagnostics.Trace.WriteLine("Calculation of gas-water model in three-phase flow is started.", TraceEventType.Start.ToString)
 
         Dim mCase As AbstractCase = mCorrosionCase
         Dim caseCopy As AbstractCase = mCorrosionCase.Clone()
@@ -825,7 +825,7 @@ Public Class ThreePhaseShaleFlow
         checkOilWaterDensity()
         MyBase.calculating()
 
-        Trace.WriteLine("Calculation of gas-oil-water flow started.", TraceEventType.Information.ToString)
+        System.Diagnostics.Trace.WriteLine("Calculation of gas-oil-water flow started.", TraceEventType.Information.ToString)
         'Creating the oil-water model
         configureWaterOilModel()
         Dim mu_oil As Double = getParameter(OIL_VISCOSITY).getDoubleValue
@@ -858,13 +858,13 @@ Public Class ThreePhaseShaleFlow
         afterCalculation()
 
         Dim text As String = String.Format(Messages.TRACE_MODEL_CALCULATION_DONE, DisplayName)
-        Trace.WriteLine(text, TraceEventType.Stop.ToString)
-        Trace.WriteLine(text, TraceEventType.Information.ToString)
+        System.Diagnostics.Trace.WriteLine(text, TraceEventType.Stop.ToString)
+        System.Diagnostics.Trace.WriteLine(text, TraceEventType.Information.ToString)
     End Sub
 
     Public Overrides Sub afterCalculation()
         MyBase.afterCalculation()
-        Trace.WriteLine("Calculation of gas-oil-water flow is done.", TraceEventType.Stop.ToString)
+        System.Diagnostics.Trace.WriteLine("Calculation of gas-oil-water flow is done.", TraceEventType.Stop.ToString)
     End Sub
 
     Public Overrides Sub setVisibilityAdvancedFlowParams()
@@ -1010,7 +1010,7 @@ Public Class ThreePhaseShaleFlow
     End Function
 
     Private Function getCpMixture() As Double
-        Trace.Write("WARNING: Need to implement getCpMixture in ThreePhaseFlow (J. Doe), done in line model")
+        System.Diagnostics.Trace.Write("WARNING: Need to implement getCpMixture in ThreePhaseFlow (J. Doe), done in line model")
         Return Double.NaN
     End Function
 
@@ -1028,7 +1028,7 @@ Public Class ThreePhaseShaleFlow
         series.AddRange(mGasWaterModel.getPlotSeries) 'add flow pattern map series
 
         ' if map type is phase wetting, add phase wetting plots (Stratified Smooth and Annular mist) 
-        If (Me.FlowMapType = FlowForm.FlowMapStyle.FlowPatternPhaseWetting) Then
+        If (Me.FlowMapType = FlowMapStyle.FlowPatternPhaseWetting) Then
 
             Dim phaseWettingSeriesSD As New ArrayList
             Dim low As Double = -1
@@ -1041,7 +1041,7 @@ Public Class ThreePhaseShaleFlow
             If watercut < ILpRatio * 0.95 Then
                 ' The boundary is calculated only below 95 % of the inversion point. Example:
                 ' an inversion point of 0.5 requires a water cut below 0.475.
-                Trace.WriteLine("Calculation of phase wetting bound in three-phase flow has started", TraceEventType.Information.ToString)
+                System.Diagnostics.Trace.WriteLine("Calculation of phase wetting bound in three-phase flow has started", TraceEventType.Information.ToString)
                 Dim Lo As Double = 0
                 If low < 0 Then
                     Lo = -1 * low
@@ -1055,7 +1055,7 @@ Public Class ThreePhaseShaleFlow
                         ' stored in flowMaps.
                         FlowModel.StopFlowMapCalculation = False
                         notifyFlowMapStatusListenerToShow("Flow map calculation is stopped! Choose a Flow map to recalculate.", 0)
-                        Trace.Write("Flow map calculation is stopped! Choose a Flow map to recalculate.", TraceEventType.Warning.ToString)
+                        System.Diagnostics.Trace.Write("Flow map calculation is stopped! Choose a Flow map to recalculate.", TraceEventType.Warning.ToString)
                         notifyStateListeners()
                         Return New ArrayList
                     End If
@@ -1071,28 +1071,28 @@ Public Class ThreePhaseShaleFlow
                 ' final point is reached. Changing low, high or step1 changes the count
                 ' required.
                 If phaseWettingSeriesSD.Count > (high - low) / step1 Then
-                    Trace.WriteLine("Calculation of phase wetting bound in three-phase flow is done", TraceEventType.Information.ToString)
+                    System.Diagnostics.Trace.WriteLine("Calculation of phase wetting bound in three-phase flow is done", TraceEventType.Information.ToString)
                     Dim angle As Double = getParameter(SECTION_INCLINATION).getDoubleValue
                     Dim s1 As Series
                     ' Here the inclination stays in degrees; elsewhere in this class both
                     ' sides of this comparison are converted to radians.
                     If Math.Abs(angle) < GasLiquidFlow.inclinationStratifiedAnnular Then
-                        s1 = New Series(phaseWettingSeriesSD, CStr(NameList.W_IN_O_SD), Series.SeriesStyle.line)
+                        s1 = New Series(phaseWettingSeriesSD, CStr(NameList.W_IN_O_SD), util.plot.Series.SeriesStyle.Line_Only)
                     Else
-                        s1 = New Series(phaseWettingSeriesSD, CStr(NameList.W_IN_O_CD), Series.SeriesStyle.line)
+                        s1 = New Series(phaseWettingSeriesSD, CStr(NameList.W_IN_O_CD), util.plot.Series.SeriesStyle.Line_Only)
                     End If
 
-                    s1.LineColor = Colors.HotPink
+                    s1.LineColor = System.Drawing.Color.HotPink
                     series.Add(s1)
                 Else
-                    Trace.WriteLine("Calculation of phase wetting bound in three-phase flow was unsuccessful for the current condition", TraceEventType.Error.ToString)
+                    System.Diagnostics.Trace.WriteLine("Calculation of phase wetting bound in three-phase flow was unsuccessful for the current condition", TraceEventType.Error.ToString)
                 End If
             ElseIf (watercut >= (ILpRatio * 0.95)) And (watercut < ILpRatio) Then
                 ' A water cut within 5 % below the inversion point gets a warning and no
                 ' boundary.
-                Trace.WriteLine("Phase wetting bound cannot be calculated,  water cut is too close to the oil-water phase inversion point", TraceEventType.Warning.ToString)
+                System.Diagnostics.Trace.WriteLine("Phase wetting bound cannot be calculated,  water cut is too close to the oil-water phase inversion point", TraceEventType.Warning.ToString)
             Else ' Water is continuous phase
-                Trace.WriteLine("Phase wetting bound does not exist since water is the continuous phase", TraceEventType.Warning.ToString)
+                System.Diagnostics.Trace.WriteLine("Phase wetting bound does not exist since water is the continuous phase", TraceEventType.Warning.ToString)
             End If
         End If
         notifyFlowMapStatusListenerToShow("Ready..", 0)

@@ -100,7 +100,7 @@ Public Class ThreePhaseWWFlow : Inherits AbstractGasFlowModel : Implements Solva
         Trace.WriteLine("Calculation of gas-water model in three-phase flow is started.", TraceEventType.Start.ToString)
         Dim cc As AbstractCase = DirectCast(Me.mCorrosionCase, AbstractCase)
         mGasWaterModel = New GasLiquidFlow(cc)
-        mGasWaterModel.readDefaultValue(DataController.getDefaultXDoc)
+        mGasWaterModel.readDefaultValue(DataController.getDefaultXDoc, True)
 
         'get pipelien params
         Dim pipeline As PipeLine = TryCast(DataController.getCorrosionCase.getModel(NameList.MODEL_TYPE_PIPELINE).Clone(cc, True), PipeLine)
@@ -1027,14 +1027,14 @@ Public Class ThreePhaseWWFlow : Inherits AbstractGasFlowModel : Implements Solva
                 For x = xlow To xhigh Step incr
                     If FlowModel.StopFlowMapCalculation Then
                         FlowModel.StopFlowMapCalculation = False
-                        notifyFlowMapStatusListenerToShow("Flow map calculation is stopped! Choose a Flow map to recalculate.", BaseModel.MESSAGE_OUTPUT_STATUS_BAR_CODE)
+                        notifyFlowMapStatusListenerToShow("Flow map calculation is stopped! Choose a Flow map to recalculate.", MESSAGE_OUTPUT_STATUS_BAR_CODE)
                         Trace.Write("Flow map calculation is stopped! Choose a Flow map to recalculate.", TraceEventType.Warning.ToString)
                         notifyStateListeners()
                         ' A stop returns an empty list and caches nothing.
                         Return New ArrayList
                     End If
                     notifyFlowMapProgressListenerToUpdate(x + shftXCoordinate, xhigh + shftXCoordinate)
-                    notifyFlowMapStatusListenerToShow("Calculating phase wetting bound for superficial gas velocity " & x.ToString(), BaseModel.MESSAGE_OUTPUT_STATUS_BAR_CODE)
+                    notifyFlowMapStatusListenerToShow("Calculating phase wetting bound for superficial gas velocity " & x.ToString(), MESSAGE_OUTPUT_STATUS_BAR_CODE)
                     Dim vsg As Double = Math.Pow(10, x)
                     loopCount = 0
                     curve.Add(New Point2D(vsg, calcCritLiquidVelocity(vsg)))
@@ -1048,11 +1048,11 @@ Public Class ThreePhaseWWFlow : Inherits AbstractGasFlowModel : Implements Solva
                     Dim curveS As Series
                     ' Both sides are in degrees here, unlike the radian comparisons elsewhere.
                     If Abs(angleK) < GasLiquidFlow.inclinationStratifiedAnnular Then
-                        curveS = New Series(curve, NameList.W_IN_O_SD, Series.SeriesStyle.ScatterLine)
+                        curveS = New Series(curve, NameList.W_IN_O_SD, Series.SeriesStyle.Connected_Points)
                     Else
-                        curveS = New Series(curve, NameList.W_IN_O_CD, Series.SeriesStyle.ScatterLine)
+                        curveS = New Series(curve, NameList.W_IN_O_CD, Series.SeriesStyle.Connected_Points)
                     End If
-                    curveS.LineColor = Colors.HotPink
+                    curveS.LineColor = System.Drawing.Color.HotPink
                     result.Add(curveS)
                 Else
                     Trace.WriteLine("Calculation of phase wetting bound in three-phase flow was unsuccessful for the current condition", TraceEventType.Error.ToString)
@@ -1064,7 +1064,7 @@ Public Class ThreePhaseWWFlow : Inherits AbstractGasFlowModel : Implements Solva
             End If
         End If
 
-        notifyFlowMapStatusListenerToShow(NameList.FLOW_MAP_READY_MESSAGE, BaseModel.MESSAGE_OUTPUT_STATUS_BAR_CODE)
+        notifyFlowMapStatusListenerToShow(NameList.FLOW_MAP_READY_MESSAGE, MESSAGE_OUTPUT_STATUS_BAR_CODE)
         notifyStateListeners()
         ' A cached map never reaches this point, because it returns earlier.
         If flowMaps.ContainsKey(FlowMapType) Then 'replace existing

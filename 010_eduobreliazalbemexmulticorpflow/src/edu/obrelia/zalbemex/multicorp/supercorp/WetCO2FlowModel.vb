@@ -172,5 +172,13 @@ Public Class WetCO2FlowModel
         Return FlowType.SinglePhase
     End Function
 
+    Private Sub TraceError(ByVal message As String)
+        Trace.WriteLine(message, TraceEventType.Error.ToString)
+    End Sub
+
+    Private Sub TraceEvent(ByVal message As String, Optional ByVal eventType As TraceEventType = TraceEventType.Information)
+        Trace.WriteLine(message, eventType.ToString)
+    End Sub
+
 End Class
 End Namespace
