@@ -106,9 +106,9 @@ Namespace transient
 
             n = 2.0#                        'lower bound of surface pH
             m = 10.0#                       'upper bound of surface pH
-            ' After the first short steps, the search covers only 0.5 either side of the previous
-            ' surface pH.
-            If Delta_t > 0.011 Then
+            ' After the first step (0.01 x 1.1 s, a hair above 0.011 in floating point; the second
+            ' is 0.0121 s), the search covers only 0.5 either side of the previous surface pH.
+            If Delta_t > 0.0115 Then
                 n = pH_old(2) - 0.5
                 m = pH_old(2) + 0.5
             End If
@@ -362,7 +362,7 @@ Namespace transient
         End Sub
 
         'get io,ref (exchange current density) based on Frumkin model
-        Public Function getioref_Frumkin(ByVal conc As Double, ByVal k As Double, ByVal a As Double, ByVal f As Double) As Double
+        Public Shared Function getioref_Frumkin(ByVal conc As Double, ByVal k As Double, ByVal a As Double, ByVal f As Double) As Double
             Dim ioref_Fe As Double
 
             Dim low_a As Double = 10 ^ (-8)

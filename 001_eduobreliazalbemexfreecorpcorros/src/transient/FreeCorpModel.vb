@@ -312,7 +312,7 @@ Public Class FreeCorpModel
 
     Public Overrides Sub stopSimulation()
         Trace.WriteLine("Simulation is stopping...", TraceEventType.Warning.ToString)
-        mSimuState = ModelState.Stopped
+        mSimuState = SIMULATION_STATE.STOPPED
         Me.notifyListeners("")
         notifySimulationStateListeners()
 
@@ -320,7 +320,7 @@ Public Class FreeCorpModel
     End Sub
 
     Public Overrides Sub pauseSimulation()
-        mSimuState = ModelState.Pause
+        mSimuState = SIMULATION_STATE.PAUSED
         notifySimulationStateListeners()
     End Sub
 
@@ -330,7 +330,7 @@ Public Class FreeCorpModel
     ' ************************************************************
     Public Overrides Sub simulate()
 
-        mSimuState = ModelState.Running
+        mSimuState = SIMULATION_STATE.RUNNING
         ' Starting at 100 makes the first step always meet the recording test below, since
         ' interval is at most 60.
         Dim simuTime As Double = 100.0        ' current simulation time
@@ -449,7 +449,7 @@ Public Class FreeCorpModel
             End If
             ' stopSimulation only sets the state. This loop checks it once per step and ends the
             ' worker thread here.
-            If mSimuState = ModelState.Stopped Then
+            If mSimuState = SIMULATION_STATE.STOPPED Then
                 simulationfinished()
                 Return
             End If
