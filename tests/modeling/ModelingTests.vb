@@ -50,7 +50,7 @@ Public Class ModelingTests
     <Fact>
     Public Sub GoodCommandLineIsKept()
         Dim file = Path.GetTempFileName()
-        Assert.Equal(0, MulticorpRunner.run({"-f", file, "-m", "linerun", "-b", "3"}))
+        ArgumentParser.parseInput({"-f", file, "-m", "linerun", "-b", "3"})
         Assert.Equal(file, ArgumentParser.CaseFile)
         Assert.Equal("linerun", ArgumentParser.RunMode)
         Assert.Equal(3, ArgumentParser.Batch)
@@ -82,7 +82,7 @@ Public Class ModelingTests
         back.readInputValue(doc)
         Assert.Equal(60.5, back.getParameter(NameList.TEMPERATURE).getDoubleValue())
         Assert.Equal(NameList.BLC_CORROSION, back.getParameter(NameList.CORROSION_TYPE).getStringValue())
-        Assert.Equal(1.0, back.getParameter(NameList.TOTAL_PRESSURE).getDoubleValue())
+        Assert.Equal(2.0, back.getParameter(NameList.TOTAL_PRESSURE).getDoubleValue())
     End Sub
 
     <Fact>

@@ -462,12 +462,12 @@ Public Class CorrosionCase
             End If
 
 
-            ' Only types 2, 3 and 4 get a condensation model; types 0 and 1 lose any existing one.
-            ' Unlike readSubModels, type 4 also gets a condensation model here.
+            ' Only type 2 gets a condensation model (the one CondensationFactory builds); the other
+            ' types lose any existing one.
             Select Case corrosionTypeOption
-                Case 1, 0
+                Case 1, 0, 3, 4
                     clearModel(NameList.MODEL_TYPE_CONDENSATION)
-                Case 2, 3, 4
+                Case 2
                     clearModel(NameList.MODEL_TYPE_CONDENSATION)
                     CType(AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.CONDENSATION), CondensationFactory).createModel(Me, corrosionTypeOption)
 
@@ -760,6 +760,9 @@ Public Class CorrosionCase
             'Determine if the Corrosion Type has been Selected
             'If no Corrosion Type is selected then no composition will need to be created
             corrosionTypeOption = getParameter(NameList.CORROSION_TYPE).getIntegerValue
+            ' The case was first built as a new case: each of its sub-models gives way to the one
+            ' read here (setModel keeps the first model per key).
+            clearModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL)
             ' A chemistry model is created and read only when a corrosion type is selected.
             If corrosionTypeOption > 0 Then
                 'Only do the Composition read if there is a Composition present
@@ -777,6 +780,10 @@ Public Class CorrosionCase
             End If
 
             'create and read basic flow models
+            If getModel(NameList.MODEL_TYPE_FLOW_MODEL) IsNot Nothing Then
+                getModel(NameList.MODEL_TYPE_FLOW_MODEL).quitListeningToPrerequisiteModels()
+                clearModel(NameList.MODEL_TYPE_FLOW_MODEL)
+            End If
             CType(AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.FLOW), FlowFactory).createModel(Me, getParameter(NameList.FLOW_TYPE).getIntegerValue)
             If getModel(NameList.MODEL_TYPE_PIPELINE) Is Nothing Then
                 CType(AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.PIPELINE), PipeLineFactory).createModel(Me)
@@ -801,10 +808,12 @@ Public Class CorrosionCase
 
             If getModel(NameList.MODEL_TYPE_FLOW_MODEL) IsNot Nothing Then getModel(NameList.MODEL_TYPE_FLOW_MODEL).readInputValue(inputDoc)
 
-            'Only create Condensation Model if the selected corrosion is TLC or Wet CO2
+            'Only create Condensation Model if the selected corrosion is TLC
             corrosionTypeOption = getParameter(NameList.CORROSION_TYPE).getIntegerValue
-            ' On reading, a condensation model is built only for types 2 and 3.
-            If corrosionTypeOption = 2 Or corrosionTypeOption = 3 Then
+            ' On reading, a condensation model is built only for type 2, the one CondensationFactory
+            ' builds.
+            clearModel(NameList.MODEL_TYPE_CONDENSATION)
+            If corrosionTypeOption = 2 Then
                 'create and read the condensation model.
                 CType(AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.CONDENSATION), CondensationFactory).createModel(Me, corrosionTypeOption) ' 2 for TLC model.
 
@@ -832,6 +841,10 @@ Public Class CorrosionCase
 
 
             'create and read the Corrosion submodels.
+            If getModel(NameList.MODEL_TYPE_CORROSION_MODEL) IsNot Nothing Then
+                getModel(NameList.MODEL_TYPE_CORROSION_MODEL).quitListeningToPrerequisiteModels()
+                clearModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+            End If
             If getParameter(NameList.SIMU_TYPE).getIntegerValue <> 0 Then
                 CType(AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.CORROSION), CorrosionFactory).createModel(Me, getParameter(NameList.SIMU_TYPE).getIntegerValue, getParameter(NameList.CORROSION_TYPE).getIntegerValue) 'simulation type
             End If

@@ -287,7 +287,7 @@ Namespace multicorp.factory
                         Dim nvn As XElement = (From mod3 In newXML.Descendants(XName.Get("Parameter", "")) Where mod3.@name = "Alkalinity").FirstOrDefault
                         ' This assigns a shared value before the conversion. It stays set after
                         ' this method returns.
-                        MolPerLiter.molecular_weight = WaterSpecs.molecular_weight(mes.@name)
+                        MolPerLiter.molecular_weight = WaterSpecs.get_molecular_weight(mes.@name)
                         ' Alkalinity is only raised, never lowered: the larger of its current
                         ' value and the converted HCO3- is kept. Values are parsed with the
                         ' current culture's number format.

@@ -49,9 +49,10 @@ Public NotInheritable Class CorrosionFactory
     ''' <remarks></remarks>
     Public Function createModel(ByVal corrosionCase As AbstractCase, ByVal simulationType As Integer, ByVal corrosionType As Integer) As CorrosionModel
         ' The type checks happen in genSimulationModelByType. It returns Nothing for
-        ' ModelType.NONE or an unknown type, so callers must pass a type that yields a model.
+        ' ModelType.NONE, an unknown type or a corrosion type the simulation type has no model for
+        ' (the free corrosion models are for type 1 only); the case then has no corrosion model.
         Dim model As CorrosionModel = genSimulationModelByType(corrosionCase, simulationType, corrosionType)
-        model.listenToPrerequisiteModels()
+        If model IsNot Nothing Then model.listenToPrerequisiteModels()
         Return model
     End Function
     ''' <summary>

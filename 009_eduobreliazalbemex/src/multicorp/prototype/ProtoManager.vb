@@ -162,6 +162,12 @@ Public NotInheritable Partial Class ProtoManager
                 Return New PourbaixModel
             Case "SliceModel"
                 Return New SliceModel
+            Case "SupercorpChemistry"
+                Return New supercorp.SupercorpChemistry
+            Case "MICComposition"
+                Return New MICComposition
+            Case "WetCO2Flow"
+                Return New supercorp.WetCO2FlowModel
         End Select
         Return Nothing
     End Function

@@ -1,0 +1,169 @@
+Imports System.Globalization
+Imports System.Xml
+Imports ClosedXML.Excel
+Imports edu.obrelia.zalbemex
+Imports edu.obrelia.zalbemex.modeling.basemodel
+Imports edu.obrelia.zalbemex.multicorp.factory
+Imports Ionic.Zip
+
+''' <summary>
+''' The program's jobs through MulticorpRunner.run, the part of Main behind the licence check.
+''' Results are read from the files the runs write (case archive, report, chart).
+''' </summary>
+Public Class AppTests
+    Private Shared ReadOnly Dir As String = Path.Combine(Path.GetTempPath(), "apptests")
+    Private Shared newSaved As Boolean
+
+    Shared Sub New()
+        Directory.CreateDirectory(Dir)
+        MulticorpRunner.initialize()
+    End Sub
+
+    Private Shared Function f(ByVal name As String) As String
+        Return Path.Combine(Dir, name)
+    End Function
+
+    Private Shared Sub ok(ParamArray args As String())
+        Assert.Equal(0, MulticorpRunner.run(args))
+    End Sub
+
+    ''' <summary>The case file inside a case archive.</summary>
+    Private Shared Function caseOf(ByVal archive As String) As XDocument
+        Using z = ZipFile.Read(f(archive)), s As New MemoryStream()
+            z.Entries.First(Function(e) e.FileName.EndsWith(".mcinput")).Extract(s)
+            s.Position = 0
+            Return XDocument.Load(XmlReader.Create(s, New XmlReaderSettings With {.DtdProcessing = DtdProcessing.Parse}))
+        End Using
+    End Function
+
+    ''' <summary>A new case (default values) run and saved.</summary>
+    Private Shared Function saved() As XDocument
+        If Not newSaved Then ok("-o", f("new.fcorp"))
+        newSaved = True
+        Return caseOf("new.fcorp")
+    End Function
+
+    Private Shared Function p(ByVal doc As XDocument, ByVal model As String, ByVal name As String) As XElement
+        Return doc.Descendants("Model").First(Function(m) m.@name = model).Descendants("Parameter").First(Function(e) e.@name = name)
+    End Function
+
+    Private Shared Function v(ByVal doc As XDocument, ByVal model As String, ByVal name As String) As Double
+        Return Double.Parse(p(doc, model, name).@currentValue, CultureInfo.InvariantCulture)
+    End Function
+
+    ''' <summary>Sets case parameters (name, value, ...) and writes the case file.</summary>
+    Private Shared Function caseFile(ByVal doc As XDocument, ByVal name As String, ParamArray sets As String()) As String
+        For i = 0 To sets.Length - 1 Step 2
+            Dim e = p(doc, "CorrosionCase", sets(i))
+            e.SetAttributeValue(If(e.@currentSelection Is Nothing, "currentValue", "currentSelection"), sets(i + 1))
+        Next
+        doc.Save(f(name))
+        Return f(name)
+    End Function
+
+    <Fact>
+    Public Sub NewCaseGivesReport()
+        ok("-o", f("new.xlsx"))
+        Using book As New XLWorkbook(f("new.xlsx"))
+            Dim rate = book.Worksheet(1).CellsUsed().First(Function(c) c.GetString() = "Corrosion Rate").CellRight()
+            Assert.InRange(Double.Parse(rate.GetString(), CultureInfo.InvariantCulture), 0.1, 10)
+            ' The polarisation curves of the steady-state model: 600 potentials.
+            Assert.True(book.Worksheet("SIM DATA").LastRowUsed().RowNumber() > 600)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub SavedCaseReopenedWithOtherTemperature()
+        Dim doc = saved()
+        p(doc, "CorrosionCase", "Temperature").@currentValue = "60"
+        Using z = ZipFile.Read(f("new.fcorp"))
+            z.UpdateEntry(z.Entries.First(Function(e) e.FileName.EndsWith(".mcinput")).FileName, doc.ToString())
+            z.Save(f("hot.fcorp"))
+        End Using
+        ok("-f", f("hot.fcorp"), "-o", f("hot2.fcorp"))
+        Dim hot = caseOf("hot2.fcorp")
+        Assert.Equal(60.0, v(hot, "CorrosionCase", "Temperature"))
+        Assert.True(v(hot, "SteadyStateModel", "Corrosion Rate") > 1.3 * v(doc, "SteadyStateModel", "Corrosion Rate"))
+    End Sub
+
+    <Fact>
+    Public Sub TransientRunSavedAndReopened()
+        ok("-m", "Transient Model", "-o", f("tr.fcorp"))
+        ' Reopened, the case keeps its own (transient) model, not the new case's steady-state one.
+        ok("-f", f("tr.fcorp"), "-o", f("tr2.fcorp"))
+        Dim doc = caseOf("tr2.fcorp")
+        Dim hours = v(doc, "FreecorpModel", "Simulation Duration")
+        Assert.InRange(v(doc, "FreecorpModel", "Current Simulation Time"), hours, hours * 1.1)
+        Assert.InRange(v(doc, "FreecorpModel", "Corrosion Rate"), 0.1, 10)
+        Assert.DoesNotContain(doc.Descendants("Model"), Function(m) m.@name = "SteadyStateModel")
+    End Sub
+
+    <Fact>
+    Public Sub TopOfLineCaseGivesCondensation()
+        ok("-f", caseFile(saved(), "tlc.mcinput", "Corrosion Type", "2", "Flow Type", "3", "Total Pressure", "10", "Temperature", "60"), "-o", f("tlc.fcorp"))
+        Dim doc = caseOf("tlc.fcorp")
+        Assert.Contains(doc.Descendants("Model"), Function(m) m.@name = "GasLiquidFlow")
+        Assert.InRange(v(doc, "CondensationModel", "Interface Temperature"), 10.5, 59.5)
+        Assert.True(v(doc, "CondensationModel", "Water Condensation Rate") > 0)
+    End Sub
+
+    <Fact>
+    Public Sub OilWaterAndGasOilWaterFlows()
+        For Each t In {"2 LiquidLiquidFlow", "4 ThreePhaseFlow"}
+            Dim flow = t.Split(" "c)
+            ok("-f", caseFile(saved(), flow(1) & ".mcinput", "Flow Type", flow(0), "Total Pressure", "10"), "-o", f(flow(1) & ".fcorp"))
+            Dim doc = caseOf(flow(1) & ".fcorp")
+            Assert.EndsWith("Flow", p(doc, flow(1), "Flow Pattern").@currentValue)
+            Assert.InRange(v(doc, "SteadyStateModel", "Corrosion Rate"), 0.1, 10)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub OlderCaseFileIsConverted()
+        ok("-f", caseFile(saved(), "gw.mcinput", "Flow Type", "3", "Total Pressure", "10"), "-o", f("gw.fcorp"))
+        ' As 5.3.2 wrote it: the flow model under the name "FlowModel".
+        Dim old = caseOf("gw.fcorp")
+        old.Nodes.OfType(Of XComment).First().Value = vbLf & "Multicorp Xml Input File" & vbLf & "5.3.2" & vbLf
+        old.Descendants("Model").First(Function(m) m.@name = "GasLiquidFlow").@name = "FlowModel"
+        p(old, "FlowModel", "Superficial Gas Velocity").@currentValue = "3"
+        ok("-f", caseFile(old, "old.mcinput"), "-o", f("old.fcorp"))
+        Dim doc = caseOf("old.fcorp")
+        Assert.Equal(3.0, v(doc, "GasLiquidFlow", "Superficial Gas Velocity"))
+        Assert.Contains(New ModelingVersion().BuildVersion, doc.Nodes.OfType(Of XComment).First().Value)
+    End Sub
+
+    <Fact>
+    Public Sub OnlyOlderVersionsAreConverted()
+        For Each ver In {New ModelingVersion().BuildVersion, "5.5.1"}
+            Dim doc = XDocument.Parse("<!--" & vbLf & "Multicorp Xml Input File" & vbLf & ver & vbLf & "--><MulticorpInput><Parameter name=""Run Multiflash"" currentSelection=""0""/></MulticorpInput>")
+            Dim conv As New XDocument(doc)
+            CaseFactory.getCaseFactory().convertfile(doc, conv)
+            Assert.Equal(If(ver = "5.5.1", "1", "0"), conv.Descendants("Parameter").First().@currentSelection)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub PourbaixAndSliceCharts()
+        For Each mode In {"pourbaix", "slice"}
+            File.Delete(f(mode & ".png"))
+            ok("-m", mode, "-o", f(mode & ".png"))
+            Using img As New Bitmap(f(mode & ".png"))
+                Assert.True(img.Width > 500)
+            End Using
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub DisabledModeRefused()
+        Dim out As New StringWriter(), keep = Console.Error
+        Console.SetError(out)
+        Try
+            File.Delete(f("line.xlsx"))
+            Assert.Equal(3, MulticorpRunner.run({"-m", "Line Run", "-o", f("line.xlsx")}))
+        Finally
+            Console.SetError(keep)
+        End Try
+        Assert.False(File.Exists(f("line.xlsx")))
+        Assert.Contains("Line Run is not a valid option", out.ToString())
+    End Sub
+End Class
