@@ -3,6 +3,8 @@ Imports System.Xml
 Imports ClosedXML.Excel
 Imports edu.obrelia.zalbemex
 Imports edu.obrelia.zalbemex.modeling.basemodel
+Imports edu.obrelia.zalbemex.modeling.globalresources
+Imports edu.obrelia.zalbemex.multicorp.corrcase
 Imports edu.obrelia.zalbemex.multicorp.factory
 Imports Ionic.Zip
 
@@ -18,6 +20,11 @@ Public Class AppTests
         Directory.CreateDirectory(Dir)
         MulticorpRunner.initialize()
     End Sub
+
+    ''' <summary>A new case with default values, as the program makes one.</summary>
+    Friend Shared Function newCase() As CorrosionCase
+        Return CaseFactory.getCaseFactory().createModel()
+    End Function
 
     Private Shared Function f(ByVal name As String) As String
         Return Path.Combine(Dir, name)
@@ -65,10 +72,15 @@ Public Class AppTests
     Public Sub NewCaseGivesReport()
         ok("-o", f("new.xlsx"))
         Using book As New XLWorkbook(f("new.xlsx"))
-            Dim rate = book.Worksheet(1).CellsUsed().First(Function(c) c.GetString() = "Corrosion Rate").CellRight()
+            Dim sheet = book.Worksheet(1), sim = book.Worksheet("SIM DATA")
+            ' Under the report head, the case's own parameters (name, value), then its models'.
+            Assert.Equal({"CorrosionCase", "Corrosion Type", "BLC", "Temperature", "25"},
+                         {sheet.Cell(5, 1), sheet.Cell(6, 2), sheet.Cell(6, 3), sheet.Cell(10, 2), sheet.Cell(10, 3)}.Select(Function(c) c.GetString()))
+            Dim rate = sheet.CellsUsed().First(Function(c) c.GetString() = "Corrosion Rate").CellRight()
             Assert.InRange(Double.Parse(rate.GetString(), CultureInfo.InvariantCulture), 0.1, 10)
-            ' The polarisation curves of the steady-state model: 600 potentials.
-            Assert.True(book.Worksheet("SIM DATA").LastRowUsed().RowNumber() > 600)
+            ' The polarisation curves of the steady-state model, side by side: 600 potentials.
+            Assert.Equal(NameList.STEADYSTATE_OPTION_NODE_NET_ANODIC_CURVE, sim.Cell(1, 22).GetString())
+            Assert.True(sim.LastRowUsed().RowNumber() > 600)
         End Using
     End Sub
 
@@ -105,6 +117,9 @@ Public Class AppTests
         Assert.Contains(doc.Descendants("Model"), Function(m) m.@name = "GasLiquidFlow")
         Assert.InRange(v(doc, "CondensationModel", "Interface Temperature"), 10.5, 59.5)
         Assert.True(v(doc, "CondensationModel", "Water Condensation Rate") > 0)
+        Assert.Contains(p(doc, "CondensationModel", NameList.CONDENSATION_REGIME).@currentValue, NameList.CONDENSATION_REGIME_OPTIONS)
+        ' The largest droplet is of the capillary length of water, about a millimetre.
+        Assert.InRange(v(doc, "CondensationModel", NameList.MAX_DROPLET), 0.0002, 0.005)
     End Sub
 
     <Fact>

@@ -1,5 +1,4 @@
-Imports edu.obrelia.zalbemex.modeling.basemodel
-Imports edu.obrelia.zalbemex.modeling.controller
+Imports edu.obrelia.zalbemex.modeling.param
 Imports edu.obrelia.zalbemex.modeling.globalresources
 Imports edu.obrelia.zalbemex.modeling.observer
 Imports edu.obrelia.zalbemex.multicorp.basemodel
@@ -7,26 +6,6 @@ Imports edu.obrelia.zalbemex.multicorp.corrosion.point
 Imports edu.obrelia.zalbemex.multicorp.postprocessing
 
 Public Class LocalizedCorrosionTests
-
-    Private Class PointCase
-        Inherits AbstractCase
-        Public Overrides Function getCurrentSection() As ParamRow
-            Return Nothing
-        End Function
-        Public Overrides Function getCurrentPoint() As Integer
-            Return 0
-        End Function
-        Public Overrides Sub selectFlowType(t As Integer, e As Boolean)
-        End Sub
-        Public Overrides Sub setCurrentSection(ByRef s As ParamRow)
-        End Sub
-        Public Overrides Sub setCurrentPoint(ByRef p As Integer)
-        End Sub
-        Public Overrides Sub addSection()
-        End Sub
-        Public Overrides Sub addSection(n As String, Optional d As String = Nothing)
-        End Sub
-    End Class
 
     Private Class Canvas
         Implements LocalizedCorrosionListener
@@ -54,24 +33,21 @@ Public Class LocalizedCorrosionTests
     ' plots finite ratios and names the condition of the maximum ratio.
     <Fact>
     Public Sub AutomatonGivesPittingRatioAndConditionFromUniformRate()
-        Dim cc As New PointCase()
-        DataController.setCorrosionCase(cc)
-        Dim uniform As New MultiCorpModel()
-        uniform.readDefaultValue()
-        uniform.setCorrosionCase(cc)
+        ' A single run (simulation type 1, which a new case leaves disabled), joined by the case's
+        ' own handler: the uniform model, with the localized model listening to it.
+        Dim cc = AppTests.newCase()
+        CType(cc.getParameter(NameList.SIMU_TYPE), OptionParameter).CurrentOption = 1
+        cc.onSimulationTypeChanged()
+        Dim uniform As MultiCorpModel = cc.getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
+        Dim pitting = uniform.getListeners().OfType(Of LocalizedCorrosionModel)().Single()
         Dim output As String = Path.GetTempFileName()
         File.WriteAllLines(output, {"#Species Names", "Fe++", "#Loop", "10,2,100,1,0.1", "0.5", "6", "1", "0"})
-        Dim result As New SinglePointModelResult()
-        result.setCorrosionCase(cc)
+        Dim result As New SinglePointModelResult(cc)
         result.doLoadData(output)
         File.Delete(output)
 
-        Dim pitting As New LocalizedCorrosionModel()
-        pitting.readDefaultValue()
-        pitting.setCorrosionCase(cc)
         pitting.DefaultAnimationWidth = 20
         pitting.DefaultAnimationHeight = 400
-        uniform.registerListener(pitting)
         Dim canvas As New Canvas()
         pitting.registerListener(canvas)
         uniform.changeSimulationState(CorrosionModel.SIMULATION_STATE.SUCCESS)

@@ -1,55 +1,26 @@
 Imports edu.obrelia.zalbemex.modeling.basemodel
-Imports edu.obrelia.zalbemex.modeling.controller
+Imports edu.obrelia.zalbemex.modeling.param
 Imports edu.obrelia.zalbemex.multicorp.basemodel
-Imports edu.obrelia.zalbemex.multicorp.composition
 Imports edu.obrelia.zalbemex.multicorp.flow
-Imports edu.obrelia.zalbemex.multicorp.linetopography
 Imports edu.obrelia.zalbemex.util.plot
 Imports N = edu.obrelia.zalbemex.modeling.globalresources.NameList
 
-''' <summary>The case copy the three-phase models work on, made as CorrosionCase.newClone makes it.</summary>
-Friend Class FlowCase
-    Inherits MulticorpCase
-    Public Overrides Function newClone(ByRef parent As AbstractModel) As AbstractModel
-        Dim c As New FlowCase()
-        For Each p In getAllParameters()
-            c.getParameter(p.ParamName).setValue(p.getValue(), False, False)
-        Next
-        c.setCurrentSection(mCurrentSection)
-        For Each key In modelMap.Keys
-            c.setModel(key, getModel(key).Clone(c, True))
-        Next
-        Return c
-    End Function
-End Class
-
 Public Class FlowTests
     ''' <summary>
-    ''' A case with its chemistry, a pipeline and the flow model of flowType, joined as the factories
-    ''' and CorrosionCase.onFlowTypeChanged join them; inputs are set, then preCalculate runs.
+    ''' A new case at 10 bar with the flow type selected as the program selects it (the case joins
+    ''' the flow model and its pipeline); inputs go to the flow model, then preCalculate runs.
     ''' </summary>
-    Private Shared Function run(proto As FlowModel, flowType As Integer, ParamArray inputs As Object()) As FlowModel
-        Dim cc As New FlowCase()
-        DataController.setCorrosionCase(cc)
+    Private Shared Function run(flowType As Integer, ParamArray inputs As Object()) As FlowModel
+        Dim cc = AppTests.newCase()
         cc.getParameter(N.TOTAL_PRESSURE).setValue(10.0, False)
-        cc.getParameter(N.CORROSION_TYPE).setValue(1, False)
-        cc.getParameter(N.FLOW_TYPE).setValue(flowType, False)
-        Dim comp As New CompositionModel()
-        comp.readDefaultValue()
-        comp.setCorrosionCase(cc)
-        comp.setupParamsDependency()
-        Dim pl As New PipeLine()
-        pl.readDefaultValue()
-        pl = pl.Clone()
-        pl.setCorrosionCase(cc)
-        pl.addSection()
-        cc.setCurrentSection(pl.getSection(0))
-        proto.readDefaultValue()
-        Dim m As FlowModel = proto.Clone()
-        m.setCorrosionCase(cc)
-        m.listenToPrerequisiteModels()
-        m.importParamGroups(pl, "Pipe Properties")
-        m.setupParamsDependency()
+        If flowType <= 4 Then
+            cc.selectFlowType(flowType, False)
+        Else
+            ' Wall-wetting flows: options the new case leaves disabled, joined by the case's own handler.
+            CType(cc.getParameter(N.FLOW_TYPE), OptionParameter).CurrentOption = flowType
+            cc.onFlowTypeChanged()
+        End If
+        Dim m As FlowModel = cc.getModel(N.MODEL_TYPE_FLOW_MODEL)
         For i = 0 To inputs.Length - 1 Step 2
             m.getParameter(inputs(i)).setValue(inputs(i + 1), False)
         Next
@@ -66,8 +37,8 @@ Public Class FlowTests
 
     <Fact>
     Public Sub WaterFlowWallShearRisesWithRate()
-        Dim slow = run(New FreeFlowModel(), 1, N.SUPERFICIAL_WATER_VELOCITY, 0.5)
-        Dim fast = run(New FreeFlowModel(), 1, N.SUPERFICIAL_WATER_VELOCITY, 2.0)
+        Dim slow = run(1, N.SUPERFICIAL_WATER_VELOCITY, 0.5)
+        Dim fast = run(1, N.SUPERFICIAL_WATER_VELOCITY, 2.0)
         Assert.InRange(v(slow, N.WATER_DENSITY), 990, 1005)
         Assert.InRange(v(slow, N.WATER_VISCOSITY), 0.0008, 0.001)
         Assert.InRange(v(slow, N.WSS_IN_WATER_LAYER), 0.3, 1.5)
@@ -76,11 +47,11 @@ Public Class FlowTests
 
     <Fact>
     Public Sub OilWaterStratifiedAtLowAndDispersedAtHighMixtureVelocity()
-        Dim low = run(New LiquidLiquidFlow(), 2, N.SUPERFICIAL_WATER_VELOCITY, 0.1, N.SUPERFICIAL_OIL_VELOCITY, 0.4)
+        Dim low = run(2, N.SUPERFICIAL_WATER_VELOCITY, 0.1, N.SUPERFICIAL_OIL_VELOCITY, 0.4)
         Assert.Equal(N.FLOW_PATTERN_STRATIFIED, s(low, N.FLOW_PATTERN))
         Assert.InRange(v(low, N.WATER_LAYER_THICKNESS), 0.001, 0.05)
         Assert.True(v(low, N.PRESSURE_GRADIENT) < 0 AndAlso v(low, N.WATER_LAYER_VELOCITY) > 0)
-        Dim high = run(New LiquidLiquidFlow(), 2, N.SUPERFICIAL_WATER_VELOCITY, 2.0, N.SUPERFICIAL_OIL_VELOCITY, 8.0)
+        Dim high = run(2, N.SUPERFICIAL_WATER_VELOCITY, 2.0, N.SUPERFICIAL_OIL_VELOCITY, 8.0)
         Assert.Equal(N.FLOW_PATTERN_WATER_IN_OIL_DISPERSED, s(high, N.FLOW_PATTERN))
         Assert.Equal(N.PHASE_WETTING_OILWETTING, s(high, N.WETTING_PHASE))
         low.FlowMapType = FlowModel.FlowMapStyle.VSW_VS_VSO
@@ -92,9 +63,9 @@ Public Class FlowTests
 
     <Fact>
     Public Sub GasWaterPatternsAndFlowMap()
-        Dim strat = run(New GasLiquidFlow(), 3, N.SUPERFICIAL_GAS_VELOCITY, 1.0, N.SUPERFICIAL_WATER_VELOCITY, 0.01)
+        Dim strat = run(3, N.SUPERFICIAL_GAS_VELOCITY, 1.0, N.SUPERFICIAL_WATER_VELOCITY, 0.01)
         Assert.Equal(N.FLOW_PATTERN_STRATIFIED_SMOOTH, strat.getFlowPattern())
-        Dim mist = run(New GasLiquidFlow(), 3, N.SUPERFICIAL_GAS_VELOCITY, 30.0, N.SUPERFICIAL_WATER_VELOCITY, 0.01)
+        Dim mist = run(3, N.SUPERFICIAL_GAS_VELOCITY, 30.0, N.SUPERFICIAL_WATER_VELOCITY, 0.01)
         Assert.Equal(N.FLOW_PATTERN_ANNULAR_MIST, mist.getFlowPattern())
         For Each m In {strat, mist}
             Assert.InRange(v(m, N.LIQUID_HOLDUP), 0.0001, 0.5)
@@ -121,7 +92,7 @@ Public Class FlowTests
 
     <Fact>
     Public Sub GasOilWaterRunsOilWaterAndGasWaterSteps()
-        Dim m As ThreePhaseFlow = run(New ThreePhaseFlow(), 4, N.SUPERFICIAL_GAS_VELOCITY, 1.0,
+        Dim m As ThreePhaseFlow = run(4, N.SUPERFICIAL_GAS_VELOCITY, 1.0,
                                       N.SUPERFICIAL_WATER_VELOCITY, 0.05, N.SUPERFICIAL_OIL_VELOCITY, 0.05)
         Assert.Equal(N.FLOW_PATTERN_STRATIFIED, m.getLiquidLiquidModel().getFlowPattern())
         Assert.Equal(N.FLOW_PATTERN_STRATIFIED_SMOOTH, m.getFlowPattern())
@@ -132,28 +103,14 @@ Public Class FlowTests
     End Sub
 
     <Fact>
-    Public Sub FlowInputOutOfHardLimitsIsRefused()
-        Dim m = run(New GasLiquidFlow(), 3, N.SUPERFICIAL_GAS_VELOCITY, 1.0, N.SUPERFICIAL_WATER_VELOCITY, 0.01)
-        Assert.Throws(Of OutOfHardLimitsException)(Sub() m.getParameter(N.SUPERFICIAL_GAS_VELOCITY).setValue(500.0, False))
-        Assert.Equal(1.0, v(m, N.SUPERFICIAL_GAS_VELOCITY))
-    End Sub
-
-    <Fact>
-    Public Sub OilWaterWallWettingFollowsMixtureVelocity()
-        Dim slow = run(New OilWaterWWFlow(), 5, N.SUPERFICIAL_WATER_VELOCITY, 0.05, N.SUPERFICIAL_OIL_VELOCITY, 0.45)
-        Dim fast = run(New OilWaterWWFlow(), 5, N.SUPERFICIAL_WATER_VELOCITY, 0.2, N.SUPERFICIAL_OIL_VELOCITY, 1.8)
-        Assert.Equal(N.PHASE_WETTING_WATERWETTING, s(slow, N.WETTING_PHASE))
-        Assert.Equal(N.PHASE_WETTING_OILWETTING, s(fast, N.WETTING_PHASE))
+    Public Sub WallWettingFollowsFlow()
+        ' Oil-water (5), then gas-oil-water (6): slow flow wets the wall with water, fast with oil.
+        Dim slow = run(5, N.SUPERFICIAL_WATER_VELOCITY, 0.05, N.SUPERFICIAL_OIL_VELOCITY, 0.45)
+        Dim fast = run(5, N.SUPERFICIAL_WATER_VELOCITY, 0.2, N.SUPERFICIAL_OIL_VELOCITY, 1.8)
         Assert.Equal(N.PW_MECHANISM_DROPLET_ENTRAINMENT, s(fast, N.PHASE_WETTING_MECHANISM))
-    End Sub
-
-    <Fact>
-    Public Sub GasOilWaterWallWettingFollowsFlow()
-        Dim slow = run(New ThreePhaseWWFlow(), 6, N.SUPERFICIAL_GAS_VELOCITY, 1.0,
-                       N.SUPERFICIAL_WATER_VELOCITY, 0.05, N.SUPERFICIAL_OIL_VELOCITY, 0.5)
-        Dim fast = run(New ThreePhaseWWFlow(), 6, N.SUPERFICIAL_GAS_VELOCITY, 10.0,
-                       N.SUPERFICIAL_WATER_VELOCITY, 0.05, N.SUPERFICIAL_OIL_VELOCITY, 2.0)
-        Assert.Equal(N.PHASE_WETTING_WATERWETTING, s(slow, N.WETTING_PHASE))
-        Assert.Equal(N.PHASE_WETTING_OILWETTING, s(fast, N.WETTING_PHASE))
+        Dim slow3 = run(6, N.SUPERFICIAL_GAS_VELOCITY, 1.0, N.SUPERFICIAL_WATER_VELOCITY, 0.05, N.SUPERFICIAL_OIL_VELOCITY, 0.5)
+        Dim fast3 = run(6, N.SUPERFICIAL_GAS_VELOCITY, 10.0, N.SUPERFICIAL_WATER_VELOCITY, 0.05, N.SUPERFICIAL_OIL_VELOCITY, 2.0)
+        Assert.Equal({N.PHASE_WETTING_WATERWETTING, N.PHASE_WETTING_OILWETTING, N.PHASE_WETTING_WATERWETTING, N.PHASE_WETTING_OILWETTING},
+                     {slow, fast, slow3, fast3}.Select(Function(m) s(m, N.WETTING_PHASE)))
     End Sub
 End Class

@@ -16,7 +16,7 @@ Public Class LicenseTests
     End Function
 
     ' Pumps this thread's messages until a form of that type is open (20 s at most).
-    Private Shared Function openForm(typeName As String) As Form
+    Friend Shared Function openForm(typeName As String) As Form
         Dim sw = Stopwatch.StartNew()
         Do
             Application.DoEvents()

@@ -1,5 +1,4 @@
 Imports edu.obrelia.zalbemex.modeling.basemodel
-Imports edu.obrelia.zalbemex.modeling.controller
 Imports edu.obrelia.zalbemex.modeling.globalresources
 Imports edu.obrelia.zalbemex.modeling.param
 Imports edu.obrelia.zalbemex.multicorp.linetopography
@@ -7,16 +6,9 @@ Imports Excel = Microsoft.Office.Interop.Excel
 
 Public Class PipeLineTests
 
-    ''' <summary>The line of the current case, as PipeLineFactory makes it: one default section.</summary>
+    ''' <summary>The line of a new case, as its PipeLineFactory made it: one default section.</summary>
     Private Shared Function newLine() As PipeLine
-        Dim cc As New MulticorpCase()
-        DataController.setCorrosionCase(cc)
-        Dim line As New PipeLine()
-        line.readDefaultValue()
-        line.setCorrosionCase(cc)
-        line.listenToPrerequisiteModels()
-        line.addSection()
-        Return line
+        Return AppTests.newCase().getModel(NameList.MODEL_TYPE_PIPELINE)
     End Function
 
     Private Shared Function value(s As PipeSection, name As String) As Double

@@ -1,31 +1,8 @@
-Imports edu.obrelia.zalbemex.modeling.basemodel
 Imports edu.obrelia.zalbemex.modeling.globalresources
-Imports edu.obrelia.zalbemex.multicorp.basemodel
 Imports edu.obrelia.zalbemex.multicorp.postprocessing
 Imports Excel = Microsoft.Office.Interop.Excel
 
 Public Class PostProcessingTests
-
-    Public Sub New()
-        ' Set up at start and by the case's composition in the program.
-        edu.obrelia.zalbemex.util.units.UnitType.setFactorList()
-        edu.obrelia.zalbemex.util.units.UnitType.populateBases()
-        WaterSpecs.setupFactorsTable()
-    End Sub
-
-    ''' <summary>The case's corrosion model, which a result listens to.</summary>
-    Private Class IdlePoint
-        Inherits PointModel
-        Public Overrides Function newClone(ByRef parent As AbstractModel) As AbstractModel
-            Return New IdlePoint()
-        End Function
-    End Class
-
-    Private Shared Function caseWithModel() As MulticorpCase
-        Dim cc As New MulticorpCase()
-        Call New IdlePoint().setCorrosionCase(cc)
-        Return cc
-    End Function
 
     Private Shared Function sheet() As Excel.Worksheet
         Return New Excel.Application().Workbooks.Add().Sheets(1)
@@ -33,7 +10,7 @@ Public Class PostProcessingTests
 
     <Fact>
     Public Sub SinglePointOutputFileIsRead()
-        Dim result As New SinglePointModelResult(caseWithModel())
+        Dim result As New SinglePointModelResult(AppTests.newCase())
         CorrosionResultManager.setCorrosionResult(result)
         Dim f As String = Path.GetTempFileName()
         ' Two loops of the 8-field format, two species on two layers (a concentration and a flux line each).
@@ -52,7 +29,7 @@ Public Class PostProcessingTests
 
     <Fact>
     Public Sub LineRunOutputFileIsRead()
-        Dim result As New LineModelResult(caseWithModel())
+        Dim result As New LineModelResult(AppTests.newCase())
         CorrosionResultManager.setCorrosionResult(result)
         Dim f As String = Path.GetTempFileName()
         File.WriteAllLines(f, {"#Culture", "de-DE", "#",
@@ -65,26 +42,8 @@ Public Class PostProcessingTests
     End Sub
 
     <Fact>
-    Public Sub SteadyStateCurvesGoToSeriesAndSheet()
-        Dim result As New SteadyStateModelResult()
-        Dim rows As New ArrayList
-        For Each e In {-0.6, -0.5}
-            rows.Add(New SteadyStateResult With {.YValue = e, .NetAnodicCurve = 10 * (e + 0.7), .NetCathodicCurve = 1})
-        Next
-        result.setData(rows)
-        Dim anodic = result.getDataset(NameList.STEADYSTATE_OPTION_NODE_NET_ANODIC_CURVE, 0, CorrosionResult.ANALYSIS_TYPE.STEADY_STATE)
-        Assert.Equal(New Object() {-0.6, -0.5}, anodic.getYValues().ToArray())
-        Assert.Equal(2.0, CDbl(anodic.getXValues()(1)), 9)
-        Dim ws = sheet()
-        result.writeInExcel(ws, 1, 1)
-        Assert.Equal(NameList.STEADYSTATE_OPTION_NODE_NET_ANODIC_CURVE, CStr(ws.Cells(1, 22).Value))
-        Assert.Equal(-0.5, CDbl(ws.Cells(4, 22).Value))
-        Assert.Equal(2.0, CDbl(ws.Cells(4, 23).Value), 9)
-    End Sub
-
-    <Fact>
     Public Sub TransientResultGoesToSeriesAndSheet()
-        Dim result As New FreePostProcessingResult()
+        Dim result As New FreePostProcessingResult(AppTests.newCase())
         result.setSpecies({"Fe2+"})
         Dim rows As New ArrayList
         For Each t In {60.0, 120.0}

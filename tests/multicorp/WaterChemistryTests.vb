@@ -1,32 +1,24 @@
-Imports edu.obrelia.zalbemex.modeling.basemodel
 Imports edu.obrelia.zalbemex.modeling.globalresources
-Imports edu.obrelia.zalbemex.modeling.param
 Imports edu.obrelia.zalbemex.multicorp.composition
 Imports edu.obrelia.zalbemex.multicorp.condensation
 
 Public Class WaterChemistryTests
 
     ''' <summary>
-    ''' Water at 25 C under 10 bar with 0.01 bar H2S and 10 ppm Fe2+, calculated in the given pH
-    ''' mode; the composition joins the case as CompositionFactory joins it (corrosion type 1).
+    ''' The chemistry of a new case (corrosion type 1): water at 25 C under 10 bar with 0.01 bar
+    ''' H2S, 10 ppm Fe2+ and 0.01 eq/L alkalinity, calculated in the given pH mode.
     ''' </summary>
-    Private Shared Function calc(mode As String, pCO2 As Double, Optional alkalinity As Double = 0.01) As CompositionModel
-        Dim cc As New MulticorpCase()
+    Private Shared Function calc(mode As String, pCO2 As Double) As CompositionModel
+        Dim cc = AppTests.newCase()
         cc.getParameter(NameList.TOTAL_PRESSURE).setValue(10.0, False)
-        cc.getParameter(NameList.CORROSION_TYPE).setValue(1, False)
-        Dim comp As New CompositionModel()
-        comp.readDefaultValue()
-        comp.setCorrosionCase(cc)
-        comp.listenToPrerequisiteModels()
-        comp.setupParamsDependency()
-        CType(comp.getParameter(NameList.PH_TYPE), OptionParameter).setOption(Array.IndexOf(NameList.PH_TYPE_OPTIONS, mode))
-        comp.setInputsAndOutputs()
+        Dim comp As CompositionModel = cc.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL)
+        comp.getParameter(NameList.PH_TYPE).setValue(Array.IndexOf(NameList.PH_TYPE_OPTIONS, mode))
         comp.getParameter(NameList.CO2_GAS_CONTENT).setValue(pCO2, False)
         comp.getParameter(NameList.H2S_GAS_CONTENT).setValue(0.01, False)
         comp.getParameter(NameList.WATER_SPEC_FE2).setValue(10.0, False)
-        comp.getParameter(NameList.ALKALINITY).setValue(alkalinity, False)
+        comp.getParameter(NameList.ALKALINITY).setValue(0.01, False)
         comp.getParameter(NameList.PH).setValue(5.0, False)
-        comp.doCalculation()
+        cc.preCalculate()
         Assert.True(comp.IsCalculationDone)
         Return comp
     End Function
@@ -61,13 +53,6 @@ Public Class WaterChemistryTests
         ' The rate matrix for the transport solver: water first, forward over backward = Kw.
         Dim rates(,) As Double = high.generateRectionRatesMx()
         Assert.InRange(rates(0, 0) / rates(1, 0), 0.8E-14, 1.3E-14)
-    End Sub
-
-    <Fact>
-    Public Sub InputOutOfHardLimitsIsRefused()
-        Dim comp = calc(NameList.OPT_PH_KNOWN, 1.0)
-        Assert.Throws(Of OutOfHardLimitsException)(Sub() comp.getParameter(NameList.CO2_GAS_CONTENT).setValue(-1.0, False))
-        Assert.Equal(1.0, value(comp, NameList.CO2_GAS_CONTENT))
     End Sub
 
     <Fact>

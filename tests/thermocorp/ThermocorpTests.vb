@@ -1,16 +1,13 @@
 Imports edu.obrelia.zalbemex
-Imports edu.obrelia.zalbemex.modeling.controller
 Imports edu.obrelia.zalbemex.modeling.globalresources
 Imports edu.obrelia.zalbemex.modeling.param
 Imports edu.obrelia.zalbemex.multicorp.thermocorp
 Imports edu.obrelia.zalbemex.util.units
 
 Public Class ThermocorpTests
-    ' Built as ProtoManager builds a prototype: defaults from the default input, then a clone.
-    Private Shared Function Make(ByVal model As PourbaixModel) As PourbaixModel
-        DataController.setupUnitSystem()
-        model.readDefaultValue()
-        Return CType(model.Clone(), PourbaixModel)
+    ' The chart model of a new case, as the program makes it (0 Pourbaix, 1 slice).
+    Private Shared Function Make(ByVal chart As Integer) As PourbaixModel
+        Return ThermocorpFactory.getThermocorpFactory().createModel(AppTests.newCase(), chart)
     End Function
 
     Private Shared Function Run(ByVal m As PourbaixModel, ByVal png As String) As HashSet(Of String)
@@ -32,7 +29,7 @@ Public Class ThermocorpTests
     Public Sub PourbaixOfCo2WaterAtTwoTemperatures()
         Dim edges As New List(Of Double)
         For Each fahrenheit In {77.0, 176.0} ' 25 and 80 °C, entered in °F
-            Dim m = Make(New PourbaixModel())
+            Dim m = Make(0)
             Dim t = CType(m.getParameter("Temperature"), Parameter)
             t.CurrentUnitIndex = Array.IndexOf(t.getParameterUnits(), Unit.FAHRENHEIT)
             t.setValue(fahrenheit, Unit.FAHRENHEIT, False)
@@ -47,7 +44,7 @@ Public Class ThermocorpTests
         Assert.True(edges(1) < edges(0) - 0.015, String.Join(" ", edges))
 
         ' No CO2: no siderite; the chart image holds the colours of the species.
-        Dim noCo2 = Make(New PourbaixModel())
+        Dim noCo2 = Make(0)
         noCo2.getParameter(NameList.CO2_GAS_CONTENT_THERMOCORP).setValue(0.0, False)
         Dim found = Run(noCo2, "pourbaix-noco2.png")
         Assert.DoesNotContain("FeCO3", found)
@@ -67,7 +64,7 @@ Public Class ThermocorpTests
 
     <Fact>
     Public Sub SliceOverH2SAndPh()
-        Dim m = Make(New SliceModel())
+        Dim m = Make(1)
         CType(m.getParameter(NameList.X_AXIS_PARAMETER), OptionParameter).setValue(Array.IndexOf(NameList.SLICE_PARAMETERS, NameList.H2S_GAS_CONTENT), False)
         CType(m.getParameter(NameList.Y_AXIS_PARAMETER), OptionParameter).setValue(Array.IndexOf(NameList.SLICE_PARAMETERS, NameList.PH), False)
         m.getParameter(NameList.PYRRHOTITE).setValue(CheckState.Checked, False)
