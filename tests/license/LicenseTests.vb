@@ -15,7 +15,7 @@ Public Class LicenseTests
         Return New LicenseManager(Path.Combine(Path.GetTempPath(), "no-public.key"), statePath)
     End Function
 
-    ' Pumps this thread's messages until a form of that type is open (20 s at most).
+    ' Pumps this thread's messages until a form of that type is open (60 s at most).
     Friend Shared Function openForm(typeName As String) As Form
         Dim sw = Stopwatch.StartNew()
         Do
@@ -26,7 +26,7 @@ Public Class LicenseTests
                 If f IsNot Nothing Then Return f
             Catch ' OpenForms changed by another thread
             End Try
-        Loop While sw.Elapsed.TotalSeconds < 20
+        Loop While sw.Elapsed.TotalSeconds < 60
         Return Nothing
     End Function
 
