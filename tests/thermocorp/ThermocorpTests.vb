@@ -60,6 +60,11 @@ Public Class ThermocorpTests
                 Assert.Contains(s.SpeciesColor.ToArgb(), seen)
             Next
         End Using
+
+        ' No Fe2+ at all: a zero becomes 1e-20 (not ln 0, which would leave Fe2+ alone everywhere).
+        Dim noFe = Make(0)
+        noFe.getParameter(NameList.FE2PLUS).setValue(0.0, False)
+        Assert.Contains("Fe203", Run(noFe, "pourbaix-nofe.png"))
     End Sub
 
     <Fact>

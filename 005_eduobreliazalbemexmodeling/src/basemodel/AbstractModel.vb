@@ -128,8 +128,6 @@ Public MustInherit Class AbstractModel
         EDITABLE = Done
         [READONLY] = Locked
         [OPTIONAL] = NotApplicable
-        Pause = Paused
-        Stopped = Idle
     End Enum
     Public Enum ShowInTableOptions
         ''' <summary>
@@ -242,7 +240,7 @@ Public MustInherit Class AbstractModel
             Return mParent.getParentModel
         End If
     End Function
-    Protected Property setInstancesCurrentCount As Integer
+    Private Property setInstancesCurrentCount As Integer
         Get
             Return mInstancesCurrentCount
         End Get
@@ -1901,7 +1899,7 @@ Public MustInherit Class AbstractModel
     Public Overridable Function getDescId() As String
         Return ""
     End Function
-    Public Overridable Function getInstructionText(Optional ByVal tabName As String = Nothing) As String
+    Public Function getInstructionText() As String
         Return Translator.lookupDict(getDescId())
     End Function
     Shared Sub writeInFile(ByVal text As String)

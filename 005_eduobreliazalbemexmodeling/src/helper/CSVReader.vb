@@ -52,7 +52,7 @@ Public Class CSVReader
 
             Dim valueLine2() As String = valueLine.ToString.Replace(Chr(34), "").Replace(vbCr, "").Replace(vbLf, "").Split(delimiter.ToCharArray)
             ' Reading stops at the first line with one field or none, including the empty piece
-            ' after a final CR. Any later lines are ignored.
+            ' after a final line end. Any later lines are ignored.
             If (valueLine2.Count <= 1) Then Exit For
             ' A line with more fields than columns makes Rows.Add throw. Fewer fields leave the
             ' remaining columns empty.

@@ -677,7 +677,7 @@ Namespace param
         Public Overridable Function getModelValue(ByRef un As Unit, Optional ByVal isIntervalValue As Boolean = False) As Double
             Return Nothing
         End Function
-        Public Overridable Sub setAsOutput(Optional ByVal hasResult As Boolean = False)
+        Public Overridable Sub setAsOutput(ByVal hasResult As Boolean)
             Me.IsOutput = True
             Me.HasResult = hasResult
             notifyParamTypeChangeListeners()

@@ -449,7 +449,7 @@ Namespace basemodel
         ''' partial_p must match molecularweight index by index. Unlike the viscosity table, this
         ''' one includes HAc.
         ''' </summary>
-        Public Overridable Function getMixedMolecularWeight() As Double
+        Public Function getMixedMolecularWeight() As Double
             Dim total_p As Double = mCorrosionCase.getParameter(NameList.TOTAL_PRESSURE).getDoubleValue
             Dim co2_gascontent As Double = mCorrosionCase.getParameter(NameList.CO2_GAS_CONTENT).getDoubleValue
             Dim h2s_gascontent As Double = mCorrosionCase.getParameter(NameList.H2S_GAS_CONTENT).getDoubleValue
@@ -499,7 +499,7 @@ Namespace basemodel
         End Function
 
 #Region "Water and Gas Properties"
-        Public Overridable Sub calcWaterDensityAndViscosity()
+        Public Sub calcWaterDensityAndViscosity()
             ' Chloride is read as the displayed string in mol/L and parsed with CDbl, which
             ' follows the current culture. The temperature comes from the case's registered flow
             ' model.
@@ -512,7 +512,7 @@ Namespace basemodel
             ' and zero chloride it is exactly 1000.
             getParameter(NameList.WATER_DENSITY).setValue((1 + 0.000001 * (-80 * (temp - 273.15) - 3.3 * (temp - 273.15) ^ 2 + 0.00175 * (temp - 273.15) ^ 3 + 489 * total_p / 10 - 2 * (temp - 273.15) * total_p / 10 + 0.016 * (temp - 273.15) ^ 2 * total_p / 10 - 0.000013 * (temp - 273.15) ^ 3 * total_p / 10 - 0.333 * (total_p / 10) ^ 2 - 0.002 * (temp - 273.15) * (total_p / 10) ^ 2) + CDbl(cl) * 0.0355 * (0.668 + 0.44 * CDbl(cl) * 0.0355 + 0.000001 * (300 * total_p / 10 - 2400 * CDbl(cl) * 0.0355 * total_p / 10 + (temp - 273.15) * (80 + 3 * (temp - 273.15) - 3300 * CDbl(cl) * 0.0355 - 13 * total_p / 10 + 47 * CDbl(cl) * 0.0355 * total_p / 10)))) * 1000, True, True)
         End Sub
-        Public Overridable Sub calcGasDensityAndViscosity()
+        Public Sub calcGasDensityAndViscosity()
             Dim Temp As Double = mCorrosionCase.getParameter(NameList.TEMPERATURE).getModelValue(Unit.KELVIN)
             Dim total_p As Double = mCorrosionCase.getParameter(NameList.TOTAL_PRESSURE).getValue
             ' The composition is partial pressures in the 13-slot order used by

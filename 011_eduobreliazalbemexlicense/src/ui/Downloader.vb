@@ -11,7 +11,7 @@ Public Class Downloader
     Private ReadOnly installer As String = IO.Path.Combine(IO.Path.GetTempPath(), "freecorp_setup.exe")
 
     Public Sub New()
-        Text = "Downloading FREECORP™ update"
+        Text = "Downloading the update"
         ClientSize = New Size(400, 30)
         Controls.Add(progress)
         AddHandler client.DownloadProgressChanged, Sub(s, e) progress.Value = e.ProgressPercentage

@@ -6,7 +6,7 @@ Public Class UpdateInfo
     Inherits Form
 
     Public Sub New(ByVal message As String)
-        Text = "FREECORP™ Update"
+        Text = "Update"
         ClientSize = New Size(480, 300)
         Dim buttons As New FlowLayoutPanel With {.Dock = DockStyle.Bottom, .FlowDirection = FlowDirection.RightToLeft, .Height = 40}
         buttons.Controls.Add(New Button With {.Text = "No", .DialogResult = DialogResult.No})

@@ -462,12 +462,12 @@ Public Class CorrosionCase
             End If
 
 
-            ' Only type 2 gets a condensation model (the one CondensationFactory builds); the other
-            ' types lose any existing one.
+            ' Only types 2, 3 and 4 get a condensation model; types 0 and 1 lose any existing one.
+            ' Unlike readSubModels, type 4 also gets a condensation model here.
             Select Case corrosionTypeOption
-                Case 1, 0, 3, 4
+                Case 1, 0
                     clearModel(NameList.MODEL_TYPE_CONDENSATION)
-                Case 2
+                Case 2, 3, 4
                     clearModel(NameList.MODEL_TYPE_CONDENSATION)
                     CType(AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.CONDENSATION), CondensationFactory).createModel(Me, corrosionTypeOption)
 
@@ -808,12 +808,11 @@ Public Class CorrosionCase
 
             If getModel(NameList.MODEL_TYPE_FLOW_MODEL) IsNot Nothing Then getModel(NameList.MODEL_TYPE_FLOW_MODEL).readInputValue(inputDoc)
 
-            'Only create Condensation Model if the selected corrosion is TLC
+            'Only create Condensation Model if the selected corrosion is TLC or Wet CO2
             corrosionTypeOption = getParameter(NameList.CORROSION_TYPE).getIntegerValue
-            ' On reading, a condensation model is built only for type 2, the one CondensationFactory
-            ' builds.
+            ' On reading, a condensation model is built only for types 2 and 3.
             clearModel(NameList.MODEL_TYPE_CONDENSATION)
-            If corrosionTypeOption = 2 Then
+            If corrosionTypeOption = 2 Or corrosionTypeOption = 3 Then
                 'create and read the condensation model.
                 CType(AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.CONDENSATION), CondensationFactory).createModel(Me, corrosionTypeOption) ' 2 for TLC model.
 
