@@ -45,7 +45,7 @@ Public Class PipeLineTests
     Private Shared ReadOnly rows()() As String = {
         New String() {"Flowline", "Length and Inclination", "0", "1000", "20", "", "", "0.2", "45", "0.012", "45", "Sea", "5", "0.5", "50", "1", "1.5", "Coating\Concrete", "0.005\0.05", "0.3\1.5"},
         New String() {"Bend", "Length and Inclination", "steep", "50", "5", "", "", "0.2", "45", "0.012", "45", "Sea", "5", "0.5", "50", "1", "1.5", "Coating", "0.005", "0.3"},
-        New String() {"Topside", "Coordinates", "", "", "10", "1100", "200", "0.15", "30", "0.01", "45", "Air", "15", "3", "0", "0", "1", "Coating", "0.005", "0.3"}}
+        New String() {"Topside", "Coordinates", "", "", "10", "1100", "200", "0.15", "30", "0.01", "45", "Space", "15", "3", "0", "0", "1", "Coating", "0.005", "0.3"}}
 
     Private Shared Sub checkImport(line As PipeLine, errors As List(Of String))
         Assert.Equal({"Flowline", "Bend", "Topside"}, line.getAllSections().Select(Function(s) s.DisplayName).ToArray())
@@ -57,9 +57,10 @@ Public Class PipeLineTests
         Assert.Equal(2, insulation.getNumberOfRow())
         Assert.Equal(0.05, insulation.getLastRow().getParameter(NameList.INSULATION_THICKNESS).getDoubleValue())
         Assert.Equal(1100.0, value(line.getSection(2), NameList.END_X_PARAMETER))
-        Assert.Equal("Air", line.getSection(2).getParameter(NameList.ENVIRONMENT_TYPE).getStringValue())
-        Assert.Single(errors)
+        Assert.Equal("Sea", flowline.getParameter(NameList.ENVIRONMENT_TYPE).getStringValue())
+        Assert.Equal(2, errors.Count)
         Assert.Contains("""Bend""", errors(0))
+        Assert.Contains("""Space""", errors(1))
     End Sub
 
     <Fact>

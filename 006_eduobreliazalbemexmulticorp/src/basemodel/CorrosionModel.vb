@@ -234,7 +234,7 @@ Namespace basemodel
 
         ''' Change model state to simulation ending early 
         Public Overridable Sub stopSimulation() Implements simulateBehavior.stopSimulation
-            Dim listener As Diagnostics.TraceListener = DirectCast(DataController.TraceManager.getTraceListener("MulticorpTraceListener"), Diagnostics.TraceListener)
+            Dim listener As Diagnostics.TraceListener = DirectCast(DataController.TraceManager.getTraceListener("ArchiveListener"), Diagnostics.TraceListener)
             listener.WriteLine("Simulation is stopping...", TraceEventType.Warning.ToString)
             ' The state is set before any notification, so every listener called below sees
             ' NOT_READY.

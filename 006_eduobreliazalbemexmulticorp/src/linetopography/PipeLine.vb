@@ -473,7 +473,7 @@ Namespace linetopography
         Private Sub unrecognizedValueError(ByVal name As String, ByVal value As String, ByVal sectionName As String, ByRef errors As List(Of String))
             Dim msg = "Unrecognized " & name.ToLower() & " """ & value & """ in section """ & sectionName & """"
             errors.Add(msg)
-            DataController.TraceManager.getTraceListener("MulticorpTraceListener").WriteLine(msg, TraceEventType.Warning.ToString)
+            DataController.TraceManager.getTraceListener("ArchiveListener").WriteLine(msg, TraceEventType.Warning.ToString)
         End Sub
 
         Public Overrides Sub resetPipeLine()
@@ -587,7 +587,7 @@ Namespace linetopography
         Public Overrides Sub copySection(ByVal selectedSec As PipeSection)
 
             If selectedSec Is Nothing Then
-                DataController.TraceManager.getTraceListener("MulticorpTraceListener").WriteLine("No section is selected for copy", TraceEventType.Warning.ToString)
+                DataController.TraceManager.getTraceListener("ArchiveListener").WriteLine("No section is selected for copy", TraceEventType.Warning.ToString)
                 Return
             End If
 
@@ -695,7 +695,7 @@ Namespace linetopography
         Sub removeSelectedSection(Optional ByVal notify As Boolean = True)
 
             If mSelectedSection Is Nothing Then
-                DataController.TraceManager.getTraceListener("MulticorpTraceListener").WriteLine("WARNING: No pipe sections were removed. Please select a pipe section then delete it.", TraceEventType.Warning.ToString)
+                DataController.TraceManager.getTraceListener("ArchiveListener").WriteLine("WARNING: No pipe sections were removed. Please select a pipe section then delete it.", TraceEventType.Warning.ToString)
                 Return
             Else
                 ' The index must be taken before removal. Afterwards the previous section becomes
@@ -815,7 +815,7 @@ Namespace linetopography
                 updateState()
             Else
                 Dim msg = "WARNING: No insulation layer was added. Please select a pipe section before adding the layer to it!"
-                DataController.TraceManager.getTraceListener("MulticorpTraceListener").WriteLine(msg, TraceEventType.Warning.ToString)
+                DataController.TraceManager.getTraceListener("ArchiveListener").WriteLine(msg, TraceEventType.Warning.ToString)
             End If
 
         End Sub
@@ -827,7 +827,7 @@ Namespace linetopography
                 updateState()
             Else
                 Dim msg = "WARNING: No insulation layer was removed. Please select a pipe section before removing the layer from it!"
-                DataController.TraceManager.getTraceListener("MulticorpTraceListener").WriteLine(msg, TraceEventType.Warning.ToString)
+                DataController.TraceManager.getTraceListener("ArchiveListener").WriteLine(msg, TraceEventType.Warning.ToString)
             End If
         End Sub
 
