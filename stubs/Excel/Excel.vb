@@ -341,7 +341,7 @@ Namespace Microsoft.Office.Interop.Excel
         Private Shared Function ToCellValue(ByVal value As Object) As XLCellValue
             Dim number As Double
             If TypeOf value Is String AndAlso Double.TryParse(CStr(value), Globalization.NumberStyles.Float, Globalization.CultureInfo.CurrentCulture, number) Then
-                Return number
+                value = number
             End If
             ' A number Excel cannot hold (NaN, infinity) shows as the error #NUM!.
             If TypeOf value Is Double AndAlso (Double.IsNaN(CDbl(value)) OrElse Double.IsInfinity(CDbl(value))) Then Return XLError.NumberInvalid

@@ -133,6 +133,32 @@ Public Class AppTests
         Next
     End Sub
 
+    ''' <summary>The text right of a name in a report sheet.</summary>
+    Private Shared Function reportValue(ByVal sheet As IXLWorksheet, ByVal name As String) As IXLCell
+        Return sheet.CellsUsed().First(Function(c) c.GetString() = name).CellRight()
+    End Function
+
+    <Fact>
+    Public Sub GasWaterCaseGivesReport()
+        ok("-f", caseFile(saved(), "gwr.mcinput", "Flow Type", "3", "Total Pressure", "10"), "-o", f("gw.xlsx"))
+        Using book As New XLWorkbook(f("gw.xlsx"))
+            Dim sheet = book.Worksheet(1)
+            Assert.EndsWith("Flow", reportValue(sheet, "Flow Pattern").GetString())
+            ' The deposition rate the flow model leaves undefined shows as Excel's #NUM!.
+            Assert.Equal(XLError.NumberInvalid, reportValue(sheet, "Rate of Droplet Deposition").Value.GetError())
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub TopOfLineCaseGivesReport()
+        ok("-f", caseFile(saved(), "tlcr.mcinput", "Corrosion Type", "2", "Flow Type", "3", "Total Pressure", "10", "Temperature", "50"), "-o", f("tlc.xlsx"))
+        Using book As New XLWorkbook(f("tlc.xlsx"))
+            ' No corrosion model, so no result sheet.
+            Assert.Equal(1, book.Worksheets.Count)
+            Assert.InRange(Double.Parse(reportValue(book.Worksheet(1), "Interface Temperature").GetString(), CultureInfo.InvariantCulture), 10.5, 49.5)
+        End Using
+    End Sub
+
     <Fact>
     Public Sub OlderCaseFileIsConverted()
         ok("-f", caseFile(saved(), "gw.mcinput", "Flow Type", "3", "Total Pressure", "10"), "-o", f("gw.fcorp"))

@@ -122,7 +122,8 @@ Public MustInherit Class CorrosionResult
         ' for bug#113 don't make the soilcorrosion autoupdate when 
         ' section statistics change. Corrosion always need to be user
         ' initialized.
-        If (DirectCast(mCorrosionCase.getModel(NameList.MODEL_TYPE_CORROSION_MODEL), CorrosionModel).SimulationState <> CorrosionModel.SIMULATION_STATE.Finished) Then
+        Dim model As CorrosionModel = DirectCast(mCorrosionCase.getModel(NameList.MODEL_TYPE_CORROSION_MODEL), CorrosionModel)
+        If model Is Nothing OrElse model.SimulationState <> CorrosionModel.SIMULATION_STATE.Finished Then
             Return False
         End If
 
