@@ -44,7 +44,7 @@ Public Class AppTests
     End Function
 
     ''' <summary>A new case (default values) run and saved.</summary>
-    Private Shared Function saved() As XDocument
+    Friend Shared Function saved() As XDocument
         If Not newSaved Then ok("-o", f("new.fcorp"))
         newSaved = True
         Return caseOf("new.fcorp")

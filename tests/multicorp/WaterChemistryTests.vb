@@ -1,6 +1,7 @@
 Imports edu.obrelia.zalbemex.modeling.globalresources
 Imports edu.obrelia.zalbemex.multicorp.composition
 Imports edu.obrelia.zalbemex.multicorp.condensation
+Imports edu.obrelia.zalbemex.multicorp.factory
 
 Public Class WaterChemistryTests
 
@@ -53,6 +54,23 @@ Public Class WaterChemistryTests
         ' The rate matrix for the transport solver: water first, forward over backward = Kw.
         Dim rates(,) As Double = high.generateRectionRatesMx()
         Assert.InRange(rates(0, 0) / rates(1, 0), 0.8E-14, 1.3E-14)
+    End Sub
+
+    <Fact>
+    Public Sub OpenedCaseTakesTheRolesOfItsPhMode()
+        ' A new case (pH 5, 1 bar CO2, 25 C) saved, then opened with known alkalinity 0.01 M.
+        Dim comp = AppTests.saved()
+        Dim param = Function(name As String) comp.Descendants("Model").First(Function(m) m.@name = "Composition").Descendants("Parameter").First(Function(e) e.@name = name)
+        param(NameList.PH_TYPE).@currentSelection = Array.IndexOf(NameList.PH_TYPE_OPTIONS, NameList.OPT_ALKALINITY_KNOWN).ToString()
+        param(NameList.ALKALINITY).@currentValue = "0.01"
+        Dim dir = Path.Combine(Path.GetTempPath(), "apptests") & Path.DirectorySeparatorChar
+        comp.Save(dir & "alk.mcinput")
+        Dim cc = CaseFactory.getCaseFactory().createModel("alk.mcinput", dir)
+        cc.preCalculate()
+        Dim chem = cc.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL)
+        Assert.InRange(value(chem, NameList.PH), 5.8, 5.87)
+        ' 0.01 M of bicarbonate, 61 g/mol.
+        Assert.InRange(value(chem, NameList.WATER_SPEC_HCO3), 590, 630)
     End Sub
 
     <Fact>

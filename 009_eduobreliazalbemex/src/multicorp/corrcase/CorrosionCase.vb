@@ -774,6 +774,7 @@ Public Class CorrosionCase
                 CType(AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.COMPOSITION), CompositionFactory).createModel(Me, corrosionTypeOption) 'Chemistry model
                 If getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL) IsNot Nothing Then
                     getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).readInputValue(inputDoc)   'Chemistry model
+                    getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).setInputsAndOutputs()
                 End If
 
 
