@@ -67,6 +67,31 @@ Public Class ThermocorpTests
         Assert.Contains("Fe203", Run(noFe, "pourbaix-nofe.png"))
     End Sub
 
+    ''' <summary>A Pourbaix chart through the run from a saved case holding the given PourbaixModel element.</summary>
+    Private Shared Function ChartOfCase(ByVal name As String, ByVal model As String) As String
+        Dim doc = AppTests.saved(), dir = Path.Combine(Path.GetTempPath(), "apptests")
+        If model IsNot Nothing Then doc.Descendants("Model").First().AddFirst(XElement.Parse(model))
+        doc.Save(Path.Combine(dir, name & ".mcinput"))
+        Assert.Equal(0, MulticorpRunner.run({"-f", Path.Combine(dir, name & ".mcinput"), "-m", "pourbaix", "-o", Path.Combine(dir, name & ".png")}))
+        Return Path.Combine(dir, name & ".png")
+    End Function
+
+    ' The top of iron (crimson) at pH 2 in a chart image, in pixel rows.
+    Private Shared Function IronRow(ByVal png As String) As Integer
+        Using img As New Bitmap(png)
+            Return Enumerable.Range(0, img.Height).First(Function(y) img.GetPixel(150, y).ToArgb() = Color.Crimson.ToArgb())
+        End Using
+    End Function
+
+    <Fact>
+    Public Sub PourbaixChartFromCaseFile()
+        Dim element = "<Model name=""PourbaixModel""><Parameter name=""Temperature"" currentValue=""{0}"" unitIndex=""0"" /><Parameter name=""Fe2+"" currentValue=""{1}"" unitIndex=""0"" /></Model>"
+        Dim plain = ChartOfCase("chart-plain", Nothing)
+        ' Fe2+ 100 ppm(w) lifts the Fe / Fe2+ line by RT/2F ln 100 = 59 mV: 15 rows of the 2 V in 500.
+        Assert.InRange(IronRow(plain) - IronRow(ChartOfCase("chart-fe", String.Format(element, 25, 100))), 13, 17)
+        Assert.NotEqual(File.ReadAllBytes(plain), File.ReadAllBytes(ChartOfCase("chart-hot", String.Format(element, 90, 1))))
+    End Sub
+
     <Fact>
     Public Sub SliceOverH2SAndPh()
         Dim m = Make(1)
