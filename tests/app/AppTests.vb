@@ -160,6 +160,24 @@ Public Class AppTests
     End Sub
 
     <Fact>
+    Public Sub CaseWrittenUnderGermanIsReadInGerman()
+        ' The new case as a German machine writes it: language de-DE, decimal commas.
+        Dim de = New CultureInfo("de-DE"), doc = saved()
+        doc.Descendants("Model").First().@language = de.Name
+        Dim number As Double
+        For Each e In doc.Descendants("Parameter")
+            If Double.TryParse(e.@currentValue, NumberStyles.Float, CultureInfo.InvariantCulture, number) Then e.@currentValue = number.ToString(de)
+        Next
+        ok("-f", caseFile(doc, "de.mcinput", NameList.CASE_LANGUAGE, Array.IndexOf(NameList.LANGUAGE_OPTIONS, de.Name).ToString()), "-o", f("de.fcorp"))
+        ok("-f", caseFile(saved(), "en.mcinput"), "-o", f("en.fcorp"))
+        ' Saved again in the case's own language, and with the values of the English case.
+        Dim again = caseOf("de.fcorp")
+        Assert.Equal(de.Name, again.Descendants("Model").First().@language)
+        Assert.Equal(4.5E-05, Double.Parse(p(again, "FreeFlowModel", "Pipe Roughness").@currentValue, de))
+        Assert.Equal(v(caseOf("en.fcorp"), "SteadyStateModel", "Corrosion Rate"), Double.Parse(p(again, "SteadyStateModel", "Corrosion Rate").@currentValue, de), 9)
+    End Sub
+
+    <Fact>
     Public Sub OlderCaseFileIsConverted()
         ok("-f", caseFile(saved(), "gw.mcinput", "Flow Type", "3", "Total Pressure", "10"), "-o", f("gw.fcorp"))
         ' As 5.3.2 wrote it: the flow model under the name "FlowModel".

@@ -966,6 +966,7 @@ Public MustInherit Class AbstractModel
             If mInputXmlNode Is Nothing Then
                 Exit Sub
             End If
+            readLanguage()
             'For most of the models, need to set the xml node before calling getCurrentNode
             readParamNode(inputDoc, mModelName)
             readModelElements(mInputXmlNode)

@@ -737,9 +737,8 @@ Namespace param
         ''' <remarks></remarks>
         Public Overrides Sub createParameterAttributes()
             MyBase.createParameterAttributes()
-            ' The value is written with the current culture. readParamInputAttributes parses it
-            ' with the case culture, so the two must agree.
-            paramAttributes.Add(New XAttribute("currentValue", mParamValue.ToString))
+            ' The value is written with the case culture, which readParamInputAttributes parses it with.
+            paramAttributes.Add(New XAttribute("currentValue", mParamValue.ToString(controller.DataController.getCorrosionCase.getCultureInfo)))
             If (mParameterUnits IsNot Nothing) Then
                 paramAttributes.Add(New XAttribute("displayUnit", mParameterUnits(mCurrentUnitIndex).ToString))
             End If
