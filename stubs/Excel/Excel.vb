@@ -12,7 +12,6 @@ Namespace Microsoft.Office.Interop.Excel
 
     Public Enum XlSortOrder
         xlAscending = 1
-        xlDescending = 2
     End Enum
 
     Public Enum XlSortOrientation
@@ -114,15 +113,13 @@ Namespace Microsoft.Office.Interop.Excel
         End Property
 
         ''' <summary>
-        ''' Adds a sheet named "SheetN" after After, before Before, or else in front of the active
-        ''' sheet; the new sheet becomes the active one.
+        ''' Adds a sheet named "SheetN" after After, or else in front of the active sheet; the new
+        ''' sheet becomes the active one.
         ''' </summary>
-        Public Function Add(Optional ByVal Before As Object = Nothing, Optional ByVal After As Object = Nothing) As Worksheet
+        Public Function Add(Optional ByVal After As Object = Nothing) As Worksheet
             Dim position As Integer
             If After IsNot Nothing Then
                 position = CType(After, Worksheet).ws.Position + 1
-            ElseIf Before IsNot Nothing Then
-                position = CType(Before, Worksheet).ws.Position
             Else
                 Dim active As IXLWorksheet = book.Worksheets.FirstOrDefault(Function(w) w.TabActive)
                 position = If(active Is Nothing, 1, active.Position)
@@ -204,8 +201,7 @@ Namespace Microsoft.Office.Interop.Excel
 
         ''' <summary>
         ''' Reads the first cell (Nothing when empty, Double, String, Boolean or Date). Writing sets
-        ''' every cell; as in Excel, text that reads as a number is stored as that number, and a
-        ''' one-dimensional array goes across the columns, one element a cell.
+        ''' every cell; as in Excel, text that reads as a number is stored as that number.
         ''' </summary>
         Public Property Value As Object
             Get
@@ -213,13 +209,7 @@ Namespace Microsoft.Office.Interop.Excel
             End Get
             Set(ByVal value As Object)
                 For Each cell As IXLCell In rng.Cells(False)
-                    If TypeOf value Is Array Then
-                        Dim items As Array = CType(value, Array)
-                        Dim i As Integer = items.GetLowerBound(0) + cell.Address.ColumnNumber - rng.RangeAddress.FirstAddress.ColumnNumber
-                        If i <= items.GetUpperBound(0) Then cell.Value = ToCellValue(items.GetValue(i))
-                    Else
-                        cell.Value = ToCellValue(value)
-                    End If
+                    cell.Value = ToCellValue(value)
                 Next
             End Set
         End Property
@@ -317,8 +307,7 @@ Namespace Microsoft.Office.Interop.Excel
             Next
             Dim byKey As IComparer(Of XLCellValue) = Comparer(Of XLCellValue).Create(AddressOf CompareValues)
             Dim blanksLast As IOrderedEnumerable(Of XLCellValue()) = rows.OrderBy(Function(v) v(key - 1).IsBlank)
-            Dim sorted As XLCellValue()() = If(Order1 = XlSortOrder.xlDescending,
-                blanksLast.ThenByDescending(Function(v) v(key - 1), byKey), blanksLast.ThenBy(Function(v) v(key - 1), byKey)).ToArray()
+            Dim sorted As XLCellValue()() = blanksLast.ThenBy(Function(v) v(key - 1), byKey).ToArray()
             For r As Integer = 1 To nRows
                 For c As Integer = 1 To nCols
                     rng.Cell(r, c).Value = sorted(r - 1)(c - 1)

@@ -1,13 +1,11 @@
 ' Stand-in for the identity and key types of evoleap.Licensing (the licence-server client library,
 ' not served by NuGet). They only gather what would be sent to the server; see Desktop/ControlManager.vb.
 
-''' <summary>The product's public key file (the key the server's answers are checked with). The file
-''' is optional here: no key is shipped, and the stand-in server refuses whatever the key.</summary>
+''' <summary>The product's public key file (the key the server's answers are checked with). Nothing
+''' reads the key here: no key is shipped, and the stand-in server refuses whatever the key.</summary>
 Public Class PublicKeyFile
-    Public ReadOnly Property Content As String
-
     Public Shared Function ReadFrom(ByVal path As String) As PublicKeyFile
-        Return New PublicKeyFile With {._Content = If(IO.File.Exists(path), IO.File.ReadAllText(path), "")}
+        Return New PublicKeyFile()
     End Function
 End Class
 
@@ -40,13 +38,9 @@ End Class
 ''' <summary>Key/value facts that identify this installation.</summary>
 Public Class InstanceIdentity
     Public ReadOnly Property Data As Dictionary(Of String, String)
-    Public ReadOnly Property Version As Integer
-    Public ReadOnly Property MinimumMatches As Integer
 
     Public Sub New(ByVal data As IDictionary(Of String, String), ByVal version As Integer, ByVal minimumMatches As Integer)
         _Data = If(data Is Nothing, New Dictionary(Of String, String), New Dictionary(Of String, String)(data))
-        _Version = version
-        _MinimumMatches = minimumMatches
     End Sub
 End Class
 

@@ -102,9 +102,9 @@ Namespace point
         simulationfinished()
     End Sub
 
-    ''' <summary>The last corrosion rate the engine wrote; 0 without output.</summary>
+    ''' <summary>The last corrosion rate the engine wrote; NaN (no rate) without output.</summary>
     Public Overrides Function getCorrosionRate() As Double
-        If mResult Is Nothing OrElse Not mResult.hasData() Then Return 0
+        If mResult Is Nothing OrElse Not mResult.hasData() Then Return Double.NaN
         Return mResult.getFinalCR()
     End Function
 
