@@ -94,7 +94,8 @@ Public Class MulticorpRunner
 
         If chart >= 0 Then
             Dim model As PourbaixModel = ThermocorpFactory.getThermocorpFactory().createModel(cc, chart)
-            ' As the case's other models, the chart model takes the values of the case file's Model element of its name.
+            ' As the case's other models, the chart model takes the values of the case file's Model
+            ' element of its name.
             If ArgumentParser.CaseFile IsNot Nothing Then model.readInputValue(CaseFactory.getCaseFactory().InputXML)
             Dim image As String = If(ArgumentParser.OutputFile, [Enum].GetName(GetType(ThermocorpFactory.ThermocorpChartType), chart).ToLowerInvariant() & ".png")
             Dim view As New ThermocorpChartView(model, image)

@@ -50,7 +50,7 @@ Public Class AppTests
         Return caseOf("new.fcorp")
     End Function
 
-    Private Shared Function p(ByVal doc As XDocument, ByVal model As String, ByVal name As String) As XElement
+    Friend Shared Function p(ByVal doc As XDocument, ByVal model As String, ByVal name As String) As XElement
         Return doc.Descendants("Model").First(Function(m) m.@name = model).Descendants("Parameter").First(Function(e) e.@name = name)
     End Function
 
@@ -59,7 +59,7 @@ Public Class AppTests
     End Function
 
     ''' <summary>Sets case parameters (name, value, ...) and writes the case file.</summary>
-    Private Shared Function caseFile(ByVal doc As XDocument, ByVal name As String, ParamArray sets As String()) As String
+    Friend Shared Function caseFile(ByVal doc As XDocument, ByVal name As String, ParamArray sets As String()) As String
         For i = 0 To sets.Length - 1 Step 2
             Dim e = p(doc, "CorrosionCase", sets(i))
             e.SetAttributeValue(If(e.@currentSelection Is Nothing, "currentValue", "currentSelection"), sets(i + 1))

@@ -59,13 +59,11 @@ Public Class WaterChemistryTests
     <Fact>
     Public Sub OpenedCaseTakesTheRolesOfItsPhMode()
         ' A new case (pH 5, 1 bar CO2, 25 C) saved, then opened with known alkalinity 0.01 M.
-        Dim comp = AppTests.saved()
-        Dim param = Function(name As String) comp.Descendants("Model").First(Function(m) m.@name = "Composition").Descendants("Parameter").First(Function(e) e.@name = name)
-        param(NameList.PH_TYPE).@currentSelection = Array.IndexOf(NameList.PH_TYPE_OPTIONS, NameList.OPT_ALKALINITY_KNOWN).ToString()
-        param(NameList.ALKALINITY).@currentValue = "0.01"
-        Dim dir = Path.Combine(Path.GetTempPath(), "apptests") & Path.DirectorySeparatorChar
-        comp.Save(dir & "alk.mcinput")
-        Dim cc = CaseFactory.getCaseFactory().createModel("alk.mcinput", dir)
+        Dim doc = AppTests.saved()
+        AppTests.p(doc, "Composition", NameList.PH_TYPE).@currentSelection = Array.IndexOf(NameList.PH_TYPE_OPTIONS, NameList.OPT_ALKALINITY_KNOWN).ToString()
+        AppTests.p(doc, "Composition", NameList.ALKALINITY).@currentValue = "0.01"
+        Dim file = AppTests.caseFile(doc, "alk.mcinput")
+        Dim cc = CaseFactory.getCaseFactory().createModel(Path.GetFileName(file), Path.GetDirectoryName(file) & Path.DirectorySeparatorChar)
         cc.preCalculate()
         Dim chem = cc.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL)
         Assert.InRange(value(chem, NameList.PH), 5.8, 5.87)

@@ -69,11 +69,11 @@ Public Class ThermocorpTests
 
     ''' <summary>A Pourbaix chart through the run from a saved case holding the given PourbaixModel element.</summary>
     Private Shared Function ChartOfCase(ByVal name As String, ByVal model As String) As String
-        Dim doc = AppTests.saved(), dir = Path.Combine(Path.GetTempPath(), "apptests")
+        Dim doc = AppTests.saved()
         If model IsNot Nothing Then doc.Descendants("Model").First().AddFirst(XElement.Parse(model))
-        doc.Save(Path.Combine(dir, name & ".mcinput"))
-        Assert.Equal(0, MulticorpRunner.run({"-f", Path.Combine(dir, name & ".mcinput"), "-m", "pourbaix", "-o", Path.Combine(dir, name & ".png")}))
-        Return Path.Combine(dir, name & ".png")
+        Dim file = AppTests.caseFile(doc, name & ".mcinput")
+        Assert.Equal(0, MulticorpRunner.run({"-f", file, "-m", "pourbaix", "-o", Path.ChangeExtension(file, ".png")}))
+        Return Path.ChangeExtension(file, ".png")
     End Function
 
     ' The top of iron (crimson) at pH 2 in a chart image, in pixel rows.
