@@ -106,7 +106,7 @@ namespace edu.obrelia.zalbemex.multicorp.corrosion.point
 
         public override AbstractModel newClone(ref AbstractModel parent)
         {
-            TopCorpModel clone = new TopCorpModel();
+            TopCorpModel clone = (TopCorpModel)Activator.CreateInstance(GetType());
             AggregateModel corrosionCase;
             //clone object and the parent, if any
             if (object.ReferenceEquals(parent, null))
