@@ -8,7 +8,7 @@ Imports edu.obrelia.zalbemex.multicorp.factory
 Imports edu.obrelia.zalbemex.multicorp.postprocessing
 
 ''' <summary>
-''' Free corrosion (001) as the program runs it: a new case from CaseFactory (steady state; the
+''' Free corrosion as the program runs it: a new case from CaseFactory (steady state; the
 ''' transient model picked from the offered simulation types), water set on the case and its
 ''' composition, a listener registered, then startSimulation.
 ''' </summary>

@@ -933,7 +933,7 @@ Namespace globalresources
         Public Shared FLOW_REGIME As String = "Flow Regime"
         Public Shared LABEL_PHASE_WETTING As String = "Phase wetting"
 
-        ' Names the flow models of 010 use (oil-water phase wetting, glass cell, solids transport).
+        ' Names the flow models use (oil-water phase wetting, glass cell, solids transport).
         Public Shared OIL_PROPERTIES_INPUT As String = "Oil Properties Input"
         Public Shared OIL_WATER_REYNOLDS_NUMBER As String = "Oil-Water Reynolds Number"
         Public Shared OIL_WATER_FROUDE_NUMBER As String = "Oil-Water Froude Number"
