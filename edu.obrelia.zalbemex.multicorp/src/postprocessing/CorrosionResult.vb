@@ -119,7 +119,7 @@ Public MustInherit Class CorrosionResult
     End Function
 
     Public Overrides Function arePreprocsDone() As Boolean
-        ' for bug#113 don't make the soilcorrosion autoupdate when 
+        ' Don't make the soilcorrosion autoupdate when 
         ' section statistics change. Corrosion always need to be user
         ' initialized.
         Dim model As CorrosionModel = DirectCast(mCorrosionCase.getModel(NameList.MODEL_TYPE_CORROSION_MODEL), CorrosionModel)
