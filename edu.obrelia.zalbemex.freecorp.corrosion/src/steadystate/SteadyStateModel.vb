@@ -571,11 +571,11 @@ Namespace steadystate
             End If
 
 
-            Dim Doubnum As Double = 0
+            Dim UpperLimit As Double = 0
             Dim LowerLimit As Double = -1.2
             Dim SweepNumber As Integer = 600
             ' The sweep step is 1.2 V / 600 = 0.002 V.
-            Dim delta As Double = Math.Abs(Doubnum - LowerLimit) / SweepNumber
+            Dim delta As Double = Math.Abs(UpperLimit - LowerLimit) / SweepNumber
 
             For j As Integer = 1 To SweepNumber Step 1
                 Dim tempResult As New SteadyStateResult

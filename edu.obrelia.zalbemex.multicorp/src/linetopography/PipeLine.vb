@@ -372,13 +372,13 @@ Namespace linetopography
                 ' The other pair of columns is ignored.
                 Select Case sectionInfo(1).ToLower
                     Case NameList.SECTION_INPUT_TYPES(0).ToLower
-                        Dim sxype As OptionParameter = section.getParameter(NameList.SECTION_INPUT_TYPE)
-                        sxype.setOption(0)
+                        Dim inputType As OptionParameter = section.getParameter(NameList.SECTION_INPUT_TYPE)
+                        inputType.setOption(0)
                         section.getParameter(NameList.SECTION_INCLINATION).setValue(CDbl(sectionInfo(2)), False, True)
                         section.getParameter(NameList.SECTION_LENGTH).setValue(CDbl(sectionInfo(3)), False, True)
                     Case NameList.SECTION_INPUT_TYPES(1).ToLower
-                        Dim sxype As OptionParameter = section.getParameter(NameList.SECTION_INPUT_TYPE)
-                        sxype.setOption(1)
+                        Dim inputType As OptionParameter = section.getParameter(NameList.SECTION_INPUT_TYPE)
+                        inputType.setOption(1)
 
                         section.getParameter(NameList.END_X_PARAMETER).setValue(sectionInfo(5), False, True)
                         section.getParameter(NameList.END_Y_PARAMETER).setValue(sectionInfo(6), False, True)

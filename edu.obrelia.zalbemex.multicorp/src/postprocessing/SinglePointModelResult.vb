@@ -373,8 +373,8 @@ Namespace postprocessing
         Dim points As ArrayList = New ArrayList
 
         For i As Integer = 0 To len - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-            points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), srgbpparam.Corrosion_Rate))
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+            points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), loopData.Corrosion_Rate))
         Next
         Return New Series(points, NameList.CORROSION_RATE)
     End Function
@@ -388,8 +388,8 @@ Namespace postprocessing
         Dim points As ArrayList = New ArrayList
 
         For i As Integer = 0 To len - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-            points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), srgbpparam.Super_Saturation))
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+            points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), loopData.Super_Saturation))
         Next
         Return New Series(points, NameList.SUPER_SATURATION)
     End Function
@@ -403,8 +403,8 @@ Namespace postprocessing
             Dim points As ArrayList = New ArrayList
 
             For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-                Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-                points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), srgbpparam.Super_Saturation_FeCO3))
+                Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+                points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), loopData.Super_Saturation_FeCO3))
             Next
             Return New Series(points, NameList.SUPER_SATURATION_FeCO3)
         Catch e As Exception
@@ -421,8 +421,8 @@ Namespace postprocessing
             Dim points As ArrayList = New ArrayList
 
             For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-                Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-                points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), srgbpparam.Super_Saturation_FeS))
+                Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+                points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), loopData.Super_Saturation_FeS))
             Next
             Return New Series(points, NameList.SUPER_SATURATION_FES)
         Catch e As Exception
@@ -439,8 +439,8 @@ Namespace postprocessing
             Dim points As ArrayList = New ArrayList
 
             For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-                Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-                points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), srgbpparam.Precipitation_Rate_FeCO3))
+                Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+                points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), loopData.Precipitation_Rate_FeCO3))
             Next
             Return New Series(points, NameList.PRECIPITATION_RATE_FECO3)
         Catch e As Exception
@@ -457,8 +457,8 @@ Namespace postprocessing
             Dim points As ArrayList = New ArrayList
 
             For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-                Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-                points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), srgbpparam.Precipitation_Rate_FeS))
+                Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+                points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), loopData.Precipitation_Rate_FeS))
             Next
             Return New Series(points, NameList.PRECIPITATION_RATE_FES)
         Catch e As Exception
@@ -475,8 +475,8 @@ Namespace postprocessing
         Dim points As ArrayList = New ArrayList
 
         For i As Integer = 0 To len - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-            points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), srgbpparam.Precipitation_Rate))
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+            points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), loopData.Precipitation_Rate))
         Next
         Return New Series(points, NameList.PRECIPITATION_RATE)
     End Function
@@ -489,10 +489,10 @@ Namespace postprocessing
         Dim points As ArrayList = New ArrayList
 
         For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
             ' layerIndex is not checked against the porosity row length; the History getters
             ' expect an index below NFL.
-            points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), srgbpparam.Porosity(layerIndex)))
+            points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), loopData.Porosity(layerIndex)))
         Next
         Return New Series(points, NameList.POROSITY)
     End Function
@@ -508,12 +508,12 @@ Namespace postprocessing
             ' An out-of-range loopIndex throws inside the Try and returns Nothing.
             ' getConcentrationOnLoop and getFluxOnLoop have no Try, so the same index throws to
             ' the caller.
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(loopIndex), LoopResult)
+            Dim loopData As LoopResult = CType(dataOfLoops(loopIndex), LoopResult)
             ' Layer(i) is read for i up to NFL - 1, so the "#Layers" line must have at least as
             ' many values as each porosity row. The same holds for the pH, concentration and flux
             ' profiles.
             For i As Integer = 0 To NFL - 1 Step 1
-                points.Add(New Point2D(converttoPostProcessingUnit(Layer(i), NameList.DISTANCE), srgbpparam.Porosity(i)))
+                points.Add(New Point2D(converttoPostProcessingUnit(Layer(i), NameList.DISTANCE), loopData.Porosity(i)))
             Next
             Return New Series(points, NameList.POROSITY)
         Catch e As Exception
@@ -529,8 +529,8 @@ Namespace postprocessing
         Dim points As ArrayList = New ArrayList
 
         For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-            points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), srgbpparam.PHValue(layerIndex)))
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+            points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), loopData.PHValue(layerIndex)))
         Next
         Return New Series(points, NameList.PH_FROM_SIMULATION)
     End Function
@@ -543,9 +543,9 @@ Namespace postprocessing
 
             Dim points As ArrayList = New ArrayList
 
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(loopIndex), LoopResult)
+            Dim loopData As LoopResult = CType(dataOfLoops(loopIndex), LoopResult)
             For i As Integer = 0 To NFL - 1 Step 1
-                points.Add(New Point2D(converttoPostProcessingUnit(Layer(i), NameList.DISTANCE), srgbpparam.PHValue(i)))
+                points.Add(New Point2D(converttoPostProcessingUnit(Layer(i), NameList.DISTANCE), loopData.PHValue(i)))
             Next
             Return New Series(points, NameList.PH_FROM_SIMULATION)
         Catch e As Exception
@@ -566,13 +566,13 @@ Namespace postprocessing
 
         Dim points As ArrayList = New ArrayList
         For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
             ' The stored value is multiplied by the species molecular weight and by 1000. For
             ' example, 0.001 with a weight of 18 gives 18. IndexOf matches the name exactly as it
             ' was split from the file, and only the weight lookup uses the trimmed name.
-            Dim converted_concentration As Double = srgbpparam.Species_Concentration(specIndex)(layerIndex) _
+            Dim converted_concentration As Double = loopData.Species_Concentration(specIndex)(layerIndex) _
                                          * WaterSpecs.get_molecular_weight(Trim(specName)) * 1000
-            points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), converted_concentration))
+            points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), converted_concentration))
         Next
         Return New Series(points, NameList.CONCENTRATION & ": " & specName)
     End Function
@@ -589,10 +589,10 @@ Namespace postprocessing
 
         Dim points As ArrayList = New ArrayList
         For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-            Dim converted_concentration As Double = srgbpparam.Species_Concentration(specIndex)(layerIndex) _
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+            Dim converted_concentration As Double = loopData.Species_Concentration(specIndex)(layerIndex) _
             * WaterSpecs.get_molecular_weight(Trim(specName)) * 1000
-            points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), converted_concentration))
+            points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), converted_concentration))
         Next
         ' A layerIndex other than 0, 1 or 2 matches no case, so the function returns Nothing after
         ' building the points.
@@ -617,9 +617,9 @@ Namespace postprocessing
         End If
 
         Dim points As ArrayList = New ArrayList
-        Dim srgbpparam As LoopResult = CType(dataOfLoops(loopIndex), LoopResult)
+        Dim loopData As LoopResult = CType(dataOfLoops(loopIndex), LoopResult)
         For i As Integer = 0 To NFL - 1 Step 1
-            Dim converted_concentration As Double = srgbpparam.Species_Concentration(specIndex)(i) _
+            Dim converted_concentration As Double = loopData.Species_Concentration(specIndex)(i) _
             * WaterSpecs.get_molecular_weight(Trim(specName)) * 1000
             points.Add(New Point2D(converttoPostProcessingUnit(Layer(i), NameList.DISTANCE), converted_concentration))
         Next
@@ -639,9 +639,9 @@ Namespace postprocessing
         Dim points As ArrayList = New ArrayList
 
         For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-            points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME),
-                               srgbpparam.Species_Flux(specIndex)(layerIndex)))
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+            points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME),
+                               loopData.Species_Flux(specIndex)(layerIndex)))
         Next
         Return New Series(points, NameList.FLUX & ": " & specName)
     End Function
@@ -658,9 +658,9 @@ Namespace postprocessing
 
         Dim points As ArrayList = New ArrayList
 
-        Dim srgbpparam As LoopResult = CType(dataOfLoops(loopIndex), LoopResult)
+        Dim loopData As LoopResult = CType(dataOfLoops(loopIndex), LoopResult)
         For i As Integer = 0 To NFL - 1 Step 1
-            points.Add(New Point2D(converttoPostProcessingUnit(Layer(i), NameList.DISTANCE), srgbpparam.Species_Flux(specIndex)(i)))
+            points.Add(New Point2D(converttoPostProcessingUnit(Layer(i), NameList.DISTANCE), loopData.Species_Flux(specIndex)(i)))
         Next
         Return New Series(points, NameList.FLUX & ": " & specName)        
     End Function
@@ -674,8 +674,8 @@ Namespace postprocessing
         Dim points As ArrayList = New ArrayList
 
         For i As Integer = 0 To len - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-            points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), srgbpparam.Corrosion_Allowance))
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+            points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), loopData.Corrosion_Allowance))
         Next
         Return New Series(points, NameList.CORROSION_ALLOWANCE)
     End Function
@@ -688,31 +688,31 @@ Namespace postprocessing
         Dim len As Integer = dataOfLoops.Count
         Dim points As ArrayList = New ArrayList
         For i As Integer = 0 To len - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
-            points.Add(New Point2D(converttoPostProcessingUnit(srgbpparam.Simulation_Time, NameList.TIME), srgbpparam.Overall_CorrosionRate))
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
+            points.Add(New Point2D(converttoPostProcessingUnit(loopData.Simulation_Time, NameList.TIME), loopData.Overall_CorrosionRate))
         Next
         Return New Series(points, NameList.OVERALL_CORROSION_RATE)
     End Function
 
     Public Function getScalingTendency(ByVal simTime As Double) As Double
         For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
             ' Returns the value of the first loop, in file order, whose time is strictly later
             ' than simTime. If no loop is later, the function ends without a Return and so yields
             ' 0.
-            If srgbpparam.Simulation_Time > simTime Then
-                Return srgbpparam.Scaling_Tendency
+            If loopData.Simulation_Time > simTime Then
+                Return loopData.Scaling_Tendency
             End If
         Next
     End Function
 
     Public Function getCorrosionRate(ByVal simTime As Double) As Double
         For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
             ' Same rule as getScalingTendency: the first loop strictly after simTime wins, and 0
             ' comes back when none does.
-            If srgbpparam.Simulation_Time > simTime Then
-                Return srgbpparam.Corrosion_Rate
+            If loopData.Simulation_Time > simTime Then
+                Return loopData.Corrosion_Rate
             End If
         Next
     End Function
@@ -749,15 +749,15 @@ Namespace postprocessing
         sheet.Range("A1:F1").Style = "Heading 4"
 
         For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
-            Dim srgbpparam As LoopResult = CType(dataOfLoops(i), LoopResult)
+            Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
             ' Simulation time is written in minutes, matching the units row, while the chart
             ' series show days.
-            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1)).Value = srgbpparam.Simulation_Time
-            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1) + 1).Value = srgbpparam.Corrosion_Rate
-            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1) + 2).Value = srgbpparam.PHValue
-            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1) + 3).Value = srgbpparam.Super_Saturation
-            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1) + 4).Value = srgbpparam.Precipitation_Rate
-            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1) + 5).Value = srgbpparam.Porosity
+            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1)).Value = loopData.Simulation_Time
+            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1) + 1).Value = loopData.Corrosion_Rate
+            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1) + 2).Value = loopData.PHValue
+            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1) + 3).Value = loopData.Super_Saturation
+            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1) + 4).Value = loopData.Precipitation_Rate
+            sheet.Cells(outputIndx(0) + i + 1, outputIndx(1) + 5).Value = loopData.Porosity
         Next
         sheet.Range("A1:H1").EntireColumn.AutoFit()
 

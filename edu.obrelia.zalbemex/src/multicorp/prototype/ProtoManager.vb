@@ -104,8 +104,8 @@ Public NotInheritable Partial Class ProtoManager
     ''' constructor.
     ''' </summary>
     Private Function getModelByReflection(ByVal assemblyName As String, ByVal classPath As String) As AbstractModel
-        Dim classemblyObj As Assembly = Assembly.Load(assemblyName)
-        Return classemblyObj.GetType(classPath).GetConstructors()(0).Invoke(Nothing)
+        Dim assemblyObj As Assembly = Assembly.Load(assemblyName)
+        Return assemblyObj.GetType(classPath).GetConstructors()(0).Invoke(Nothing)
     End Function
 
     ''' <summary>
