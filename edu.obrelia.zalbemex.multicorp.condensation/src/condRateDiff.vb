@@ -89,8 +89,8 @@ Public Class condRateDiff
 		Me.Pipe_K = mCondensationModel.getParameter(NameList.PIPE_CONDUCTIVITY).getDoubleValue
 		Dim pt As ParamTable = mCondensationModel.getParamGroup(NameList.INSULATION)
 		If Not pt Is Nothing Then
-			Me.mInsulationConductivity = CType(pt.getCol(NameList.INSULATION_CONDUCTIVITY), Double())
-			Me.mInsulationThickness = CType(pt.getCol(NameList.INSULATION_THICKNESS), Double())
+			Me.mInsulationConductivity = pt.getCol(NameList.INSULATION_CONDUCTIVITY)
+			Me.mInsulationThickness = pt.getCol(NameList.INSULATION_THICKNESS)
 		End If
 		Me.outsideEnvironment = mCondensationModel.getParameter(NameList.ENVIRONMENT_TYPE).getIntegerValue
 

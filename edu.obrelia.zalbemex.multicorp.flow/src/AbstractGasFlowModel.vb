@@ -27,13 +27,13 @@ Public MustInherit Class AbstractGasFlowModel
         ' The value is read as MMSCFD with no unit conversion, so the model value must already be
         ' in that unit.
         Dim flowRate As Double = getParameter(NameList.GAS_FLOW_RATE).getDoubleValue() 'MMSCFD
-        Dim tTempParam As Parameter = CType(mCorrosionCase, AbstractModel).getParameter(NameList.TEMPERATURE)
+        Dim tTempParam As Parameter = mCorrosionCase.getParameter(NameList.TEMPERATURE)
         ' Kelvin is required because the standard-to-actual factor divides by 298.15 K.
         Dim temp = tTempParam.getModelValue(Unit.KELVIN, False)
 
         Dim sectionArea As Double = mCorrosionCase.getCurrentSection().calculateArea()
 
-        Dim press As Double = CType(mCorrosionCase, AbstractModel).getParameter(NameList.TOTAL_PRESSURE).getDoubleValue()
+        Dim press As Double = mCorrosionCase.getParameter(NameList.TOTAL_PRESSURE).getDoubleValue()
         ' Converts MMSCFD to actual m/s: per minute, standard (1.01325 bar, 298.15 K) to actual by
         ' ideal gas T/P, per area, per second, then cubic feet to cubic metres. Pressure must be
         ' in bar and nonzero. Example: 1 MMSCFD at 298.15 K, 1.01325 bar and 0.1 m² gives 694.4

@@ -28,7 +28,7 @@ Partial Public MustInherit Class AbstractLiquidFlowModel
     ''' <returns>Volumetric flow rate in M^3/D</returns>
     Public Function convertLiqVel(ByVal velocity As Double) As Double
         Dim diameter As Double =
-            CType(mCorrosionCase, AbstractModel).getParameter(NameList.SECTION_DIAMETER).getModelValue(Unit.METER, False)
+            mCorrosionCase.getParameter(NameList.SECTION_DIAMETER).getModelValue(Unit.METER, False)
         ' The full bore area from the diameter in metres, not the section's own area.
         Dim area As Double = Math.PI * diameter ^ 2 / 4
         Dim vol_flow_rate As Double = velocity * area

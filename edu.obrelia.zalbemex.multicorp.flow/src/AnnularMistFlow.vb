@@ -38,7 +38,7 @@ Overrides Sub calculate()
         muG = mFlowModel.getParameter(NameList.GAS_VISCOSITY).getDoubleValue
         g = 9.81
         'This checks to see if the flow is near horizontal or near vertical and sets the startup guess accordingly
-        Dim solve As New Solver(CType(Me, Solvable))
+        Dim solve As New Solver(Me)
         ' inclinationStratifiedAnnular is in degrees and is converted to compare with the
         ' radian inclination.
         If Math.Abs(inclination) < GasLiquidFlow.inclinationStratifiedAnnular * Math.PI / 180 Then
@@ -415,7 +415,7 @@ Function fiAM(ByVal Kword As String, ByVal Y As Double, ByVal rhoC As Double, By
         Dim reynoldsC, FI0 As Double
         Dim p(4) As Double
         VG = mGasLiquidModel.getVCAM(Gsg, Gsl, FE, Y)
-        Dim solv As Solver = New Solver(CType(Me, Solvable))
+        Dim solv As Solver = New Solver(Me)
         p(0) = Y
         p(1) = VG
         p(2) = rhoC
@@ -435,7 +435,7 @@ Function fiAM(ByVal Kword As String, ByVal Y As Double, ByVal rhoC As Double, By
         A = Math.PI * D ^ 2 / 4
         AG = mGasLiquidModel.getAGStratified(Y)
         VG = (A / AG * (Gsg + (Gsl * m_FE)))
-        Dim solv As Solver = New Solver(CType(Me, Solvable))
+        Dim solv As Solver = New Solver(Me)
         p(0) = Y
         p(1) = VG
         p(2) = rhoC
@@ -453,7 +453,7 @@ Function fiAM(ByVal Kword As String, ByVal Y As Double, ByVal rhoC As Double, By
         Vair = mGasLiquidModel.getVCAM(Gsg, Gsl, FE, Y)
         reynoldsV = rhoG * Vair * D / muG
         FI0 = 0.046 * reynoldsV ^ (-0.2)
-        Dim solv As Solver = New Solver(CType(Me, Solvable))
+        Dim solv As Solver = New Solver(Me)
         ' This order is the layout the "Ambrosini91" residual reads.
         p(0) = FI0
         p(1) = Y

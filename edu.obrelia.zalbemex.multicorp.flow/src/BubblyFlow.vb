@@ -36,7 +36,7 @@ Imports System.Math
             Dim Ang As Double = mFlowModel.getParameter(NameList.SECTION_INCLINATION).getDoubleValue / 180 * Math.PI
             ' The solver is given this object, so getFunctionValue below is the equation whose
             ' root becomes the holdup.
-            Dim mobjBSolver As New Solver(CType(Me, Solvable))
+            Dim mobjBSolver As New Solver(Me)
             Vm = Vsg + Usl ' area averaged velocity, m/s (ft/sec) 'the case without slip ratio calculation
             ' No-slip liquid fraction. If both superficial velocities are zero, Vm is zero and
             ' this is NaN.

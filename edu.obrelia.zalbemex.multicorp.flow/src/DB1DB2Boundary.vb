@@ -174,7 +174,7 @@ Imports System.Math
         Dim mobjBSolver As Solver
 
         values(0) = input
-        mobjBSolver = New Solver(DirectCast(Me, Solvable))
+        mobjBSolver = New Solver(Me)
         If inputName = "VSG" Then
             DB2Value = input
             mobjBSolver.lowbound = mVSLLowBoundCalculation

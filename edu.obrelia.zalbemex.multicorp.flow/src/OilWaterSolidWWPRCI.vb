@@ -237,7 +237,7 @@ Public Class OilWaterSolidWWPRCI
 			AndAlso tempsca >= XLowerBound AndAlso tempsca <= XUpperBound Then
 			Dim pos As New ArrayList
 			pos.Add(New Point2D(tempsca, tempusL))
-			Dim ps As New Series(pos, CType(NameList.CONTROL_POINT, String))
+			Dim ps As New Series(pos, NameList.CONTROL_POINT)
 			ps.LineColor = System.Drawing.Color.DarkSlateGray
 			listOffSeries.Add(ps)
 		End If
@@ -842,7 +842,7 @@ Public Class OilWaterSolidWWPRCI
 	''' </summary>
 	Public Overrides Function getFunctionValue(ByVal result As Double, _
 									 ByVal p() As Double, ByVal inputName As String) As Double Implements Solvable.getFunctionValue
-		Dim h As Double = CType(result, Double)
+		Dim h As Double = result
 		If inputName = "solids" Then
 			llMomentum2(h, p(0), p(1), p(2), p(3), p(4), p(5))
 		Else

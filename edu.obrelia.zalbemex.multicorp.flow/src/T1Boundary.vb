@@ -229,7 +229,7 @@ Imports System.Math
         Dim solutions() As Double
         Dim solv As Solver
 
-        solv = New Solver(CType(Me, Solvable))
+        solv = New Solver(Me)
         If inputName = "VSL" Then
 
             solv.lowbound = 0.0
@@ -248,7 +248,7 @@ Imports System.Math
         answer(0) = input
 
         Dim solv As Solver
-        solv = New Solver(CType(Me, Solvable))
+        solv = New Solver(Me)
         If inputName = "X" Then
             ' Bounds are given from high to low. Unhandled input names return 0.
             solv.lowbound = FlowBoundary.mVSLUpBoundPlot

@@ -478,8 +478,8 @@ Namespace steadystate
             ' are kept.
             If Me.getCorrosionCase() IsNot Nothing Then
                 'setup the input parameter in the table below
-                Me.getParameter(NameList.TEMPERATURE).setValue(DirectCast(Me.getCorrosionCase(), AbstractModel).getParameter(NameList.TEMPERATURE).getDoubleValue(), True, True, False)
-                Me.getParameter(NameList.TOTAL_PRESSURE).setValue(DirectCast(Me.getCorrosionCase(), AbstractModel).getParameter(NameList.TOTAL_PRESSURE).getDoubleValue(), True, True, False)
+                Me.getParameter(NameList.TEMPERATURE).setValue(Me.getCorrosionCase().getParameter(NameList.TEMPERATURE).getDoubleValue(), True, True, False)
+                Me.getParameter(NameList.TOTAL_PRESSURE).setValue(Me.getCorrosionCase().getParameter(NameList.TOTAL_PRESSURE).getDoubleValue(), True, True, False)
                 Me.getParameter(NameList.CO2_GAS_CONTENT).setValue(Me.getCorrosionCase().getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).getParameter(NameList.CO2_GAS_CONTENT).getDoubleValue(), True, True, False)
                 Me.getParameter(NameList.H2S_GAS_CONTENT).setValue(Me.getCorrosionCase().getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).getParameter(NameList.H2S_GAS_CONTENT).getDoubleValue(), True, True, False)
                 Me.getParameter(NameList.WATER_SPEC_HAC).setValue(Me.getCorrosionCase().getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).getParameter(NameList.WATER_SPEC_HAC).getDoubleValue(), True, True, False)
@@ -1530,8 +1530,8 @@ skip:
         ''' <returns>False or true which indicates conditional corrosion analysis possible or not </returns>
         ''' <remarks></remarks>
         Public Overrides Function isCorrosionPossible(Optional ByVal showError As Boolean = True) As Boolean
-            Dim isCorrValid As Boolean = DirectCast(mCorrosionCase, AbstractModel).getParameter(NameList.CORROSION_TYPE).getIntegerValue() > 0
-            Dim isFlowTypeSelected As Boolean = DirectCast(mCorrosionCase, AbstractModel).getParameter(NameList.FLOW_TYPE).getIntegerValue() > 0
+            Dim isCorrValid As Boolean = mCorrosionCase.getParameter(NameList.CORROSION_TYPE).getIntegerValue() > 0
+            Dim isFlowTypeSelected As Boolean = mCorrosionCase.getParameter(NameList.FLOW_TYPE).getIntegerValue() > 0
             ' Both the corrosion type and the flow type must be selected, meaning a value above 0,
             ' before a run is allowed.
             Dim result As Boolean = isCorrValid And isFlowTypeSelected

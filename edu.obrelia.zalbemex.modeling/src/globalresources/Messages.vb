@@ -86,7 +86,7 @@ Namespace globalresources
         Public Shared Function getTranslatedMsgDesc(ByVal mesg As String) As String
             ' The code is the text before the first space, e.g. "ERROR-0002" from "ERROR-0002 :
             ' Error occurs...". A Nothing message throws here.
-            Dim msgCode As String = CStr(mesg.Split(Char.Parse(" "))(0))
+            Dim msgCode As String = mesg.Split(Char.Parse(" "))(0)
 
             Dim translatedCode As String = Translator.lookupDict(msgCode)
             ' A lookup that returns the code unchanged counts as untranslated, and the original

@@ -409,7 +409,7 @@ Namespace param
                 End If
 
                 If mXMLNode.Attribute("displayName") IsNot Nothing Then
-                    Me.DisplayName = CType(mXMLNode.Attribute("displayName").Value, String)
+                    Me.DisplayName = mXMLNode.Attribute("displayName").Value
                 End If
 
                 If mXMLNode.Attribute("isVisible") IsNot Nothing Then

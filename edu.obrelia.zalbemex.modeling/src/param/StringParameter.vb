@@ -84,10 +84,10 @@ Namespace param
         End If
         ' currentValue is applied after defaultValue, so it wins when a row has both. A DBNull
         ' cell leaves the earlier value untouched.
-        If (row.Table.Columns.Contains("currentValue") AndAlso (CType(row, DataRow)("currentValue") IsNot DBNull.Value)) Then
+        If (row.Table.Columns.Contains("currentValue") AndAlso (row("currentValue") IsNot DBNull.Value)) Then
             mParamValue = CType(row("currentValue"), String)
         End If
-        If (row.Table.Columns.Contains("toolTips") AndAlso (CType(row, DataRow)("toolTips") IsNot DBNull.Value)) Then
+        If (row.Table.Columns.Contains("toolTips") AndAlso (row("toolTips") IsNot DBNull.Value)) Then
             mToolTips = CType(row("toolTips"), String)
         End If
     End Sub

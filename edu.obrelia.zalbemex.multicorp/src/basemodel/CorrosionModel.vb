@@ -119,7 +119,7 @@ Namespace basemodel
 
             ' A TLC case returns False before the type test. Only a PointModel in a non-TLC case
             ' returns True.
-            If (CType(getCorrosionCase(), AbstractModel)).getParameter(NameList.CORROSION_TYPE).getStringValue().Equals(NameList.TLC_CORROSION) Then
+            If getCorrosionCase().getParameter(NameList.CORROSION_TYPE).getStringValue().Equals(NameList.TLC_CORROSION) Then
                 Return False
             ElseIf Not TypeOf Me Is PointModel Then
                 Return False
@@ -272,7 +272,7 @@ Namespace basemodel
 
         Public Sub updateCorrosionAllowance(ByVal corrosionRate As Double)
             Dim o As Integer
-            o = (CType(getCorrosionCase(), AbstractModel)).getParameter(NameList.CORROSION_TYPE).getIntegerValue()
+            o = getCorrosionCase().getParameter(NameList.CORROSION_TYPE).getIntegerValue()
 
             ' Storing TIME_INHIBITOR_IS_ADDED
             Dim inhAv As Double = getParameter(NameList.INHIBITOR_AVAILABILITY).getDoubleValue()
@@ -414,13 +414,13 @@ Namespace basemodel
         Public Overrides Function arePreprocsDone() As Boolean 'AS
             ' The checks run in order: the case itself, chemistry, corrosion type, condensation
             ' and then flow. The first failure returns False.
-            If Not CType(mCorrosionCase, AbstractModel).IsDone Then
+            If Not mCorrosionCase.IsDone Then
                 Return False
             End If
             If Not mCorrosionCase.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL).IsDone Then
                 Return False
             End If
-            Select Case CType(mCorrosionCase, AbstractModel).getParameter(NameList.CORROSION_TYPE).getIntegerValue
+            Select Case mCorrosionCase.getParameter(NameList.CORROSION_TYPE).getIntegerValue
                 ' Corrosion type 0 can never run.
                 Case 0
                     Return False
@@ -432,7 +432,7 @@ Namespace basemodel
                     End If
             End Select
             'Next, check "model of Flow can not be None"
-            Dim judgeMultiphase As Integer = CType(mCorrosionCase, AbstractModel).getParameter(NameList.FLOW_TYPE).getIntegerValue()
+            Dim judgeMultiphase As Integer = mCorrosionCase.getParameter(NameList.FLOW_TYPE).getIntegerValue()
             ' Flow type 0 always blocks the run, whatever the state of the flow model.
             If (judgeMultiphase = 0) Then
                 Return False
@@ -525,14 +525,14 @@ Namespace basemodel
             MyBase.listenToModel(mCorrosionCase.getModel(NameList.MODEL_TYPE_FLOW_MODEL))
 
             Dim o As Integer
-            o = CType(mCorrosionCase, AbstractModel).getParameter(NameList.CORROSION_TYPE).getIntegerValue()
+            o = mCorrosionCase.getParameter(NameList.CORROSION_TYPE).getIntegerValue()
 
 
             If o = 2 Or o = 3 Then
                 MyBase.listenToModel(mCorrosionCase.getModel(NameList.MODEL_TYPE_CONDENSATION))
             End If
 
-            Dim iSimuType As Integer = CType(mCorrosionCase, AbstractModel).getParameter(NameList.SIMU_TYPE).getIntegerValue()
+            Dim iSimuType As Integer = mCorrosionCase.getParameter(NameList.SIMU_TYPE).getIntegerValue()
             ' The pipeline model is listened to only when SIMU_TYPE is 3.
             If iSimuType = 3 Then
                 MyBase.listenToModel(mCorrosionCase.getModel(NameList.MODEL_TYPE_PIPELINE))

@@ -86,7 +86,7 @@ Namespace basemodel
 
         ''' <summary>The temperature the model runs at: the case temperature by default.</summary>
         Public Overridable Function getTemperatureParameter() As Parameter
-            Return CType(mCorrosionCase, AbstractModel).getParameter(NameList.TEMPERATURE)
+            Return mCorrosionCase.getParameter(NameList.TEMPERATURE)
         End Function
 
         Public Overridable Function getTemperatureKelvin() As Double

@@ -58,7 +58,7 @@ Namespace basemodel
         Public Sub New(ByRef cc As AggregateModel)
             MyBase.new(cc, NameList.MODEL_NAME_FLOW_MODEL)
             If (cc IsNot Nothing) Then
-                cc.setModel(NameList.MODEL_NAME_FLOW_MODEL, CType(Me, AbstractModel))
+                cc.setModel(NameList.MODEL_NAME_FLOW_MODEL, Me)
             End If
         End Sub
 

@@ -98,7 +98,7 @@ Namespace basemodel
                 Try
                     If TypeOf P Is LinearRangeParameter Then
                         DirectCast(DirectCast(P, LinearRangeParameter), VaryingParameter).setParameter( _
-                            DirectCast(getCorrosionCase, AbstractModel).getParameter( _
+                            getCorrosionCase.getParameter( _
                             DirectCast(DirectCast(P, LinearRangeParameter), VaryingParameter).BaseParam.ParamName))
                     End If
                 Catch ex As Exception
@@ -355,7 +355,7 @@ Namespace basemodel
             If combList.Count = 0 Then
                 ' The seed combination carries the case's total pressure. With no varying
                 ' parameters, exactly this one combination is returned.
-                combList.Add(New ACombination(DirectCast(getCorrosionCase(), AbstractModel).getParameter(NameList.TOTAL_PRESSURE).getDoubleValue))
+                combList.Add(New ACombination(getCorrosionCase().getParameter(NameList.TOTAL_PRESSURE).getDoubleValue))
             End If
 
             For Each KVPair As KeyValuePair(Of LinearRangeParameter, Double()) In l

@@ -41,7 +41,7 @@ Namespace basemodel
 
         ''' <summary>The temperature the corrosion run takes, in the case's temperature unit.</summary>
         Public Overridable Function collectTemperature() As Double
-            Return CType(mCorrosionCase, AbstractModel).getParameter(NameList.TEMPERATURE).getDoubleValue()
+            Return mCorrosionCase.getParameter(NameList.TEMPERATURE).getDoubleValue()
         End Function
 
         ''' <summary>

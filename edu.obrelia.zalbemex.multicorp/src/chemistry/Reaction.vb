@@ -25,7 +25,7 @@ Namespace chemistry
 
     ''' <summary>The case temperature in Celsius.</summary>
     Protected Function getTemperature() As Double
-        Return CType(mModel.getCorrosionCase(), AbstractModel).getParameter(NameList.TEMPERATURE).getDoubleValue()
+        Return mModel.getCorrosionCase().getParameter(NameList.TEMPERATURE).getDoubleValue()
     End Function
 
     Public Function getForwardReactionRate() As Double

@@ -328,9 +328,9 @@ Namespace postprocessing
 
                 Dim currentOrientation As Double = sec(i).getParameter(NameList.SECTION_INCLINATION).getDoubleValue
                 Dim nofSteps As Integer = CInt(sec(i).getParameter(NameList.PIPESECTION_NUMBER_STEP).getDoubleValue)
-                Dim yMax As Double = CDbl(sec(i).getParameter(NameList.END_Y_PARAMETER).getDoubleValue)
+                Dim yMax As Double = sec(i).getParameter(NameList.END_Y_PARAMETER).getDoubleValue
                 Dim yMin As Double = CDbl(sec(i).getParameter(NameList.START_Y_PARAMETER).getDoubleValue.ToString)
-                Dim startY As Double = CDbl(yMin)
+                Dim startY As Double = yMin
 
                 For j As Integer = 0 To nofSteps - 1
                     currentX += currentY

@@ -334,7 +334,7 @@ Public Class CorrosionCase
     ''' <remarks></remarks>
     Public Function traceModel(ByRef model As AbstractModel) As String
         If model IsNot Nothing Then
-            Return model.ModelName & "[" & model.ID & "]" & " ->" & CType(model.getCorrosionCase, AbstractModel).ModelName & "[" & CType(model.getCorrosionCase, AbstractModel).ID & "]"
+            Return model.ModelName & "[" & model.ID & "]" & " ->" & model.getCorrosionCase.ModelName & "[" & model.getCorrosionCase.ID & "]"
         End If
         Return "no-model"
     End Function

@@ -142,7 +142,7 @@ Public Class WetCO2FlowModel
         ''retrieving the parameters for pressure gradient calc
         waterDen = CType(getParamValue(NameList.WATER_DENSITY), Double)
         sectionInclinationAngle = CType(getParamValue(NameList.SECTION_INCLINATION), Double)
-        superficialVelocity = CType(getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue, Double)
+        superficialVelocity = getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue
         pipeDiameter = CType(getParamValue(NameList.SECTION_DIAMETER), Double)
 
         ''calc the Reynolds number
