@@ -259,10 +259,9 @@ Namespace transient
             ' With pH2S = 0 and a negative pCO2, no branch runs and iref_Fe keeps its previous
             ' value.
             If wc.pH2S <> 0 Then
-                Dim latieng, FeSgrowth As Double
+                Dim FeSgrowth As Double
                 FeSgrowth = ((Beta * wc.concSpecies(5, 0)) / (1 + (Beta * wc.concSpecies(5, 0))))
-                latieng = ((1 / z) * FeSgrowth)
-                iref_Fe = latieng
+                iref_Fe = ((1 / z) * FeSgrowth)
             ElseIf wc.pH2S = 0 And wc.pCO2 = 0 Then
                 ' Arguments bind positionally to getioref_Frumkin's (conc, k, a, f), so k receives
                 ' the local a, a receives fe, and f receives C.

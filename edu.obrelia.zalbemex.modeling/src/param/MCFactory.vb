@@ -30,8 +30,7 @@ End Class
 
 Public Class MCFactory
     Public Shared Function getNode(doc As XmlDocument)
-        Dim node As XmlNode = Nothing
-        Return node
+        Return Nothing
     End Function
 
     Public Shared Function generateParam(xDoc As XmlDocument, modelName As String, nodeId As String) As AbstractParameter
@@ -52,8 +51,7 @@ Public Class MCFactory
     End Function
 
     Public Shared Function generateModel() As AbstractModel
-        Dim m As AbstractModel = Nothing
-        Return m
+        Return Nothing
     End Function
 
 
