@@ -99,7 +99,7 @@ Public MustInherit Class AbstractGasFlowModel
 
         Dim rhoMixture As Double = getParameter(NameList.WATER_DENSITY).getDoubleValue()
         Dim gasDensity As Double = getParameter(NameList.GAS_DENSITY).getDoubleValue()
-        Dim momentumFlux As Double = velLIQUID ^ 2 * rhoMixture / 9.81 /
+        Dim momentumFlux As Double = velLIQUID ^ 2 * rhoMixture / GRAVACCELERATION /
             pipe_diameter / (rhoMixture - gasDensity)
         ' Calculate e(feng's)
         Dim fengExpression As Double = (0.52 * (gasHoldup ^ 0.374) + (0.26 * (momentumFlux ^ 0.58)))
@@ -135,7 +135,7 @@ Public MustInherit Class AbstractGasFlowModel
             Frougsection * gasDensity * (velGAS - velLIQUID) ^ 2
 
         Dim dp_elevation As Double =
-            -gasDensity * 9.81 * Math.Sin(inclinationAngle * Math.PI / 180)
+            -gasDensity * GRAVACCELERATION * Math.Sin(inclinationAngle * Math.PI / 180)
 
         Dim dpdx_friction As Double = -dp_friction * Ag / gas_perimeter_wetted
         Dim dpdx_frictionGAS As Double = -dp_friction_GAS * Si / gas_perimeter_wetted

@@ -76,7 +76,7 @@ Partial Public MustInherit Class AbstractLiquidFlowModel
         Dim inclination As Double = tPipe.getInclination()
         ' Step length times the sine gives the vertical rise, so this term is already in Pa, not
         ' Pa/m.
-        Dim dp_elevation As Double = -k * 9.81 * stepLength *
+        Dim dp_elevation As Double = -k * GRAVACCELERATION * stepLength *
                                         Math.Sin(inclination * Math.PI / 180)
         Dim dp_momentum As Double = -2 * f * stepLength * k * (velocityW + velocityL) ^ 2 / diameter
 

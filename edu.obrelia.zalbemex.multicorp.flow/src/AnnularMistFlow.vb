@@ -36,7 +36,7 @@ Overrides Sub calculate()
         rhoG = mFlowModel.getParameter(NameList.GAS_DENSITY).getDoubleValue
         muL = mFlowModel.getParameter(NameList.WATER_VISCOSITY).getDoubleValue
         muG = mFlowModel.getParameter(NameList.GAS_VISCOSITY).getDoubleValue
-        g = 9.81
+        g = GRAVACCELERATION
         'This checks to see if the flow is near horizontal or near vertical and sets the startup guess accordingly
         Dim solve As New Solver(Me)
         ' inclinationStratifiedAnnular is in degrees and is converted to compare with the
@@ -342,14 +342,14 @@ Overrides Function getFunctionValue(ByVal result As Double, ByVal p() As Double,
         tauI = 0.5 * figa * rhoC * (VG - VI) * Math.Abs(VG - VI)
         ' Combined film and core momentum balance. Its root is the hL used by calculate, which
         ' recomputes the same terms with the solved value.
-        Return tauL * SL / AL - tauG * SG / AG - tauI * SI * (1 / AL + 1 / AG) + (rhoL - rhoC) * 9.81 * Math.Sin(inclination)
+        Return tauL * SL / AL - tauG * SG / AG - tauI * SI * (1 / AL + 1 / AG) + (rhoL - rhoC) * GRAVACCELERATION * Math.Sin(inclination)
     Else
         Dim hL, inclination, g, FE, rhoC, muC, UC, fic As Double
         Dim surfEnergy As String
         Dim reynoldsF, FF As Double
         Dim DhF, up, AC, AF, SF, tauF As Double
         inclination = mFlowModel.getParameter(NameList.SECTION_INCLINATION).getDoubleValue / 180 * Math.PI
-        g = 9.81
+        g = GRAVACCELERATION
         hL = result
         FE = calcEntrainmentFraction("Display")
         rhoC = mGasLiquidModel.getGasCoreDensity(Vsg, Vsl, FE)

@@ -120,7 +120,7 @@ Imports System.Math
         Do While (Abs(c - dU) > 0.000001)
             d = b * c * densityG / viscosityG
             If d < 1.92 Then
-                c = (4 * b * 9.81 * densityL / (72 / d * densityG)) ^ 0.5
+                c = (4 * b * GRAVACCELERATION * densityL / (72 / d * densityG)) ^ 0.5
                 e = 24 / d
             Else
                 c = (39.24 * b * densityL / (55.5 / d ^ 0.6 * densityG)) ^ 0.5
@@ -419,7 +419,7 @@ Imports System.Math
         Fwg = frictionWG * densityG * (ug - ul) * Abs(ug - ul) / 2
         ' Gas wall shear over gas area, minus liquid wall shear over liquid area, plus interfacial
         ' shear acting on both. Sin(0) makes this the horizontal balance.
-        iteration = hf * z2 / w - E1 * z1 / x + Fwg * m * (1 / w + 1 / x) + (densityL - densityG) * 9.81 * Sin(0)
+        iteration = hf * z2 / w - E1 * z1 / x + Fwg * m * (1 / w + 1 / x) + (densityL - densityG) * GRAVACCELERATION * Sin(0)
     End Function
 
     'liquid cross section area - traditional model
@@ -591,13 +591,13 @@ Imports System.Math
                                                       (vsgInSitu - vslInSitu) ^ 2 / (     'eq.6-3
                                                                                       wG / densityG +
                                                                                       wL / densityL) -
-                (densityL - densityG) * 9.81 * Sin(inclination)))
+                (densityL - densityG) * GRAVACCELERATION * Sin(inclination)))
         f = 2 * CL * viscosityL / densityL * Sqrt(densityL / densityG) / Sqrt(diameterpipe * f_)
         Dim VS_Celerity2 As Double
         VS_Celerity2 = celerity(densityG, densityL, id, inclination, vsg, vsl)
         Dim CGU As Double
         Dim bb = lambda * surfacetension / (alpha * f * densityG)
-        Dim aa = 3.14159 * scale * densityL * 9.81 * Sin(inclination) / (4 * alpha * densityG)
+        Dim aa = 3.14159 * scale * densityL * GRAVACCELERATION * Sin(inclination) / (4 * alpha * densityG)
         ' The sign of CGU decides the transition: the boundary lies where the in-situ gas velocity
         ' exactly offsets wave celerity plus the surface-tension and gravity terms.
         CGU = vsgInSitu - VS_Celerity2 - bb - (bb ^ 2 + aa) ^ 0.5 'Eq.6-18

@@ -62,7 +62,7 @@ Imports edu.obrelia.zalbemex.modeling.globalresources
 
             ' This is the gravity term. It is negative for upward inclination because the angle is
             ' in radians.
-            p1 = -rhoM * 9.81 * Math.Sin(ang)
+            p1 = -rhoM * GRAVACCELERATION * Math.Sin(ang)
 
             ' For a full circular pipe, wall perimeter over area is 4/D, which turns wall shear
             ' into a pressure gradient.
@@ -83,7 +83,7 @@ Imports edu.obrelia.zalbemex.modeling.globalresources
     ''' in-situ velocity. The root is where the gas outruns the liquid by vd*sin(ang).
     ''' </summary>
     Public Function calcDeltaVel(ByVal Usg As Double, ByVal Usl As Double, ByVal Rl As Double) As Double
-        Dim g = 9.81
+        Dim g = GRAVACCELERATION
         Dim id As Double = mFlowModel.getParamValue(NameList.SECTION_DIAMETER)
         Dim ang As Double = mFlowModel.getParameter(NameList.SECTION_INCLINATION).getDoubleValue() / 180 * Math.PI
         Dim rhoL As Double = mFlowModel.getParameter(NameList.WATER_DENSITY).getDoubleValue()

@@ -845,7 +845,7 @@ Public Class GasLiquidFlow
         ' for the core at its superficial velocity.
         DP1 = 4.0F / idIntoCM * (FL * rhol * Math.Pow((vsl), 2) / 2.0F)
         DP2 = 4.0F / idIntoCM * (FG * rHoGasCore * Math.Pow(VTB, 2) / 2.0F)
-        Ging = (rhol - rHoGasCore) * 9.81 * Math.Sin(SEC_INCLINE)
+        Ging = (rhol - rHoGasCore) * GRAVACCELERATION * Math.Sin(SEC_INCLINE)
         ' XLOG is a Martinelli-type ratio, corrected by the film-to-superficial liquid friction
         ' ratio.
         XLOG = Math.Sqrt(DP1 / DP2 * Math.Pow(1.0F - FE, 2) * f_I2_Type / (FL))
@@ -896,7 +896,7 @@ Public Class GasLiquidFlow
         VlF = VTB * (1.0F - RlLS / Y) + Vm * RlLS / Y
         VGF = VTB + (Vm - VTB) * (1.0F - RlLS) / (1.0F - Y)
 
-        g = 9.81
+        g = GRAVACCELERATION
         rhow = Me.getParameter(NameList.WATER_DENSITY).getDoubleValue()
         rhog = Me.getParameter(NameList.GAS_DENSITY).getDoubleValue()
 
@@ -934,7 +934,7 @@ Public Class GasLiquidFlow
         VLF = VTB * (1.0F - RlLS / Alpht) + Vm * RlLS / Alpht
         VGF = VTB + (Vm - VTB) * (1.0F - RlLS) / (1.0F - Alpht)
 
-        g = 9.81
+        g = GRAVACCELERATION
         rhow = Me.getParameter(NameList.WATER_DENSITY).getDoubleValue()
         rhog = Me.getParameter(NameList.GAS_DENSITY).getDoubleValue()
 
@@ -1034,7 +1034,7 @@ Public Class GasLiquidFlow
 
         rhow = Me.getParameter(NameList.WATER_DENSITY).getDoubleValue()
         rhog = Me.getParameter(NameList.GAS_DENSITY).getDoubleValue()
-        g = 9.81
+        g = GRAVACCELERATION
 
         Sec_INCLINE = Me.getParameter(NameList.SECTION_INCLINATION).getDoubleValue() / 180.0F * Math.PI
         ' Inclinations within the cutoff are treated as exactly horizontal, so the gravity term

@@ -256,11 +256,11 @@ Public MustInherit Class HeatLossModel
       prandt = mu * cp / kc
       If env = 2 Then ' air
         '=(Dia_ID^3)*(Fld_Rho^2)*9.81*(1/Fld_AbsTmpr)*(tempd/Fld_MuL^2)
-        grashof = (diameter ^ 3) * (density ^ 2) * 9.81 * 1 / surrounding * tempd / (mu ^ 2) '' version 2
+        grashof = (diameter ^ 3) * (density ^ 2) * GRAVACCELERATION * 1 / surrounding * tempd / (mu ^ 2) '' version 2
 
       ElseIf env = 0 Then     ' water
         ' For water the expansion coefficient is a quadratic in Celsius.
-        grashof = (diameter ^ 3) * (density ^ 2) * 9.81 * Abs(-0.0000002 * (dCelsiusTemp ^ 2) + 0.00004 * dCelsiusTemp - 0.0001) * tempd / (mu ^ 2)
+        grashof = (diameter ^ 3) * (density ^ 2) * GRAVACCELERATION * Abs(-0.0000002 * (dCelsiusTemp ^ 2) + 0.00004 * dCelsiusTemp - 0.0001) * tempd / (mu ^ 2)
       Else ' soil
         ' Soil has no Grashof form here, so the result is NaN.
         grashof = Double.NaN 'do not know

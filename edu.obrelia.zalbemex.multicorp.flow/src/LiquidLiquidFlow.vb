@@ -491,8 +491,8 @@ Imports edu.obrelia.zalbemex.util.plot
 
         ' fcatchie changed for no inclination
         fd = 2 * cf * mixturedens * velt ^ 3 / secdiam / densitygt / Figurefrac
-        fcatchie1 = 0.375 * cf * densitygt * velt ^ 2 / densitydiff / 9.81 / Math.Cos(secinc / 180 * Math.PI)
-        fcatchie2 = (0.4 * tension / Math.Abs(muwater - muoil) / 9.81 / Math.Abs(Math.Cos(tethass * Math.PI / 180))) ^ (0.5)
+        fcatchie1 = 0.375 * cf * densitygt * velt ^ 2 / densitydiff / GRAVACCELERATION / Math.Cos(secinc / 180 * Math.PI)
+        fcatchie2 = (0.4 * tension / Math.Abs(muwater - muoil) / GRAVACCELERATION / Math.Abs(Math.Cos(tethass * Math.PI / 180))) ^ (0.5)
 
         ' ft is the smaller of the turbulence-limited and settling-limited sizes, both as
         ' fractions of the diameter.
@@ -541,7 +541,7 @@ Imports edu.obrelia.zalbemex.util.plot
         re = velmix * mixturedens * secdiam / visc
         ' This uses (muwater - muoil) without Abs. If the oil is denser, the root is NaN, fr >
         ' 1 is false, and flow is stratified.
-        Dim fr As Double = velmix * Math.Sqrt(muoil / (muwater - muoil) / 9.81 / secdiam)
+        Dim fr As Double = velmix * Math.Sqrt(muoil / (muwater - muoil) / GRAVACCELERATION / secdiam)
 
         If iswc < Me.getPhaseInversion Then
             ' Water-in-oil dispersion also needs turbulent mixture flow (Re > 2100) and fr >
@@ -777,12 +777,12 @@ Imports edu.obrelia.zalbemex.util.plot
         ' DPtotal is the pressure gradient from the water-layer balance alone: wall drag minus
         ' interfacial drag over Aw, plus the hydrostatic term. Upflow (theta > 0) makes it
         ' more negative.
-        Dim momconslw As Double = -rhow * 9.81 * Math.Sin(theta)
+        Dim momconslw As Double = -rhow * GRAVACCELERATION * Math.Sin(theta)
         DPtotal = tauwp + momconslw
 
         'combined momentum balance of both layers
         funcF = TauO * S / Ao + Tauwi * Sw * (1 / Ao + 1 / Aw_simplified) - TauW * p / Aw_simplified + _
-                (rhoo - rhow) * 9.81 * Math.Sin(theta)
+                (rhoo - rhow) * GRAVACCELERATION * Math.Sin(theta)
 
     End Sub
 
@@ -804,7 +804,7 @@ Imports edu.obrelia.zalbemex.util.plot
         Dim visc As Double = Me.getMixtureViscosity
         Dim Re As Double
         Dim fric As Double
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim hydroP As Double
         Dim frictP As Double
         Dim totalDp As Double
@@ -871,7 +871,7 @@ Imports edu.obrelia.zalbemex.util.plot
                 ' This is the wall shear stress from the force balance tau = (-dp/dx -
                 ' rho*g*sin) * D/4. Combined with getPressureDrop it reduces to tau =
                 ' 0.5*f*rho*v^2.
-                m_WallShearStress_WaterLayer = (-m_DPTotal - mix_density * 9.81 * Math.Sin(incang * Math.PI / 180)) * seg_diameter / 4
+                m_WallShearStress_WaterLayer = (-m_DPTotal - mix_density * GRAVACCELERATION * Math.Sin(incang * Math.PI / 180)) * seg_diameter / 4
                 Me.getParameter(NameList.WSS_IN_WATER_LAYER).setValue(m_WallShearStress_WaterLayer)
                 Exit Sub
             End If

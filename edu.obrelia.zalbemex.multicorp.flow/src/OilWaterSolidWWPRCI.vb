@@ -388,7 +388,7 @@ Public Class OilWaterSolidWWPRCI
 			Dim Remix As Double = Um * Dh * rhom / mum
 			Me.getParameter(NameList.OIL_WATER_REYNOLDS_NUMBER).setValue(Remix)
 			' Equal oil and water densities divide by zero here.
-			Dim Fr As Double = Sqrt(rhoo / Abs(rhow - rhoo) / 9.81 / Dh) * Um
+			Dim Fr As Double = Sqrt(rhoo / Abs(rhow - rhoo) / GRAVACCELERATION / Dh) * Um
 			Me.getParameter(NameList.OIL_WATER_FROUDE_NUMBER).setValue(Fr)
 
 			'calculation
@@ -450,7 +450,7 @@ Public Class OilWaterSolidWWPRCI
 		Dim vcri As Double
 		Dim epsilon As Double = 0.95
 		Dim Cd As Double = 1
-		Dim G As Double = 9.81
+		Dim G As Double = GRAVACCELERATION
 		'finding the critical velocity
 		Dim Urms As Double
 		Dim vmin As Double
@@ -577,7 +577,7 @@ Public Class OilWaterSolidWWPRCI
 		'if calculation.. determine
 		If Me.getParameter(NameList.FLOW_PATTERN).getStringValue = Nothing Then
 			'decide flow pattern
-			Dim G As Double = 9.81
+			Dim G As Double = GRAVACCELERATION
 			Dim Dh As Double = Me.getParameter(NameList.SECTION_DIAMETER).getDoubleValue
 			Dim Fr As Double = Sqrt(rhoo / ((rhow - rhoo) * G * Dh * Cos(Beta))) * Um
 			Dim FrLim As Double = 1.25
@@ -812,9 +812,9 @@ Public Class OilWaterSolidWWPRCI
 			FI = 0.0
 		End If
 
-		Dim dw_do As Double = (rhoo - rhow) * 9.81 * Sin(Beta)
+		Dim dw_do As Double = (rhoo - rhow) * GRAVACCELERATION * Sin(Beta)
 		Dim TauIFw As Double = -(TauW * halfAngle - FI * wetCircLimit) / waterArea
-		Dim TauIFo As Double = -(rhow * 9.81 * Sin(Beta))
+		Dim TauIFo As Double = -(rhow * GRAVACCELERATION * Sin(Beta))
 		Dim TauIF As Double = TauIFw + TauIFo
 		' The root finder drives this residual to zero.
 		funcF = TauO * halfAngleb / oilArea + FI * wetCircLimit * (1 / oilArea + 1 / waterArea) - TauW * halfAngle / waterArea + dw_do

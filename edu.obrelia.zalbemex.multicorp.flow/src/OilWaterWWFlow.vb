@@ -514,11 +514,11 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
 
         ' Buoyancy term of the combined balance. It is zero in a horizontal pipe and negative for
         ' upward inclination when water is the heavier phase.
-        Dim gi As Double = (rhoo - rhow) * 9.81 * Math.Sin(inclination)
+        Dim gi As Double = (rhoo - rhow) * GRAVACCELERATION * Math.Sin(inclination)
         ' Water-layer balance: wall shear on s, interfacial shear on si and the weight of water.
         ' Negative values mean pressure falls along the flow.
         Dim DPFrict As Double = -(TauW * s - TauI * si) / aw
-        Dim DPGrav As Double = -rhow * 9.81 * Math.Sin(inclination)
+        Dim DPGrav As Double = -rhow * GRAVACCELERATION * Math.Sin(inclination)
         DPtotal_stratified = DPFrict + DPGrav
 
         ' The oil and water momentum equations with the pressure gradient eliminated between them.
@@ -578,7 +578,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' calculating swaps them for oil-in-water flow.
     ''' </summary>
     Public Function calcPressureDrop2(ByVal Um As Double, ByVal Ews As Double, ByVal IP As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Beta As Double) As Double
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim m As Double
         Dim DPg As Double
         Dim DPm As Double
@@ -736,7 +736,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' runs and 0 is returned. Without a sign change, V1 climbs and the result tends to V3.
     ''' </summary>
     Public Function calcSettlingVel(ByVal d As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Mo As Double, ByVal Bo As Double) As Double
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim Vlo As Double = Math.Sqrt(4 / 3 * d * g * Math.Abs(rhow - rhoo) / rhoo / 1)
         Dim V1 As Double = 0.1 * Vlo
         Dim V3 As Double = 1.3 * (d ^ 2 * Math.Abs(rhow - rhoo) * g / (18 * muo))
@@ -757,7 +757,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' Same search as calcSettlingVel, but with calcDragCoefficient2.
     ''' </summary>
     Public Function calcSettlingVel2(ByVal d As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double) As Double
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim Vlo As Double = Math.Sqrt(4 / 3 * d * g * Math.Abs(rhow - rhoo) / rhoo / 1)
         Dim V1 As Double = 0.1 * Vlo
         Dim V3 As Double = 1.3 * (d ^ 2 * Math.Abs(rhow - rhoo) * g / (18 * muo))
@@ -784,7 +784,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' to IP.
     ''' </summary>
     Public Function calcWaterHoldup(ByVal Um As Double, ByVal Ews As Double, ByVal IP As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double) As Double
-        Dim g As Double = 9.81   'default value for gravity, m/s^2
+        Dim g As Double = GRAVACCELERATION   'default value for gravity, m/s^2
         Dim D As Double = getParamValue(NameList.SECTION_DIAMETER)     ', m
         Dim pr As Double = getParamValue(NameList.PIPE_ROUGHNESS)    ', m
         Dim inclination As Double = getParameter(NameList.SECTION_INCLINATION).getDoubleValue * Math.PI / 180   ', degree -> rad
@@ -852,7 +852,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' every Pi → 0 and Pk → 1, the sum is 6, X = Ew/(1 - Ew), and the result equals Ew.
     ''' </summary>
     Public Function calcWaterConc(ByVal Um As Double, ByVal Ew As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double) As Double
-        Dim g As Double = 9.81   'default value for gravity, m/s^2
+        Dim g As Double = GRAVACCELERATION   'default value for gravity, m/s^2
         Dim Bo As Double = g * muo ^ 4 * Math.Abs(rhow - rhoo) / (rhoo ^ 2 * Sig ^ 3)
         Dim Ust As Double = calcFrictionVel(Um, Ew, rhoo, muo, rhow, D_, Epr)
         Dim E As Double = calcMeanEnergyDis(Um, Ew, rhoo, muo, rhow, D_, Epr)
@@ -979,7 +979,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' same balance with Cd = 1 and the friction velocity in place of Ucr.
     ''' </summary>
     Public Function calcCritDropSizeGravity(ByVal Um As Double, ByVal Ew As Double, ByVal Cb As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double) As Double
-        Dim g As Double = 9.81   'default value for gravity, m/s^2
+        Dim g As Double = GRAVACCELERATION   'default value for gravity, m/s^2
         Dim dcr0 As Double
         Dim dcr As Double
         Dim d1 As Double
@@ -1047,7 +1047,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' maximum.
     ''' </summary>
     Public Function calcDlift(ByVal Um As Double, ByVal Ew As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Theta As Double) As Double
-        Dim g As Double = 9.81   'default value for gravity, m/s^2
+        Dim g As Double = GRAVACCELERATION   'default value for gravity, m/s^2
         Dim Uf As Double = calcFrictionVel(Um, Ew, rhoo, muo, rhow, D_, 0)
         Dim E As Double = calcMeanEnergyDis(Um, Ew, rhoo, muo, rhow, D_, 0)
         Dim d_max As Double = calcMaxDropSize(Sig, rhoo, muo, rhow, muw, E, Ew)
@@ -1078,7 +1078,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' drops stay entrained. It bisects to 0.001 m/s up to SolverUmUpbound.
     ''' </summary>
     Public Function calcCritMixVelTurbulent(ByVal Ews As Double, ByVal IP As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double) As Double
-        Dim g As Double = 9.81   'default value for gravity, m/s^2
+        Dim g As Double = GRAVACCELERATION   'default value for gravity, m/s^2
         Dim CalccritVel As Double
         ' Lower search limits: the Um where Um·sqrt(ρo/(Δρ·g·D)) = 0.67, and the Um where the
         ' mixture Reynolds number is 2100. They match the water-accumulation and laminar tests in
@@ -1129,7 +1129,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' result is floored at the smaller of the two usual lower limits, not the larger.
     ''' </summary>
     Public Function calcCritMixVelLift(ByVal Ews As Double, ByVal IP As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double, ByVal Theta As Double) As Double 'Theta = contactangle between solid surface and oil-water interface
-        Dim g As Double = 9.81   'default value for gravity, m/s^2
+        Dim g As Double = GRAVACCELERATION   'default value for gravity, m/s^2
         Dim Vs_min1 As Double = 0.01
         Dim Vs_max As Double = calcCritMixVelTurbulent(Ews, IP, rhoo, muo, rhow, muw, Sig, Beta, D_, Epr)
         Dim Ew1 As Double
@@ -1170,7 +1170,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' Ewm ≥ IP coalescence test in calculating.
     ''' </summary>
     Public Function calcCritMixVelConc(ByVal Ews As Double, ByVal IP As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double) As Double
-        Dim g As Double = 9.81   'default value for gravity, m/s^2
+        Dim g As Double = GRAVACCELERATION   'default value for gravity, m/s^2
         Dim CalccritVel As Double
         Dim Vs_min1 As Double = 0.67 / Math.Sqrt(rhoo / (Math.Abs(rhow - rhoo)) / g / D_)
         Dim Vs_min2 As Double = 2100 / (rhoo * (1 - Ews) + rhow * Ews) / D_ * calcMixViscosity(Ews, muo)
@@ -1211,7 +1211,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' limit. The Reynolds limit here uses oil viscosity, not mixture viscosity.
     ''' </summary>
     Public Function calcCritMixVelDef(ByVal Ews As Double, ByVal IP As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double) As Double
-        Dim g As Double = 9.81   'default value for gravity, m/s^2
+        Dim g As Double = GRAVACCELERATION   'default value for gravity, m/s^2
         Dim Bo As Double = g * muo ^ 4 * Math.Abs(rhow - rhoo) / (rhoo ^ 2 * Sig ^ 3)
         Dim CalccritVel As Double
         Dim Vs_min1 As Double = 0.67 / Math.Sqrt(rhoo / (Math.Abs(rhow - rhoo)) / g / D_)
@@ -1259,7 +1259,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' 1e-5 m.
     ''' </summary>
     Public Function calcDdef(ByVal dmax As Double, ByVal Ew As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double) As Double
-        Dim g As Double = 9.81   'default value for gravity, m/s^2
+        Dim g As Double = GRAVACCELERATION   'default value for gravity, m/s^2
         Dim Bo As Double = g * muo ^ 4 * Math.Abs(rhow - rhoo) / (rhoo ^ 2 * Sig ^ 3)
         Dim d1 As Double = 0.01 * dmax
         Dim d2 As Double = 0.2 * D_
@@ -1285,7 +1285,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' calculating. The upper bracket is fixed at 5 m/s, not SolverUmUpbound.
     ''' </summary>
     Public Function calcCritMixVelDropSize(ByVal Ews As Double, ByVal IP As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double) As Double
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim Bo As Double = g * muo ^ 4 * Math.Abs(rhow - rhoo) / (rhoo ^ 2 * Sig ^ 3)
         Dim CalccritVel As Double
         Dim Vs_min1 As Double = 0.67 / Math.Sqrt(rhoo / (Math.Abs(rhow - rhoo)) / g / D_)
@@ -1325,7 +1325,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' velocity.
     ''' </summary>
     Public Function calcCritMixVel_WiO(ByVal Ews As Double, ByVal IP As Double) As Double
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim D As Double = getParameter(NameList.SECTION_DIAMETER).getDoubleValue()
         Dim pr As Double = getParameter(NameList.PIPE_ROUGHNESS).getDoubleValue()
         Dim inclination As Double = getParameter(NameList.SECTION_INCLINATION).getDoubleValue * Math.PI / 180
@@ -1369,7 +1369,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     Public Function calcCritMixVel_WiOSemi(ByVal Ews As Double, ByVal IP As Double) As Double
         ' Flow-pattern bound below IP: drop-size and concentration criteria only, without the
         ' wetting mechanisms. The flow map plots it as the semi-dispersed line.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim D As Double = getParameter(NameList.SECTION_DIAMETER).getDoubleValue()
         Dim pr As Double = getParameter(NameList.PIPE_ROUGHNESS).getDoubleValue()
         Dim inclination As Double = getParameter(NameList.SECTION_INCLINATION).getDoubleValue * Math.PI / 180
@@ -1389,7 +1389,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
         ' Oil-in-water bound with the roles swapped: water properties go in the oil slots, 1 - Ews
         ' is the dispersed oil fraction and 1 - IP the matching inversion fraction. This reuses
         ' the water-in-oil routines with oil as the dispersed phase.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim D As Double = getParameter(NameList.SECTION_DIAMETER).getDoubleValue()
         Dim pr As Double = getParameter(NameList.PIPE_ROUGHNESS).getDoubleValue()
         Dim inclination As Double = getParameter(NameList.SECTION_INCLINATION).getDoubleValue * Math.PI / 180
@@ -1430,7 +1430,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
         ' Same swap as calcCritMixVel_OiW, but drop-size and concentration criteria only.
         ' calculating uses it as the lowest Um for dispersed oil-in-water flow, and the flow map
         ' plots it above IP.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim D As Double = getParameter(NameList.SECTION_DIAMETER).getDoubleValue()
         Dim pr As Double = getParameter(NameList.PIPE_ROUGHNESS).getDoubleValue()
         Dim inclination As Double = getParameter(NameList.SECTION_INCLINATION).getDoubleValue * Math.PI / 180
@@ -1487,7 +1487,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
                 ''' Dc calculation for only inverted disperssed flow which covers high viscosity and emulsion viscosity calculation models!
 
                 'Calculates the critical droplet size Dc
-                Dim g As Double = 9.81
+                Dim g As Double = GRAVACCELERATION
                 Dim Bo As Double = g * muo ^ 4 * Math.Abs(rhow - rhoo) / (rhoo ^ 2 * Tsi ^ 3)
                 Dim d0 As Double = dcr ' deterimination of diameter range, default CritDropsize value
                 Dim d_def As Double = 0.1 * d0   'default value for minmum dia of maximum dia
@@ -1591,7 +1591,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
             ' Utp is the mixture Reynolds number and UtpEps is Um·sqrt(ρo/(Δρ·g·D)); they are
             ' tested against 2100 and 0.67 below.
             Dim Utp As Double = aveUm * D * (rhoo * (1 - Ew) + rhow * Ew) / calcMixViscosity(Ew, muo)
-            Dim UtpEps As Double = Math.Sqrt(rhoo / Math.Abs(rhow - rhoo) / 9.81 / D) * aveUm
+            Dim UtpEps As Double = Math.Sqrt(rhoo / Math.Abs(rhow - rhoo) / GRAVACCELERATION / D) * aveUm
             Dim E As Double = calcMeanEnergyDis(aveUm, Ew, rhoo, muo, rhow, D, pr)
             Dim dm As Double = calcMaxDropSize(Tsi, rhoo, muo, rhow, muw, E, Ew)
             getParameter(NameList.MAXIMUM_DROPLET_SIZE).setValue(dm, True, True, False, False)

@@ -883,12 +883,12 @@ Public Class OilWaterWWPRCI
             tauI = 0
         End If
 
-        Dim G As Double = (rhoO - rhoW) * 9.81 * Math.Sin(Beta)
+        Dim G As Double = (rhoO - rhoW) * GRAVACCELERATION * Math.Sin(Beta)
         ' This is the pressure gradient of the water layer: friction on the wetted arc less
         ' the interface term, plus hydrostatic head. For stratified flow it becomes
         ' PRESSURE_GRADIENT, so its sign convention is the reported one.
         Dim DpdxW_f As Double = (-(TauW * Pheta - tauI * PerimW) / AreaW)
-        Dim DpdxW_g As Double = -(rhoW * 9.81 * Math.Sin(Beta))
+        Dim DpdxW_g As Double = -(rhoW * GRAVACCELERATION * Math.Sin(Beta))
         DPtotal_stratified = DpdxW_f + DpdxW_g
         ' The oil and water layer momentum equations are combined so that the common pressure
         ' gradient cancels. funcF is zero at the equilibrium water layer thickness, and the
@@ -972,7 +972,7 @@ Public Class OilWaterWWPRCI
                                 ByVal rhow As Double, ByVal muw As Double, ByVal Beta As Double) As Double
         ' Homogeneous model. Friction is -2*rhoM*f*Um^2/D and gravity is -rhoM*g*sin(Beta).
         ' With rhoM = 900, f = 0.005, Um = 2 and D = 0.1 the friction term is -360 Pa/m.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim DPtotal As Double
         Dim dp_dxf As Double
         Dim dp_dxg As Double
@@ -1172,7 +1172,7 @@ Public Class OilWaterWWPRCI
                                     ByVal Mo As Double, ByVal Bo As Double) As Double
 
         'Solve settling-sweetening_off velocity
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
 
         Dim vt1 As Double = Math.Sqrt(4 / 3 * d * g * Math.Abs(rhow - rhoo) / rhoo / 1)
         Dim v1 As Double = 0.1 * vt1
@@ -1207,7 +1207,7 @@ Public Class OilWaterWWPRCI
     ''' </summary>
     Public Function calcSettlingVel2(ByVal d As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double) As Double
 
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
 
         Dim v1_Initial As Double = d ^ 2 * Math.Abs(rhow - rhoo) * g / (18 * muo)
         Dim v1 As Double = 0.01 * v1_Initial
@@ -1242,7 +1242,7 @@ Public Class OilWaterWWPRCI
     ''' </summary>
     Public Function calcWaterHoldup(ByVal Um As Double, ByVal Ews As Double, ByVal IP As Double, ByVal rhoo As Double, ByVal muo As Double,
                                     ByVal rhow As Double, ByVal muw As Double) As Double
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim D As Double = CDbl(getParamValue(SECTION_DIAMETER))
         Dim Epr As Double = CDbl(getParamValue(PIPE_ROUGHNESS))
         Dim Beta As Double = getParameter(SECTION_INCLINATION).getDoubleValue * Math.PI / 180
@@ -1316,7 +1316,7 @@ Public Class OilWaterWWPRCI
     Public Function calcWaterConc(ByVal Um As Double, ByVal Ew As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double,
                                     ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double) As Double
 
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim Mo As Double = g * muo ^ 4 * Math.Abs(rhow - rhoo) / (rhoo ^ 2 * Sig ^ 3)
         'Solve friction velocity and the mean energy dissipation rate
         Dim UI As Double
@@ -1409,7 +1409,7 @@ Public Class OilWaterWWPRCI
     Public Function calcWaterConcSingle(ByVal Um As Double, ByVal Ew As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double,
                                     ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double) As Double
 
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim UI As Double
         Dim EI As Double
         Dim dmax As Double
@@ -1519,7 +1519,7 @@ Public Class OilWaterWWPRCI
     Public Function calcCritDropSizeGravityBrauner(ByVal Um As Double, ByVal Ew As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double,
                                     ByVal muw As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double) As Double
 
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
 
         If Math.Abs(Beta) > 1.5664330036649106 Then '89.75 degrees
             Beta = 1.5664330036649106
@@ -1537,7 +1537,7 @@ Public Class OilWaterWWPRCI
     ''' </summary>
     Public Function calcCritDropSizeDefBrauner(ByVal Sig As Double, ByVal rhoo As Double, ByVal rhow As Double, ByVal Beta As Double) As Double
 
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
 
         If Math.Abs(Beta) < Math.PI / 4 Then
             Dim Beta2 As Double = Math.Abs(Beta)
@@ -1596,7 +1596,7 @@ Public Class OilWaterWWPRCI
     Public Function calcDlift(ByVal Um As Double, ByVal Ew As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double,
                                     ByVal muw As Double, ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Theta As Double) As Double
 
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
 
         Dim UI As Double
         Dim EI As Double
@@ -1656,7 +1656,7 @@ Public Class OilWaterWWPRCI
     Public Function calcCritMixVelTurbulent(ByVal Ews As Double, ByVal IP As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double,
                                     ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double) As Double
 
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
 
         Dim VT1 As Double 'Assume water_in_oil_complete dispersed phases starts collapsing
         Dim VT2 As Double
@@ -1725,7 +1725,7 @@ Public Class OilWaterWWPRCI
     Public Function calcCritMixVelLift(ByVal Ews As Double, ByVal IP As Double, ByVal rhoo As Double, ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double,
                            ByVal Sig As Double, ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double, ByVal Theta As Double) As Double
 
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
 
         Dim VT1, VT2, VT3, VT4 As Double
         Dim Ewi2, Cwi2 As Double
@@ -1784,7 +1784,7 @@ Public Class OilWaterWWPRCI
                                        ByVal muo As Double, ByVal rhow As Double, ByVal muw As Double, ByVal Sig As Double,
                                        ByVal Beta As Double, ByVal D_ As Double, ByVal Epr As Double) As Double
 
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
 
         Dim VT1 As Double 'Assume water_in_oil_complete dispersed phases starts collapsing
         Dim VT2 As Double
@@ -1853,7 +1853,7 @@ Public Class OilWaterWWPRCI
         ' Bisection for the mixture velocity at which the largest drop's settling Reynolds
         ' number times Mo^(1/6) equals 7. That is the same threshold calcDragCoefficient uses
         ' for deformed drops. Without a crossing the result approaches SolverUmUpbound.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim Mo As Double = g * muo ^ 4 * Math.Abs(rhow - rhoo) / (rhoo ^ 2 * Sig ^ 3)
 
         Dim Vd1 As Double 'Assume water_in_oil_complete dispersed phases starts collapsing
@@ -1932,7 +1932,7 @@ Public Class OilWaterWWPRCI
 
         ' Bisection for the drop size at which the settling Reynolds number times Mo^(1/6)
         ' equals 7, bracketed by 0.01*dmax and 0.2*D_. Ew and Beta are not read.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim Mo As Double = g * muo ^ 4 * Math.Abs(rhow - rhoo) / (rhoo ^ 2 * Sig ^ 3)
         Dim d1 As Double = 0.01 * dmax
         Dim d9 As Double = 0.2 * D_
@@ -1980,7 +1980,7 @@ Public Class OilWaterWWPRCI
 
         ' Bisection for the mixture velocity at which dmax shrinks to 0.2*D. The bracket is
         ' max(VT1, VT2) to 5 m/s. Without a crossing the result approaches the lower end.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
 
         Dim Mo As Double = g * muo ^ 4 * Math.Abs(rhow - rhoo) / (rhoo ^ 2 * Sig ^ 3)
 
@@ -2047,7 +2047,7 @@ Public Class OilWaterWWPRCI
         ' only applies below the churn inclination, and the result is floored at the drop-size
         ' velocity. The final Max keeps the result at or above both the drop-size and
         ' concentration velocities.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim D_ As Double = getParameter(SECTION_DIAMETER).getDoubleValue
         Dim Epr As Double = getParameter(PIPE_ROUGHNESS).getDoubleValue
         Dim Beta As Double = getParameter(SECTION_INCLINATION).getDoubleValue * Math.PI / 180
@@ -2104,7 +2104,7 @@ Public Class OilWaterWWPRCI
     ''' <returns> Um (m/s), Critical mixture velocity at which oil_in_water phases from and completely dispersed to water_in_oil pattern</returns>
     Public Function calcCritMixVel_WiOSemi(ByVal Ews As Double, ByVal IP As Double) As Double
 
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim D_ As Double = getParameter(SECTION_DIAMETER).getDoubleValue
         Dim Epr As Double = getParameter(PIPE_ROUGHNESS).getDoubleValue
         Dim Beta As Double = getParameter(SECTION_INCLINATION).getDoubleValue * Math.PI / 180
@@ -2132,7 +2132,7 @@ Public Class OilWaterWWPRCI
         ' The oil-in-water side reuses the water-in-oil functions with the phases swapped:
         ' dispersed fraction 1 - Ews, inversion point 1 - IP, and water properties in the oil
         ' slots. For example, Ews = 0.7 and IP = 0.4 become 0.3 and 0.6.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim D_ As Double = getParameter(SECTION_DIAMETER).getDoubleValue
         Dim Epr As Double = getParameter(PIPE_ROUGHNESS).getDoubleValue
         Dim Beta As Double = getParameter(SECTION_INCLINATION).getDoubleValue * Math.PI / 180
@@ -2175,7 +2175,7 @@ Public Class OilWaterWWPRCI
 
         ' The same phase swap as calcCritMixVel_OiW, keeping only the drop-size and
         ' concentration bounds.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim D_ As Double = getParameter(SECTION_DIAMETER).getDoubleValue
         Dim Epr As Double = getParameter(PIPE_ROUGHNESS).getDoubleValue
         Dim Beta As Double = getParameter(SECTION_INCLINATION).getDoubleValue * Math.PI / 180
@@ -2244,7 +2244,7 @@ Public Class OilWaterWWPRCI
                 'the equation in the turbulent inversion model does not require that oil velocity
                 'be checked to make sure the flowrate not collapsing.
                 'Calculate the max droplet size
-                Dim g As Double = 9.81
+                Dim g As Double = GRAVACCELERATION
                 Dim Mo As Double = g * muo ^ 4 * Math.Abs(rhow - rhoo) / (rhoo ^ 2 * Sig ^ 3)
                 Dim d9 As Double = dplast
                 Dim d1 As Double = 0.1 * dplast
@@ -2359,8 +2359,8 @@ Public Class OilWaterWWPRCI
             ' frM = Um*sqrt(rhoo/(|rhow - rhoo|*g*D)). With Um = 1 m/s, rhoo = 850, rhow =
             ' 1000 and D = 0.1 m this is about 2.40. frIP also divides by cos(Beta), so it
             ' grows with inclination.
-            Dim frM As Double = Math.Sqrt(rhoo / Math.Abs(rhow - rhoo) / 9.81 / D) * Um
-            Dim frIP As Double = Math.Sqrt(rhoo / Math.Abs(rhow - rhoo) / 9.81 / D / Math.Cos(Beta)) * Um
+            Dim frM As Double = Math.Sqrt(rhoo / Math.Abs(rhow - rhoo) / GRAVACCELERATION / D) * Um
+            Dim frIP As Double = Math.Sqrt(rhoo / Math.Abs(rhow - rhoo) / GRAVACCELERATION / D / Math.Cos(Beta)) * Um
 
             'Note that froude number is the only dimensionless
             'value applicable to all two-phase flow
@@ -2548,7 +2548,7 @@ Public Class OilWaterWWPRCI
         ' On the water-continuous side, the effective viscosity treats oil fraction 1 - Ews as
         ' dispersed in water.
         Dim reMixok As Double = Um * D * (rhoo * (1 - Ews) + rhow * Ews) / calcMixViscosity(1 - Ews, muw)
-        Dim frIP As Double = Math.Sqrt(rhoo / Math.Abs(rhow - rhoo) / 9.81 / D / Math.Cos(Beta)) * Um
+        Dim frIP As Double = Math.Sqrt(rhoo / Math.Abs(rhow - rhoo) / GRAVACCELERATION / D / Math.Cos(Beta)) * Um
 
         Dim AD_water As Double = calcMeanEnergyDis(Um, Ews, rhoo, muo, rhow, D, Epr) 'Equation 11_15
 
@@ -2830,7 +2830,7 @@ Public Class OilWaterWWPRCI
         ' the ones that drove the classification.
         Dim [Rem] As Double = Um * D * (rhoo * (1 - Ews) + rhow * Ews) / calcMixViscosity(Ews, muo)
         getParameter(OIL_WATER_REYNOLDS_NUMBER).setValue([Rem], True, True, False, False)
-        Dim Frem As Double = Math.Sqrt(rhoo / Math.Abs(rhow - rhoo) / 9.81 / D) * Um
+        Dim Frem As Double = Math.Sqrt(rhoo / Math.Abs(rhow - rhoo) / GRAVACCELERATION / D) * Um
         getParameter(OIL_WATER_FROUDE_NUMBER).setValue(Frem, True, True, False, False)
 
 

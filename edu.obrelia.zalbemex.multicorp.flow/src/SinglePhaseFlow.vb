@@ -137,7 +137,7 @@ Public Class SinglePhaseFlow
         Fw = calcFrictionFactor(NReWater)
         ' Inclination is in degrees. Upward flow gives a negative gradient; e.g. 10 degrees
         ' gives about -1703 Pa/m for water.
-        DPgravity = -Den_Water * 9.81 * Sin(beta * PI / 180)
+        DPgravity = -Den_Water * GRAVACCELERATION * Sin(beta * PI / 180)
         ' This equals -4 tau / D with the tau set in CalSingleWallShear; e.g. f = 0.005, 1000
         ' kg/m^3, 1 m/s and 0.1 m give -100 Pa/m.
         DPfriction = -2 * Fw * Den_Water * vsw ^ 2 / Dm

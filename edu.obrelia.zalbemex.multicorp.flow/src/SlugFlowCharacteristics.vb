@@ -48,7 +48,7 @@ Public Class SlugFlowCharacteristics : Inherits GasLiquidFlowCharacteristics
         Try
             Dim C0, DPgrav, DPfrict, DPfilm, VSM, Vtb, Vbub, ReSlug, ReSF, CLK, RLK, RlF, aF, VlF, Vg, Vm, Vl, Betalf As Double
             Dim DenSlug, VisSlug, fSlug, fSF, AlF, Dfsf, hLnorm, hLnormVert As Double
-            Dim g As Double = 9.81 ' acceleration due to gravity, m/s^2
+            Dim g As Double = GRAVACCELERATION ' acceleration due to gravity, m/s^2
             Dim vsl As Double = mFlowModel.getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue ' INPUT superficial liquid velocity, m/s
             Dim vsg As Double = mFlowModel.getParameter(NameList.SUPERFICIAL_GAS_VELOCITY).getDoubleValue ' INPUT superficial gas velocity, m/s
             Dim beta As Double = mFlowModel.getParameter(NameList.SECTION_INCLINATION).getDoubleValue ' INPUT inclination angle, degrees

@@ -110,7 +110,7 @@ Public Class StratifiedFlowCharacteristics
 
             ' Gravity uses gas density only, and upward inclination gives a negative term.
             ' Example: rhog = 50 at 10 degrees gives about -85.2.
-            DPg = -rhog * 9.81 * Sin(incli)
+            DPg = -rhog * GRAVACCELERATION * Sin(incli)
 
             m_DPtotal = DPg + DPs
 

@@ -96,7 +96,7 @@ Imports System.Math
         Dim ATotal As Double
         ATotal = PI * D ^ 2 / 4
 
-        Vsg = (1 + X) / 2 * Math.Sqrt((rhoL - rhoG) * 9.81 * AG * Math.Cos(incli) / (rhoG * SI))
+        Vsg = (1 + X) / 2 * Math.Sqrt((rhoL - rhoG) * GRAVACCELERATION * AG * Math.Cos(incli) / (rhoG * SI))
         Return AG / ATotal * Vsg
     End Function
 
@@ -123,7 +123,7 @@ Imports System.Math
         Dim ATotal As Double
         ATotal = PI * D ^ 2 / 4
 
-        Vsgx = (1 + X) / 2 * Math.Sqrt((rhoL - rhoG) * 9.81 * AG * Math.Cos(incli) / (rhoG * SI))
+        Vsgx = (1 + X) / 2 * Math.Sqrt((rhoL - rhoG) * GRAVACCELERATION * AG * Math.Cos(incli) / (rhoG * SI))
         Return ATotal / AG * Vsg - Vsgx
     End Function
 

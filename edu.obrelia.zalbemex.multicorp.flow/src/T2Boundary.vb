@@ -85,14 +85,14 @@ Private Function getVsl(ByVal X As Double) As Double
 
     Dim alpha As Double = 1
     ' With alpha = 1 the exponent 1/(2 - alpha) below is 1, so VSLtt scales linearly with Xtt.
-    Xtt = (tempHL / nl) ^ alpha * (9.81 * D / Retp) * ((1 + X) / 2) * Math.Cos(theta)
+    Xtt = (tempHL / nl) ^ alpha * (GRAVACCELERATION * D / Retp) * ((1 + X) / 2) * Math.Cos(theta)
     VSLtt = AL / AREA * (Xtt) ^ (1 / (2 - alpha))
 
     f = 0.046
     n = 0.2
 
     ' With n = 0.2 the exponent 1/(2 - n) is 1/1.8, about 0.556.
-    Relx = (tempHL / nl) ^ n * (9.81 * D / f) * ((1 + X) / 2) * Math.Cos(theta)
+    Relx = (tempHL / nl) ^ n * (GRAVACCELERATION * D / f) * ((1 + X) / 2) * Math.Cos(theta)
     VSLtsp = AL / AREA * (Relx) ^ (1 / (2 - n))
 
     Vtl = VSLtt * D / nl

@@ -88,7 +88,7 @@ Private Function getVsg(ByVal vsl As Double, ByVal X As Double)
     ' The last divisor (AREA/AL)*vsl is the in-situ liquid velocity. The square root of the
     ' whole term is the in-situ gas velocity, and multiplying by the gas area fraction turns
     ' it back into a superficial one.
-    term = ((4 * nl * (rhol - rhog) * 9.81 * Math.Cos(theta)) / (rhol * f * rhog)) / ((AREA / AL) * vsl)
+    term = ((4 * nl * (rhol - rhog) * GRAVACCELERATION * Math.Cos(theta)) / (rhol * f * rhog)) / ((AREA / AL) * vsl)
 
     la = term ^ 0.5
 

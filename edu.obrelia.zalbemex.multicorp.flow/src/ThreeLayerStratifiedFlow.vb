@@ -136,11 +136,11 @@ Imports edu.obrelia.zalbemex.modeling.basemodel
 
 		' Funcao F
 		funcF = tauG * SG / AG - tauo * SW / AW + tauI1 * SI1 * (1 / AW + 1 / AG) _
-					- tauI * SI / AW + (RhoG - RhoO) * 9.81 * Math.Sin(Inc * Math.PI / 180)
+					- tauI * SI / AW + (RhoG - RhoO) * GRAVACCELERATION * Math.Sin(Inc * Math.PI / 180)
 
 		' Funcao G
 		funcG = tauo * SW / AW - TauW * SO / AO + tauI * SI * (1 / AW + 1 / AO) _
-					- tauI1 * SI1 / AW + (RhoO - RhoW) * 9.81 * Math.Sin(Inc * Math.PI / 180)
+					- tauI1 * SI1 / AW + (RhoO - RhoW) * GRAVACCELERATION * Math.Sin(Inc * Math.PI / 180)
 
 		' Calculo diametro hidraulico do liquido
 		Dhl = cw

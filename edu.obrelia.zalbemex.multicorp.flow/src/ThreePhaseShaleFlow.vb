@@ -272,7 +272,7 @@ Public Class ThreePhaseShaleFlow
         ' Example: oil 800 and water 1000 kg/m3, Dh = 0.05 m and Ul = 1 m/s give
         ' Sqrt(800/200/9.81/0.05) * 1 ≈ 2.86. Equal densities divide by zero and give
         ' Infinity, which passes the < 1 test.
-        Dim WeberNo As Double = Math.Sqrt(OilDensity / Math.Abs(Waterdensity - OilDensity) / 9.81 / Dh) * Ul
+        Dim WeberNo As Double = Math.Sqrt(OilDensity / Math.Abs(Waterdensity - OilDensity) / GRAVACCELERATION / Dh) * Ul
 
         If WeberNo < 1.0 Then
             calcWaterConcPlus = 1.0
@@ -344,7 +344,7 @@ Public Class ThreePhaseShaleFlow
             calcCritDropSizeGravity = dmax
         Else
 
-            Dim g As Double = 9.81
+            Dim g As Double = GRAVACCELERATION
             Dim OilDensity As Double = getParameter(OIL_DENSITY).getDoubleValue
             Dim WaterDensity As Double = getParameter(WATER_DENSITY).getDoubleValue
             Dim inclination As Double = getParameter(SECTION_INCLINATION).getDoubleValue * Math.PI / 180.0
@@ -363,7 +363,7 @@ Public Class ThreePhaseShaleFlow
         If hLK / dmax <= 3.0 Then
             calcCritDropSizeDef = dmax
         Else
-            Dim g As Double = 9.81
+            Dim g As Double = GRAVACCELERATION
             Dim OilDensity As Double = getParameter(OIL_DENSITY).getDoubleValue
             Dim WaterDensity As Double = getParameter(WATER_DENSITY).getDoubleValue
             Dim inclination As Double = getParameter(SECTION_INCLINATION).getDoubleValue * Math.PI / 180.0
@@ -447,7 +447,7 @@ Public Class ThreePhaseShaleFlow
     ''' this takes 9 halvings.
     ''' </summary>
     Public Function calcCritDropSizeLift(ByVal dmax As Double, ByVal Ufric As Double) As Double
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim Tension1 As Double = getParameter(OIL_WATER_INTERFACIAL_TENSION).getDoubleValue
         Dim OilDensity As Double = getParameter(OIL_DENSITY).getDoubleValue
         Dim WaterDensity As Double = getParameter(WATER_DENSITY).getDoubleValue
@@ -794,7 +794,7 @@ Public Class ThreePhaseShaleFlow
             Dim ReynoldsNo As Double = mGasWaterModel.getParameter(NameList.WATER_DENSITY).getDoubleValue * Ul * Dh / mGasWaterModel.getParameter(NameList.WATER_VISCOSITY).getDoubleValue
             Dim OilDensity As Double = getParameter(NameList.OIL_DENSITY).getDoubleValue
             Dim Waterdensity As Double = getParameter(NameList.WATER_DENSITY).getDoubleValue
-            Dim WeberNo As Double = Math.Sqrt(OilDensity / Math.Abs(Waterdensity - OilDensity) / 9.81 / Dh) * Ul
+            Dim WeberNo As Double = Math.Sqrt(OilDensity / Math.Abs(Waterdensity - OilDensity) / GRAVACCELERATION / Dh) * Ul
 
             ' Checks run in order and any match gives water wetting. Oil wetting results only
             ' when all screens pass and Dcrit exceeds Dmax.
@@ -1234,7 +1234,7 @@ Public Class ThreePhaseShaleFlow
             ' Dmean is a fixed fraction of Dmax. With CD = 3.5, Dd = 1.75^3.5 ≈ 7.09, so Dmean
             ' = Dmax * (0.693 / 7.09)^(1/3.5) ≈ 0.515 * Dmax.
             Dmean = Dmax * (Math.Log(1 / 2) / (-Dd)) ^ (1 / CD)
-            Dim g As Double = 9.81
+            Dim g As Double = GRAVACCELERATION
             Dim b1 As Double = g * Poil ^ 4 * Math.Abs(Waterdensity - OilDensity) / (OilDensity ^ 2 * Tension1 ^ 3)
             Dim b2 As Double = g * Dmean ^ 2 * Math.Abs(Waterdensity - OilDensity) / Tension1
             Dim Vsj As Double = mWaterOilModel.calcSettlingVel(Dmean, OilDensity, Poil, Waterdensity, Pwater, b1, b2)

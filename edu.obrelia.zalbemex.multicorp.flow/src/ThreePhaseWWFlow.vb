@@ -281,7 +281,7 @@ Public Class ThreePhaseWWFlow : Inherits AbstractGasFlowModel : Implements Solva
         ' This is a Froude number on the hydraulic liquid diameter; equal oil and water
         ' densities divide by zero. Example: oil 800 and water 1000 kg/m3, D 0.05 m and 1 m/s
         ' give about 2.86.
-        Dim Fr = Sqrt(rhoDisc / Abs(rhoCont - rhoDisc) / 9.81 / D) * Usldl
+        Dim Fr = Sqrt(rhoDisc / Abs(rhoCont - rhoDisc) / GRAVACCELERATION / D) * Usldl
         'Check condition for water layer velocity 
         If Fr < 1 Then 'If Froude number is less than 1 all water should be accumulated in the pipe
             ' Cp of 1 treats the near-wall liquid as all water; each of these early returns
@@ -349,7 +349,7 @@ Public Class ThreePhaseWWFlow : Inherits AbstractGasFlowModel : Implements Solva
         'Otherwise dmaxK>hLk>=3dmax --> calculate dmaxK iteratively 
 
         'Calculate the initial  dmaxK  based on conditions as in calcDisperPhaseCoeff algorithm
-        g = 9.81
+        g = GRAVACCELERATION
         rhoO = Me.getParameter(NameList.OIL_DENSITY).getDoubleValue
         rhoW = Me.getParameter(NameList.WATER_DENSITY).getDoubleValue
         mrK = Me.getParameter(NameList.OIL_VISCOSITY).getDoubleValue
@@ -473,7 +473,7 @@ Public Class ThreePhaseWWFlow : Inherits AbstractGasFlowModel : Implements Solva
         Dim g, sigmaalK, rhoO, rhoW, mrO, mrW, thetaK, Thetaradians, phroD, ypsliftD, ErrorD, Fgdif, pdif, fa, ya, yb, xc As Double
 
 
-        g = 9.81
+        g = GRAVACCELERATION
         sigmaalK = Me.getParameter(NameList.OIL_WATER_INTERFACIAL_TENSION).getDoubleValue
         rhoO = Me.getParameter(NameList.OIL_DENSITY).getDoubleValue
         rhoW = Me.getParameter(NameList.WATER_DENSITY).getDoubleValue
@@ -735,7 +735,7 @@ Public Class ThreePhaseWWFlow : Inherits AbstractGasFlowModel : Implements Solva
         Dim rhoO = Me.getParameter(NameList.OIL_DENSITY).getDoubleValue
         Dim rhoW = Me.getParameter(NameList.WATER_DENSITY).getDoubleValue
         Dim Fr As Double
-        Fr = Sqrt(rhoO / Abs(rhoW - rhoO) / 9.81 / D) * Usldl
+        Fr = Sqrt(rhoO / Abs(rhoW - rhoO) / GRAVACCELERATION / D) * Usldl
 
         'check conditions for phase wetting
         'Water droplet deposition
@@ -1178,8 +1178,8 @@ Public Class ThreePhaseWWFlow : Inherits AbstractGasFlowModel : Implements Solva
             ' R is the same as in calcCritDropSizeGravity, about 0.51 times maxD; its settling
             ' velocity Ur is used as Us in the profile.
             Dim R As Double = maxD * Pow(-Log(0.5) / K, 1 / mLamda)
-            Dim Ug0 = 9.81 * Pow(mrO, 4) * Abs(rhoW - rhoO) / (Pow(rhoO, 2) * Pow(sigmalo, 3))
-            Dim D0 = 9.81 * Pow(R, 2) * Abs(rhoW - rhoO) / sigmalo
+            Dim Ug0 = GRAVACCELERATION * Pow(mrO, 4) * Abs(rhoW - rhoO) / (Pow(rhoO, 2) * Pow(sigmalo, 3))
+            Dim D0 = GRAVACCELERATION * Pow(R, 2) * Abs(rhoW - rhoO) / sigmalo
             Dim Ur = mWaterOilModel.calcSettlingVel(R, rhoO, mrO, rhoW, mrW, Ug0, D0)
             Return calcWaterDistribution(Ur, maxD, Ustausc, hLk, Aedk, cp)
         ElseIf inputName = "Dcrit" Then

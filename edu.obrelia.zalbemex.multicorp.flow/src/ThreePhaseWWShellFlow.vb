@@ -392,7 +392,7 @@ Public Class ThreePhaseWWShellFlow
             ' dmaxK)^3.5). The factor is about 0.515, so dmaxK = 1 mm gives dm of about 0.51
             ' mm.
             Dim dm As Double = dmaxK * (Math.Log(0.5) / -ndm1) ^ (1 / ndm)
-            Const g As Double = 9.81
+            Const g As Double = GRAVACCELERATION
             Dim X1 As Double = g * dm ^ 2 * Math.Abs(watDensity - oilDensity) / sig
             Dim X2 As Double = g * oilVisco ^ 4 * Math.Abs(watDensity - oilDensity) / (oilDensity ^ 2 * sig ^ 3)
             Dim wSBotKwave As Double = Me.mWaterOilModel.calcSettlingVel(dm, oilDensity, oilVisco, watDensity, watervisco, X2, X1)
@@ -576,7 +576,7 @@ Public Class ThreePhaseWWShellFlow
         If hLK / dmax <= 3 Then
             dcg = dmax
         Else
-            Dim g As Double = 9.81
+            Dim g As Double = GRAVACCELERATION
             Dim oilDensity As Double = Me.getParameter(NameList.OIL_DENSITY).getDoubleValue
             Dim waterDensity As Double = Me.getParameter(NameList.WATER_DENSITY).getDoubleValue
             Dim oilVisco As Double = Me.getParameter(NameList.OIL_VISCOSITY).getDoubleValue
@@ -649,7 +649,7 @@ Public Class ThreePhaseWWShellFlow
         ' Sigma * sin^2 of the contact angle. It is found by bisection between 0.005 * dmax
         ' and dmax and capped at dmax. calcPhaseWetting calls it only for contact angles above
         ' 90 degrees.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim Sigma As Double = Me.getParameter(NameList.OIL_WATER_INTERFACIAL_TENSION).getDoubleValue
         Dim oilDensity As Double = Me.getParameter(NameList.OIL_DENSITY).getDoubleValue
         Dim waterDensity As Double = Me.getParameter(NameList.WATER_DENSITY).getDoubleValue
@@ -779,7 +779,7 @@ Public Class ThreePhaseWWShellFlow
             ' Froude-type ratio VLw * Sqrt(oilDensity / (drho * g * dhe)). Densities 800 and
             ' 1000 with dhe = 0.1 and VLw = 1 give about 2.02, so this test does not classify
             ' accumulation.
-            Dim FrAc As Double = Math.Sqrt(oilDensity / Math.Abs(waterDensity - oilDensity) / 9.81 / dhe) * VLw
+            Dim FrAc As Double = Math.Sqrt(oilDensity / Math.Abs(waterDensity - oilDensity) / GRAVACCELERATION / dhe) * VLw
             If FrAc < 1 Then
                 Me.getParameter(NameList.WETTING_PHASE).setValue(NameList.PHASE_WETTING_WATERWETTING, True, True, False, False)
                 Me.getParameter(NameList.PHASE_WETTING_MECHANISM).setValue(NameList.PW_MECHANISM_WATER_ACCUMULATION, True, True, False, False)
@@ -1074,7 +1074,7 @@ Public Class ThreePhaseWWShellFlow
             Dim ndm As Double = 3.5
             Dim ntt As Double = 1.75 ^ ndm
             Dim dm As Double = dmaxK * (Math.Log(0.5) / -ntt) ^ (1 / ndm)
-            Dim g As Double = 9.81
+            Dim g As Double = GRAVACCELERATION
             Dim X2 As Double = g * Math.Pow(oilVisco, 4) * Math.Abs(waterDensity - oilDensity) / (Math.Pow(oilDensity, 2) * Math.Pow(CfTG, 3))
             Dim X1 As Double = g * Math.Pow(dm, 2) * Math.Abs(waterDensity - oilDensity) / CfTG
             Dim wst As Double = Me.mWaterOilModel.calcSettlingVel(dm, oilDensity, oilVisco, waterDensity, watVisco, X2, X1)

@@ -157,7 +157,7 @@ Public Class WetCO2FlowModel
         fricFactor = MyBase.calcFrictionFactor(reynoldsNumber)
 
         ''calc fric and grav pressure drop
-        grav = -waterDen * 9.81 * Math.Sin(sectionInclinationAngle * Math.PI / 180)
+        grav = -waterDen * GRAVACCELERATION * Math.Sin(sectionInclinationAngle * Math.PI / 180)
         ' This is the Fanning form, so the friction factor here has to be a Fanning factor, not
         ' Darcy.
         fric = -2 * fricFactor * waterDen * (superficialVelocity ^ 2) / pipeDiameter
