@@ -115,7 +115,7 @@ Public Class CalculateNode
         ' mModel must be set here. The constructor accepts Nothing, but this line would then
         ' throw.
         If mModel.CurrentState = basemodel.AbstractModel.ModelState.Locked Then
-            setState(0)
+            setState(basemodel.AbstractModel.ModelState.Locked)
         ElseIf mModel.IsCalculationDone = False Then
             setState(basemodel.AbstractModel.ModelState.InProgress)
         Else

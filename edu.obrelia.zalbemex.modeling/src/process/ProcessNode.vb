@@ -105,8 +105,8 @@ Public Class ProcessNode
     End Function
 
     ''' <summary>
-    ''' The tooltip is the given name or the current Text, plus a phrase for the state. States 3 and
-    ''' 4 get no phrase.
+    ''' The tooltip is the given name or the current Text, plus a phrase for the state. Running and
+    ''' Paused get no phrase.
     ''' </summary>
     Public Sub setToolTipText(Optional NodeName As String = Nothing)
         If NodeName Is Nothing Then
@@ -119,10 +119,10 @@ Public Class ProcessNode
                 Me.ToolTipText = Me.ToolTipText & " is done"
             Case basemodel.AbstractModel.ModelState.InProgress
                 Me.ToolTipText = Me.ToolTipText & " is in progress"
-            Case 0
+            Case basemodel.AbstractModel.ModelState.Locked
                 Me.ToolTipText = Me.ToolTipText & " is locked"
-            Case 3, 4
-            Case 5
+            Case basemodel.AbstractModel.ModelState.Running, basemodel.AbstractModel.ModelState.Paused
+            Case basemodel.AbstractModel.ModelState.NotApplicable
                 Me.ToolTipText = Me.ToolTipText & " is not required"
         End Select
 

@@ -23,14 +23,14 @@ Namespace process
         ''' </summary>
         Public Overrides Sub buildSubProcs()
             mSelectPHTYpe = New ProcessNode("Select pH type")
-            mSelectPHTYpe.setState(2)
+            mSelectPHTYpe.setState(AbstractModel.ModelState.Done)
 
             mInputs = New ProcessNode("Inputs")
-            mInputs.setState(2)
+            mInputs.setState(AbstractModel.ModelState.Done)
 
 
             mCalculate = New CalculateNode(mModel, "Calculate")
-            mCalculate.setState(1)
+            mCalculate.setState(AbstractModel.ModelState.InProgress)
 
             Nodes.Add(mSelectPHTYpe)
             Nodes.Add(mInputs)

@@ -21,7 +21,7 @@ Namespace process
 
         Public Overrides Sub buildSubProcs()
             mInputs = New ModelNode(mModel, "Inputs")
-            mInputs.setState(2)
+            mInputs.setState(AbstractModel.ModelState.Done)
 
             mCalculate = New ModelNode(mModel, "Calculate")
             mCalculate.setState(mCorrosionCase.CurrentState)

@@ -23,7 +23,7 @@ Namespace process
         Public Overrides Sub buildSubProcs()
             mSection = New ModelNode(mModel, "Add Section")
             mInput = New ModelNode(mModel, "Inputs")
-            mInput.setState(2)
+            mInput.setState(AbstractModel.ModelState.Done)
 
             mCalculate = New CalculateNode(mModel, "Calculate")
 

@@ -32,7 +32,7 @@ Public Class SimulationProcNode
         mSetOutput = New ProcessNode("Output Options")
         mSetInput = New ProcessNode("Inputs")
         ' Inputs gets its marker only here; identifyNodeState never changes it.
-        mSetInput.setState(2)
+        mSetInput.setState(modeling.basemodel.AbstractModel.ModelState.Done)
 
         mRunSimulation = New ProcessNode("Run")
         Me.Nodes.Add(mSetParameters)
@@ -87,7 +87,7 @@ Public Class SimulationProcNode
         If mModel.CurrentState = 0 Then
             mRunSimulation.setState(mModel.CurrentState)
         ElseIf oState = 1 Or pState = 1 Then
-            mRunSimulation.setState(0)
+            mRunSimulation.setState(modeling.basemodel.AbstractModel.ModelState.Locked)
         Else
             mRunSimulation.setState(CInt(simModel.SimulationState))
         End If
