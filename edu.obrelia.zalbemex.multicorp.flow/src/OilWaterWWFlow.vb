@@ -125,10 +125,10 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' </summary>
     Private Sub syncVelocityRelateParameters()
         Select Case (getParameter(NameList.VELOCITY_INPUT_TYPE).getIntegerValue())
-            Case 1  ' WOR + Um -> Uso + Usw
+            Case VelTypes.MIXTURE_VEL  ' WOR + Um -> Uso + Usw
                 getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).setValue(getParameter(NameList.MIXTURE_VELOCITY).getDoubleValue * getParameter(NameList.WATER_CUT).getDoubleValue, True, True, False, False)
                 getParameter(NameList.SUPERFICIAL_OIL_VELOCITY).setValue(getParameter(NameList.MIXTURE_VELOCITY).getDoubleValue * (1 - getParameter(NameList.WATER_CUT).getDoubleValue), True, True, False, False)
-            Case 0  'Uso + Usw -> WOR + Um
+            Case VelTypes.OIL_WATER_VEL  'Uso + Usw -> WOR + Um
                 getParameter(NameList.WATER_CUT).setValue(getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue / (getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue + getParameter(NameList.SUPERFICIAL_OIL_VELOCITY).getDoubleValue), True, True, False, False)
                 getParameter(NameList.MIXTURE_VELOCITY).setValue(getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue + getParameter(NameList.SUPERFICIAL_OIL_VELOCITY).getDoubleValue, True, True, False, False)
         End Select
@@ -140,9 +140,9 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
     ''' </summary>
     Public Overrides Function getWaterCut() As Double
         Select Case (getParameter(NameList.VELOCITY_INPUT_TYPE).getIntegerValue())
-            Case 1
+            Case VelTypes.MIXTURE_VEL
                 getWaterCut = getParameter(NameList.WATER_CUT).getDoubleValue
-            Case 0
+            Case VelTypes.OIL_WATER_VEL
                 Dim VSW As Double = getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue
                 Dim VSO As Double = getParameter(NameList.SUPERFICIAL_OIL_VELOCITY).getDoubleValue()
                 getWaterCut = VSW / (VSO + VSW)
@@ -151,18 +151,18 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
 
     Public Function getMixtureVelocity() As Double
         Select Case (getParameter(NameList.VELOCITY_INPUT_TYPE).getIntegerValue())
-            Case 1
+            Case VelTypes.MIXTURE_VEL
                 getMixtureVelocity = getParameter(NameList.MIXTURE_VELOCITY).getDoubleValue
-            Case 0
+            Case VelTypes.OIL_WATER_VEL
                 getMixtureVelocity = getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue + getParameter(NameList.SUPERFICIAL_OIL_VELOCITY).getDoubleValue
         End Select
     End Function
 
     Public Overrides Function getSuperficialWaterVelocity() As Double
         Select Case (getParameter(NameList.VELOCITY_INPUT_TYPE).getIntegerValue())
-            Case 1
+            Case VelTypes.MIXTURE_VEL
                 getSuperficialWaterVelocity = getParameter(NameList.MIXTURE_VELOCITY).getDoubleValue * getParameter(NameList.WATER_CUT).getDoubleValue
-            Case 0
+            Case VelTypes.OIL_WATER_VEL
                 getSuperficialWaterVelocity = getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue
 
         End Select
@@ -170,9 +170,9 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
 
     Public Overrides Function getSuperficialOilVelocity() As Double
         Select Case (getParameter(NameList.VELOCITY_INPUT_TYPE).getIntegerValue())
-            Case 1
+            Case VelTypes.MIXTURE_VEL
                 getSuperficialOilVelocity = getParameter(NameList.MIXTURE_VELOCITY).getDoubleValue * (1 - getParameter(NameList.WATER_CUT).getDoubleValue)
-            Case 0
+            Case VelTypes.OIL_WATER_VEL
                 getSuperficialOilVelocity = getParameter(NameList.SUPERFICIAL_OIL_VELOCITY).getDoubleValue
         End Select
     End Function

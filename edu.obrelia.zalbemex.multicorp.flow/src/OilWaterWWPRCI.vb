@@ -170,10 +170,10 @@ Public Class OilWaterWWPRCI
     Private Sub syncVelocityRelateParameters()
 
         Select Case getParameter(VELOCITY_INPUT_TYPE).getIntegerValue
-            Case 1 'mixture velocity and water cut
+            Case VelTypes.MIXTURE_VEL 'mixture velocity and water cut
                 getParameter(SUPERFICIAL_WATER_VELOCITY).setValue(getParameter(MIXTURE_VELOCITY).getDoubleValue * getParameter(WATER_CUT).getDoubleValue, True, True, False, False)
                 getParameter(SUPERFICIAL_OIL_VELOCITY).setValue(getParameter(MIXTURE_VELOCITY).getDoubleValue * (1 - getParameter(WATER_CUT).getDoubleValue), True, True, False, False)
-            Case 0 'superficial velocities
+            Case VelTypes.OIL_WATER_VEL 'superficial velocities
                 getParameter(WATER_CUT).setValue(getParameter(SUPERFICIAL_WATER_VELOCITY).getDoubleValue / (getParameter(SUPERFICIAL_WATER_VELOCITY).getDoubleValue + getParameter(SUPERFICIAL_OIL_VELOCITY).getDoubleValue), True, True, False, False)
                 getParameter(MIXTURE_VELOCITY).setValue(getParameter(SUPERFICIAL_WATER_VELOCITY).getDoubleValue + getParameter(SUPERFICIAL_OIL_VELOCITY).getDoubleValue, True, True, False, False)
         End Select
@@ -186,9 +186,9 @@ Public Class OilWaterWWPRCI
     Public Overrides Function getWaterCut() As Double
         Dim result As Double
         Select Case getParameter(VELOCITY_INPUT_TYPE).getIntegerValue
-            Case 1 'mixture velocity and water cut
+            Case VelTypes.MIXTURE_VEL 'mixture velocity and water cut
                 result = getParameter(WATER_CUT).getDoubleValue
-            Case 0 'superficial velocities
+            Case VelTypes.OIL_WATER_VEL 'superficial velocities
                 Dim usv As Double = getParameter(SUPERFICIAL_WATER_VELOCITY).getDoubleValue
                 Dim uso As Double = getParameter(SUPERFICIAL_OIL_VELOCITY).getDoubleValue
                 result = usv / (uso + usv)
@@ -200,9 +200,9 @@ Public Class OilWaterWWPRCI
     Public Function getMixtureVelocity() As Double
         Dim result As Double
         Select Case getParameter(VELOCITY_INPUT_TYPE).getIntegerValue
-            Case 1 'mixture velocity and water cut
+            Case VelTypes.MIXTURE_VEL 'mixture velocity and water cut
                 result = getParameter(MIXTURE_VELOCITY).getDoubleValue
-            Case 0 'superficial velocities
+            Case VelTypes.OIL_WATER_VEL 'superficial velocities
                 result = getParameter(SUPERFICIAL_WATER_VELOCITY).getDoubleValue + getParameter(SUPERFICIAL_OIL_VELOCITY).getDoubleValue
         End Select
 
@@ -216,9 +216,9 @@ Public Class OilWaterWWPRCI
     Public Overrides Function getSuperficialWaterVelocity() As Double
         Dim result As Double
         Select Case getParameter(VELOCITY_INPUT_TYPE).getIntegerValue
-            Case 1 'mixture velocity and water cut
+            Case VelTypes.MIXTURE_VEL 'mixture velocity and water cut
                 result = getParameter(MIXTURE_VELOCITY).getDoubleValue * getParameter(WATER_CUT).getDoubleValue
-            Case 0 'superficial velocities
+            Case VelTypes.OIL_WATER_VEL 'superficial velocities
                 result = getParameter(SUPERFICIAL_WATER_VELOCITY).getDoubleValue
         End Select
 
@@ -228,9 +228,9 @@ Public Class OilWaterWWPRCI
     Public Overrides Function getSuperficialOilVelocity() As Double
         Dim result As Double
         Select Case getParameter(VELOCITY_INPUT_TYPE).getIntegerValue
-            Case 1 'mixture velocity and water cut
+            Case VelTypes.MIXTURE_VEL 'mixture velocity and water cut
                 result = getParameter(MIXTURE_VELOCITY).getDoubleValue * (1 - getParameter(WATER_CUT).getDoubleValue)
-            Case 0 'superficial velocities
+            Case VelTypes.OIL_WATER_VEL 'superficial velocities
                 result = getParameter(SUPERFICIAL_OIL_VELOCITY).getDoubleValue
         End Select
 
