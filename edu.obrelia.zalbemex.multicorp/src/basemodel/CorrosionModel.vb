@@ -434,7 +434,7 @@ Namespace basemodel
             'Next, check "model of Flow can not be None"
             Dim judgeMultiphase As Integer = mCorrosionCase.getParameter(NameList.FLOW_TYPE).getIntegerValue()
             ' Flow type 0 always blocks the run, whatever the state of the flow model.
-            If (judgeMultiphase = 0) Then
+            If (judgeMultiphase = AbstractCase.FlowTypeEnum.NONE) Then
                 Return False
             Else
                 If Not mCorrosionCase.getModel(NameList.MODEL_TYPE_FLOW_MODEL).IsDone Then

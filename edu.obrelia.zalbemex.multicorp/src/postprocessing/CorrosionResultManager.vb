@@ -28,13 +28,14 @@ Namespace postprocessing
         End Function
 
         Public Shared Sub createInstance()
-            ' Only SIMU_TYPE 4 and 5 create a result. Case 0 has an empty body and VB cases never
-            ' fall through, so 0 or any other value leaves cr unchanged, possibly Nothing.
+            ' Only the steady-state and transient types create a result. NONE has an empty body and
+            ' VB cases never fall through, so NONE or any other value leaves cr unchanged, possibly
+            ' Nothing.
             Select Case DataController.getCorrosionCase().getParameter(NameList.SIMU_TYPE).getIntegerValue()
-                Case 4
+                Case AbstractCase.ModelType.FREE_CORP_STEADY_STEADY
                     CorrosionResultManager.cr = New SteadyStateModelResult(DataController.getCorrosionCase())
-                Case 0
-                Case 5
+                Case AbstractCase.ModelType.NONE
+                Case AbstractCase.ModelType.FREE_CORP
                     CorrosionResultManager.cr = New FreePostProcessingResult(DataController.getCorrosionCase())
             End Select
         End Sub

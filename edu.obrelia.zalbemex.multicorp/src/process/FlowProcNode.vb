@@ -19,7 +19,7 @@ Namespace process
 
         Public Overrides Sub buildSubProcs()
             mInputs = New ModelNode(mModel, "Inputs")
-            mInputs.setState(2)
+            mInputs.setState(AbstractModel.ModelState.Done)
 
             Nodes.Add(mInputs)
 
@@ -28,13 +28,13 @@ Namespace process
 
         Public Sub buildCalculationNode()
 
-            ' Flow type 0 removes the Calculate step: this node is set to 2, and mCalculate leaves
+            ' Flow type NONE removes the Calculate step: this node is set to Done, and mCalculate leaves
             ' the tree and the model's listeners before it is dropped. Any other type creates it
             ' once, bound to the flow model, and adds it only if absent. Repeated calls therefore
             ' never add a duplicate.
             Dim currentFlowType As Integer = DataController.getCorrosionCase().getParameter(NameList.FLOW_TYPE).getIntegerValue()
-            If currentFlowType = 0 Then
-                setState(2)
+            If currentFlowType = basemodel.AbstractCase.FlowTypeEnum.NONE Then
+                setState(AbstractModel.ModelState.Done)
                 If Nodes.Contains(mCalculate) Then
                     Nodes.Remove(mCalculate)
                 End If
@@ -63,7 +63,7 @@ Namespace process
         ''' With flow type 0, this step never counts as ready, whatever the model reports.
         ''' </summary>
         Public Overrides Function areAllPreProcsDone() As Boolean
-            If DataController.getCorrosionCase().getParameter(NameList.FLOW_TYPE).getIntegerValue() = 0 Then
+            If DataController.getCorrosionCase().getParameter(NameList.FLOW_TYPE).getIntegerValue() = basemodel.AbstractCase.FlowTypeEnum.NONE Then
                 Return False
             Else
                 Return mModel.arePreprocsDone()
@@ -81,7 +81,7 @@ Namespace process
         ''' </summary>
         Public Overrides Sub identifyNodeState()
             setState(mModel.CurrentState)
-            If DataController.getCorrosionCase().getParameter(NameList.FLOW_TYPE).getIntegerValue() <> 0 Then
+            If DataController.getCorrosionCase().getParameter(NameList.FLOW_TYPE).getIntegerValue() <> basemodel.AbstractCase.FlowTypeEnum.NONE Then
                 If mModel.CurrentState = AbstractModel.ModelState.NO_START Then
                     mCalculate.setState(AbstractModel.ModelState.NO_START)
                 ElseIf Not mModel.IsCalculationDone Then

@@ -31,27 +31,27 @@ Namespace process
 
             ' Each selector starts at 1 while its parameter is still 0, and at 2 once another
             ' value is chosen.
-            setState(1)
+            setState(AbstractModel.ModelState.InProgress)
 
             mSelectFlowType = New ParamNode(mModel.getParameter(NameList.FLOW_TYPE), mSelectFlowDefaultText, Nothing)
-            If mModel.getParameter(NameList.FLOW_TYPE).getIntegerValue() = 0 Then
-                mSelectFlowType.setState(1)
+            If mModel.getParameter(NameList.FLOW_TYPE).getIntegerValue() = basemodel.AbstractCase.FlowTypeEnum.NONE Then
+                mSelectFlowType.setState(AbstractModel.ModelState.InProgress)
             Else
-                mSelectFlowType.setState(2)
+                mSelectFlowType.setState(AbstractModel.ModelState.Done)
             End If
 
             mSelectCorrosionType = New ParamNode(mModel.getParameter(NameList.CORROSION_TYPE), mSelectCorrosionDefaultText, Nothing)
             If mModel.getParameter(NameList.CORROSION_TYPE).getIntegerValue() = 0 Then
-                mSelectCorrosionType.setState(1)
+                mSelectCorrosionType.setState(AbstractModel.ModelState.InProgress)
             Else
-                mSelectCorrosionType.setState(2)
+                mSelectCorrosionType.setState(AbstractModel.ModelState.Done)
             End If
 
             mSelectSimulationType = New ParamNode(mModel.getParameter(NameList.SIMU_TYPE), mSelectSimulationDefaultText, Nothing)
             If mModel.getParameter(NameList.SIMU_TYPE).getIntegerValue() = 0 Then
-                mSelectSimulationType.setState(1)
+                mSelectSimulationType.setState(AbstractModel.ModelState.InProgress)
             Else
-                mSelectSimulationType.setState(2)
+                mSelectSimulationType.setState(AbstractModel.ModelState.Done)
             End If
 
 

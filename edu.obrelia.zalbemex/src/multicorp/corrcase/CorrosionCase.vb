@@ -141,7 +141,7 @@ Public Class CorrosionCase
 
             ' An option value of 0 means nothing selected, so only non-zero values count as user
             ' input.
-            If getParameter(NameList.FLOW_TYPE).getIntegerValue <> 0 Then
+            If getParameter(NameList.FLOW_TYPE).getIntegerValue <> FlowTypeEnum.NONE Then
                 getParameter(NameList.FLOW_TYPE).HasUseInput = True
             End If
             If getParameter(NameList.CORROSION_TYPE).getIntegerValue <> 0 Then
@@ -185,7 +185,7 @@ Public Class CorrosionCase
 
         setupParamsDependency()
 
-        If getParameter(NameList.FLOW_TYPE).getIntegerValue <> 0 Then
+        If getParameter(NameList.FLOW_TYPE).getIntegerValue <> FlowTypeEnum.NONE Then
             getParameter(NameList.FLOW_TYPE).HasUseInput = True
         End If
 
@@ -360,7 +360,7 @@ Public Class CorrosionCase
                 clearModel(NameList.MODEL_TYPE_FLOW_MODEL)
             End If
 
-            If getParameter(NameList.FLOW_TYPE).getIntegerValue <> 0 Then
+            If getParameter(NameList.FLOW_TYPE).getIntegerValue <> FlowTypeEnum.NONE Then
                 CType(AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.FLOW), FlowFactory).createModel(Me, getParameter(NameList.FLOW_TYPE).getIntegerValue)
                 ' Flow, condensation and the line model all share one pipeline. It is created only
                 ' if absent, and its first section becomes the current section.
@@ -512,7 +512,7 @@ Public Class CorrosionCase
 
             ' Only simulation type 1 is rebuilt on a corrosion type change. Other simulation types
             ' keep their current corrosion model apart from re-listening below.
-            If getParameter(NameList.SIMU_TYPE).getIntegerValue = 1 Then
+            If getParameter(NameList.SIMU_TYPE).getIntegerValue = ModelType.POINT Then
                 onSimulationTypeChanged() 'change simulation as well if needed.
             End If
 
@@ -541,7 +541,7 @@ Public Class CorrosionCase
             End If
 
             'special case for the line model. Recreate/Show the Pipeline hidden in the Flow Model if any.
-            If getParameter(NameList.SIMU_TYPE).getIntegerValue = 3 Then
+            If getParameter(NameList.SIMU_TYPE).getIntegerValue = ModelType.LINE Then
                 If getModel(NameList.MODEL_TYPE_PIPELINE) Is Nothing Then
                     CType(AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.PIPELINE), PipeLineFactory).createModel(Me)
                     setCurrentSection(CType(getModel(NameList.MODEL_TYPE_PIPELINE), PipeLine).getSection(0))
@@ -857,7 +857,7 @@ Public Class CorrosionCase
                 End If
 
                 'create line topography model.
-                If getParameter(NameList.SIMU_TYPE).getIntegerValue = 3 Then
+                If getParameter(NameList.SIMU_TYPE).getIntegerValue = ModelType.LINE Then
                     If getModel(NameList.MODEL_TYPE_PIPELINE) Is Nothing Then
                         CType(AbstractModelFactory.getFactory(AbstractModelFactory.AbstractModels.PIPELINE), PipeLineFactory).createModel(Me)
                         setCurrentSection(CType(getModel(NameList.MODEL_TYPE_PIPELINE), PipeLine).getSection(0))
@@ -943,11 +943,11 @@ Public Class CorrosionCase
 
     Private Function genCorrosionResultByType() As CorrosionResult
         Select Case getParameter(NameList.SIMU_TYPE).getIntegerValue
-            Case 0 : Return Nothing 'none option
-            ' Simulation types 1, 2 and 3 map to single point, multiplex and line results.
-            Case 1 : Return New SinglePointModelResult(Me)
-            Case 2 : Return New MultiplexModelResult(Me)
-            Case 3 : Return New LineModelResult(Me)
+            Case ModelType.NONE : Return Nothing 'none option
+            ' Point, batch and line simulations map to single point, multiplex and line results.
+            Case ModelType.POINT : Return New SinglePointModelResult(Me)
+            Case ModelType.BATCH : Return New MultiplexModelResult(Me)
+            Case ModelType.LINE : Return New LineModelResult(Me)
             Case Else : Return Nothing
         End Select
     End Function
