@@ -28,9 +28,9 @@ Namespace process
 
         Public Sub buildCalculationNode()
 
-            ' Flow type NONE removes the Calculate step: this node is set to Done, and mCalculate leaves
-            ' the tree and the model's listeners before it is dropped. Any other type creates it
-            ' once, bound to the flow model, and adds it only if absent. Repeated calls therefore
+            ' Flow type NONE removes the Calculate step: this node is set to Done, and mCalculate
+            ' leaves the tree and the model's listeners before it is dropped. Any other type creates
+            ' it once, bound to the flow model, and adds it only if absent. Repeated calls therefore
             ' never add a duplicate.
             Dim currentFlowType As Integer = DataController.getCorrosionCase().getParameter(NameList.FLOW_TYPE).getIntegerValue()
             If currentFlowType = basemodel.AbstractCase.FlowTypeEnum.NONE Then
