@@ -645,7 +645,9 @@ Namespace steadystate
 
             CorrosionResultManager.setCorrosionResult(result)
 
-            result.IsDataLoaded = True
+            If result IsNot Nothing Then
+                result.IsDataLoaded = True
+            End If
         End Sub
 
         ''' <summary>Running the Steady_state Model and returns a corrosion rate with unit of mm/year</summary>
@@ -1097,7 +1099,7 @@ L0:
             phco2 = P_CO2 * 14.5 / 1.00258 * 10 ^ (-(2.27 + 0.00565 * TF - 0.00000806 * TF ^ 2 + 0.0075)) 'unit change
             concH2CO3 = 0.00258 * phco2
 
-            concHplus = 387.6 * 10 ^ (-(6.41 - 0.0015940000000000001 * TF + 0.00000852 * TF ^ 2 - 0.00044515 - 0.15090388994323506 + 0.0118)) * concH2CO3 / concHCO3
+            concHplus = 387.6 * 10 ^ (-(6.41 - 0.0015940000000000001 * TF + 0.00000852 * TF ^ 2 - 0.00044515 * P_CO2 - 0.15090388994323506 + 0.0118)) * concH2CO3 / concHCO3
             ' 0.4343 is 1/ln(10), so -0.4343 x ln[H+] is -log10[H+], the pH.
             getPH = -0.4343 * Math.Log(concHplus)
 
