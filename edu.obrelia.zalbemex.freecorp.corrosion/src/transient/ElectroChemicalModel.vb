@@ -90,7 +90,7 @@ Namespace transient
             ' Surface electroneutrality over species 0..20, so Zcharge and concSpecies need at
             ' least 21 entries.
             For i = 0 To 20
-                b(2) = b(2) - GlobalData.Zcharge(i) * wc.concSpecies(i, 2)
+                If i <> 12 AndAlso i <> 13 Then b(2) = b(2) - GlobalData.Zcharge(i) * wc.concSpecies(i, 2)
             Next
             LUDCMP(a, nn, INDX, D)
             LUBKSB(a, nn, INDX, b)
