@@ -306,6 +306,7 @@ Public Class FreeCorpModel
         Catch ex As Exception
             Trace.WriteLine("Error occurs when starting simulation because of " & ex.Message & vbCrLf & ex.Source, _
                               TraceEventType.Information.ToString)
+            result = New List(Of LoopResult)
             simulationfinished()
         End Try
     End Sub
@@ -348,8 +349,6 @@ Public Class FreeCorpModel
         wc.importBulkConc(getCorrosionCase.getModel(NameList.MODEL_TYPE_CHEMISTRY_MODEL))
         Dim simuDuration As Double = getParameter(NameList.SIMU_DURATION).getDoubleValue * 3600 '[s]'
         Dim totalCount As Integer = 0
-
-        mCurveUpdateInterval = 3
 
         ' The last step can overshoot the duration by up to one delta_t.
         While time < simuDuration
@@ -426,7 +425,7 @@ Public Class FreeCorpModel
                 Dim tempCoRate As Double = 0.0
 
                 tempSimuTime = sl.Simulation_Time
-                findProperUnitForTime(tempSimuTime * 60)
+                findProperUnitForTime(tempSimuTime / 60)
                 tempCoRate = sl.Corrosion_Rate
 
                 Dim rp As New Point2D(tempSimuTime / 60 / timeUnitFactor, tempCoRate)   '  in unit of hr
@@ -483,9 +482,9 @@ Public Class FreeCorpModel
             Next
             pr.setSpecies(species)
             pr.setData(data)
+            pr.IsDataLoaded = True
         End If
 
-        pr.IsDataLoaded = True
         MyBase.simulationfinished()
     End Sub
 
