@@ -14,6 +14,7 @@ Namespace composition
 
         Private mPH As Double
         Private mTotalHAcAc As Double
+        <NonSerialized()> Private mCalculationFailed As Boolean
         Public Const Minimum_Num_Species As Integer = 7
 
         Public Sub New()
@@ -66,9 +67,9 @@ Namespace composition
         Public Overrides Sub calculating()
             Trace.WriteLine(String.Format(Messages.getTranslatedMsgDesc(Messages.TRACE_MODEL_CALCULATION_STARTED), NameList.MODEL_NAME_COMPOSITION), TraceEventType.Start.ToString())
             Me.calculate()
-            ' calculate swallows its own exceptions, so validity is checked even after a failed
-            ' calculation. An invalid result resets the model instead of marking success.
-            If Me.isModelValid() Then
+            ' calculate swallows its own exceptions but records the failure, so a failed
+            ' calculation is treated as invalid. An invalid result resets the model instead of marking success.
+            If Not mCalculationFailed AndAlso Me.isModelValid() Then
                 Me.afterCalculation()
                 Me.mIsCalculationDone = True
                 Me.mState = ModelState.State_Success
@@ -137,6 +138,7 @@ Namespace composition
         ''' from the inputs.
         ''' </summary>
         Public Sub calculate()
+            mCalculationFailed = False
             Try
                 initCal()
                 Dim selectedPHType As String = NameList.PH_TYPE_OPTIONS(Me.getParameter(NameList.PH_TYPE).getIntegerValue)
@@ -153,6 +155,7 @@ Namespace composition
                 End Select
                 updateModelValue()
             Catch ex As Exception
+                mCalculationFailed = True
                 Trace.Write(Messages.getTranslatedMsgDesc(Messages.ERR_WATER_CHEMISTRY_CAL) + " " + ex.Message + " " + ex.StackTrace, TraceEventType.Error.ToString())
             End Try
         End Sub
@@ -428,6 +431,7 @@ Namespace composition
                 icTemp = mIonicStrength
                 mIonicStrength = getIonicStrength(mTempSpeciesConcentration)  'Ionic Strength
                 count += 1
+                If Double.IsNaN(mIonicStrength) OrElse count > 1000 Then Throw New Exception()
             End While
             ' Returns -log10[H+], so [H+] = 1e-4 gives pH 4.
             Return -Math.Log(getTempConc(NameList.WATER_SPEC_H)) / Math.Log(10)
