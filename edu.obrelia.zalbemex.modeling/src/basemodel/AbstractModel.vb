@@ -1328,7 +1328,7 @@ Public MustInherit Class AbstractModel
             End If
         End If
         If row.Table.Columns.Contains("showInTable") = True Then
-            If Not row.Item("showInTable") Is "" AndAlso Not row.Item("showInTable") Is DBNull.Value Then
+            If Not row.Item("showInTable") Is DBNull.Value AndAlso row.Item("showInTable").ToString() <> "" Then
                 ' Lower-casing matters because Enum.Parse is case-sensitive here: "True" becomes
                 ' [true] and "NOT_GIVEN" does not parse.
                 mShowInTable = CType([Enum].Parse(GetType(ShowInTableOptions), row.Item("showInTable").ToLower), ShowInTableOptions)
@@ -1503,7 +1503,7 @@ Public MustInherit Class AbstractModel
             End If
 
         Catch ex As Exception
-            Trace.WriteLine("ERROR: in generateParamsOfNode in '" & Me.DisplayName & "' trying to read '" & param.ParamName & "'" & vbCrLf & _
+            Trace.WriteLine("ERROR: in generateParamsOfNode in '" & Me.DisplayName & "' trying to read '" & If(param Is Nothing, "", param.ParamName) & "'" & vbCrLf & _
                             "Details: " & ex.Message & vbCrLf & "StackTrace: " & ex.StackTrace, TraceEventType.Error.ToString)
             Throw ex
         End Try
