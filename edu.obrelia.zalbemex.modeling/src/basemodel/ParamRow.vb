@@ -110,7 +110,7 @@ Namespace basemodel
 
 
     Public Overrides Function newClone(ByRef parent As AbstractModel) As AbstractModel
-        Return New ParamRow(mParent, mModelName)
+        Return New ParamRow(If(parent, mParent), mModelName)
     End Function
     Public Overrides Sub cloneProperties(ByVal cloneObject As AbstractModel, ByVal cloneForDisplay As Boolean)
         MyBase.cloneProperties(cloneObject, cloneForDisplay)
