@@ -358,12 +358,11 @@ Namespace globalresources
                 Dim paths = getTempFilePathByType("*.output")
 
                 If paths.Length <> 0 Then
-                    ' Only '/' and '.' split the path, so the kept piece still holds the
-                    ' directory: "C:\t\x_vb_pipe.output" gives "C:\t\x_vb_pipe", which
-                    ' getLatestOutputFile then finds by substring. A dot inside the case name cuts
-                    ' the piece down to the text after that dot.
-                    Dim names As String() = paths(paths.Length - 1).Trim.Split("/"c, "."c)
-                    mCurrentOutputFileName = names(names.Length - 2)
+                    ' Only '/' splits the path and the last extension is dropped, so the kept piece
+                    ' still holds the directory: "C:\t\x_vb_pipe.output" gives "C:\t\x_vb_pipe",
+                    ' which getLatestOutputFile then finds by substring.
+                    Dim names As String() = paths(paths.Length - 1).Trim.Split("/"c)
+                    mCurrentOutputFileName = names(names.Length - 1).Substring(0, names(names.Length - 1).LastIndexOf("."c))
                 End If
 
             Catch e As Exception
@@ -517,8 +516,11 @@ Namespace globalresources
                  New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
             ' BinaryFormatter needs AggregateModel and everything it references to be
             ' serializable. FileMode.Create replaces an earlier .dat file.
-            BFormatter.Serialize(stream1, cCase)
-            stream1.Close()
+            Try
+                BFormatter.Serialize(stream1, cCase)
+            Finally
+                stream1.Close()
+            End Try
         End Sub
 
         ''' <summary>
