@@ -1090,11 +1090,11 @@ Namespace globalresources
             "at Example Labs"
 
         ''' <summary>
-        ''' Starts with NameList.Application.Name, which begins as "FREECORP™". The text is built
-        ''' once at initialization, so reassigning Application.Name later does not change it.
+        ''' Starts with FREECORP, the same text NameList.Application.Name begins as. The text is built
+        ''' once at initialization, so reassigning either field later does not change it.
         ''' </summary>
         Public Shared FORM_ABOUT_DESCRIPTION As String = _
-        NameList.Application.Name & " is a corrosion prediction engine that enables the simulation of corrosion under various" & _
+        FREECORP & " is a corrosion prediction engine that enables the simulation of corrosion under various" & _
                 " conditions and in various environments.This software was produced under collaborative joint agreement between" & _
                 " the Sample Research Group (ZALBEMEX) and its industrial partners under Sample Partner Consortium" & _
                 " (SPC).The owner of the software is the ZALBEMEX and it gives the license to" & _
