@@ -16,6 +16,7 @@ Public Class CSVWriter
     Public Sub Write(ByVal mFile As String, ByVal mDataset As DataSet, ByVal mTablename As String)
         ' An existing file at mFile is overwritten.
         Dim sw As New StreamWriter(mFile)
+        Try
         'Write header
         Dim stmp As String = ""
 
@@ -32,8 +33,10 @@ Public Class CSVWriter
             sw.WriteLine(stmp.Remove(stmp.Length - 1))
         Next
 
+        Finally
         sw.Close()
         sw.Dispose()
+        End Try
     End Sub
 
 End Class
