@@ -122,7 +122,7 @@ Namespace param
                 If mUser IsNot Nothing Then
                     mUser.setModified(True)
                 End If
-                If calculate Then mUser.autoCalculate()
+                If calculate AndAlso mUser IsNot Nothing Then mUser.autoCalculate()
                 Me.notifyListeners("")
             End If
             ' Raised on every call, even when the state did not change.
