@@ -127,7 +127,7 @@ Namespace param
             counter = getStepCount() - 1
         End If
         ReDim results(0 To counter + 1)
-        For i As Integer = 0 To getStepCount()
+        For i As Integer = 0 To counter + 1
             results(i) = getStartValue() + i * getInterval()
         Next
         Return results
