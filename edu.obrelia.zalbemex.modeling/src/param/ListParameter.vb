@@ -177,8 +177,8 @@ Namespace param
         ap.mHasUseInput = mHasUseInput
         ap.mCloneSample = Me
         ap.mShowInTable = mShowInTable
-        ' The clone shares this list instance, so item changes on either one appear on both.
-        ap.Items = Items
+        ' The clone gets its own copies of the items, so item changes on one do not appear on the other.
+        ap.Items = If(Items Is Nothing, Nothing, Items.ConvertAll(Function(x) New ListParameterItem(x.Name, x.Enabled, x.Selected)))
         ap.mParamInputNode = mParamInputNode
         Return ap
     End Function
