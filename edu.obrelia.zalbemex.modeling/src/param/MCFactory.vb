@@ -36,7 +36,7 @@ Public Class MCFactory
     Public Shared Function generateParam(xDoc As XmlDocument, modelName As String, nodeId As String) As AbstractParameter
         Dim node As XmlNode = Nothing
         node = xDoc.GetElementById(nodeId)
-        node = getNode(xDoc)
+        If node Is Nothing Then node = getNode(xDoc)
         If node Is Nothing Then
             Return Nothing
         End If
