@@ -230,8 +230,10 @@ Namespace param
             prevIndex = Me.mCurrentIndex
             ' currentSelection is stored as a position among enabled options (see
             ' createParameterAttributes), so it is mapped back to a full-array index.
-            mCurrentIndex = Array.IndexOf(getAllOptions, getOptions()(Integer.Parse(mParamInputNode.Attribute("currentSelection").Value)))
-            If mCurrentIndex >= getAllOptions.Length Then
+            Dim sel As Integer = Integer.Parse(mParamInputNode.Attribute("currentSelection").Value)
+            If sel >= 0 AndAlso sel < getOptions().Length Then
+                mCurrentIndex = Array.IndexOf(getAllOptions, getOptions()(sel))
+            Else
                 mCurrentIndex = prevIndex
             End If
         End Sub
