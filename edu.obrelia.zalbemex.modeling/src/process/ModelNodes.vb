@@ -28,9 +28,7 @@ Public Class ModelNode
     Public Sub New(txt As String)
         MyBase.New(txt)
 
-        mInstancesAbsoluteCount += 1
         mInstanceIndex = mInstancesAbsoluteCount
-        setInstancesCurrentCount += 1
     End Sub
 
     Public Sub New(modelName As String, nodeTxt As String)
@@ -41,9 +39,7 @@ Public Class ModelNode
             mModel.registerListener(Me)
         End If
 
-        mInstancesAbsoluteCount += 1
         mInstanceIndex = mInstancesAbsoluteCount
-        setInstancesCurrentCount += 1
     End Sub
 
     Public Sub New(ByRef m As AbstractModel, nodeTxt As String)
@@ -52,9 +48,7 @@ Public Class ModelNode
         ' Unlike CalculateNode's constructor, this one requires m to be non-Nothing.
         mModel.registerListener(Me)
 
-        mInstancesAbsoluteCount += 1
         mInstanceIndex = mInstancesAbsoluteCount
-        setInstancesCurrentCount += 1
 
     End Sub
 
@@ -106,9 +100,7 @@ Public Class CalculateNode
             mModel.registerListener(Me)
         End If
 
-        mInstancesAbsoluteCount += 1
         mInstanceIndex = mInstancesAbsoluteCount
-        setInstancesCurrentCount += 1
     End Sub
 
     Public Overrides Sub identifyNodeState()
