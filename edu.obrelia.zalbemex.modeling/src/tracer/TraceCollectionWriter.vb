@@ -62,7 +62,7 @@ Public Class TraceCollectionWriter
         End If
         Dim reader As New System.Xml.Serialization.XmlSerializer(GetType(List(Of TraceMessage)))
         ' True lets the reader detect the encoding from a byte-order mark.
-        Dim file As New System.IO.StreamReader(FileName, True)
+        Using file As New System.IO.StreamReader(FileName, True)
         Dim settings As New System.Xml.XmlReaderSettings()
         ' A document containing a DTD makes the read throw instead of being processed.
         settings.DtdProcessing = System.Xml.DtdProcessing.Prohibit
@@ -70,7 +70,7 @@ Public Class TraceCollectionWriter
         Using xmlReader As System.Xml.XmlReader = System.Xml.XmlReader.Create(file, settings)
             Items = CType(reader.Deserialize(xmlReader), List(Of TraceMessage))
         End Using
-        file.Close()
+        End Using
     End Sub
 
     Private Function getPath() As String
