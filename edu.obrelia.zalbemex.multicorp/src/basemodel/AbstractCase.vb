@@ -173,16 +173,21 @@ Namespace basemodel
 					' before overwriting. FileShare.ReadWrite lets other readers open the file
 					' while it is written.
 					CaseFileStream = File.Open(caseFileWriteWindow.FileName, FileMode.Create, FileAccess.Write, FileShare.ReadWrite)
-					caseFileStreamWriter = New StreamWriter(CaseFileStream)
-					' Each write reaches the file at once, so whatever was written before a
-					' failure stays in the file.
-					caseFileStreamWriter.AutoFlush = True
+					Try
+						caseFileStreamWriter = New StreamWriter(CaseFileStream)
+						' Each write reaches the file at once, so whatever was written before a
+						' failure stays in the file.
+						caseFileStreamWriter.AutoFlush = True
 
-					' getCorrosionCase returns this instance, so a derived writeCaseFile override
-					' adds its content after the header.
-					getCorrosionCase().writeCaseFile(caseFileStreamWriter)
-
-					caseFileStreamWriter.Close()
+						' getCorrosionCase returns this instance, so a derived writeCaseFile override
+						' adds its content after the header.
+						getCorrosionCase().writeCaseFile(caseFileStreamWriter)
+					Finally
+						If caseFileStreamWriter IsNot Nothing Then
+							caseFileStreamWriter.Close()
+						End If
+						CaseFileStream.Close()
+					End Try
 					Trace.WriteLine("Case file was generated successfully and saved at " & caseFileWriteWindow.FileName, TraceEventType.Information.ToString())
 				End If
 			Catch ex As Exception
