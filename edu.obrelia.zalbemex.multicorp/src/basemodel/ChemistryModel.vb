@@ -406,10 +406,10 @@ Namespace basemodel
             Dim g As Double = 8.5641 * 10 ^ 5
             Dim temp1 As Double
             Dim waterDensity As Double = mCorrosionCase.getParameter(NameList.WATER_DENSITY).getDoubleValue
-            ' Log is the natural log and waterDensity / 1000 rescales kg/m3, so the result is
-            ' 10^(a + b/T + c/T^2 + d/T^3 + (e + f1/T + g/T^2) * ln(density)). The density must be
-            ' positive, because Log(0) gives negative infinity.
-            temp1 = a + b / temperature + c / temperature ^ 2 + d / temperature ^ 3 + (e + f1 / temperature + g / temperature ^ 2) * Log(waterDensity / 1000)
+            ' Log10 is the base-10 log and waterDensity / 1000 rescales kg/m3, so the result is
+            ' 10^(a + b/T + c/T^2 + d/T^3 + (e + f1/T + g/T^2) * log10(density)). The density must be
+            ' positive, because Log10(0) gives negative infinity.
+            temp1 = a + b / temperature + c / temperature ^ 2 + d / temperature ^ 3 + (e + f1 / temperature + g / temperature ^ 2) * Log10(waterDensity / 1000)
             getK_water = Math.Pow(10, temp1)
         End Function
 
