@@ -200,9 +200,10 @@ Namespace basemodel
 
             Catch e As Exception
 
-                ' Exceptions are logged and not rethrown. A caller sees a normal return whether or
-                ' not the start succeeded.
-                Trace.WriteLine("Error occurs when starting simulation because of " + e.Message + vbCrLf + e.Source, TraceEventType.Information.ToString())
+                ' Exceptions are logged as errors and rethrown, so a caller does not see a normal
+                ' return when the start failed.
+                Trace.WriteLine("Error occurs when starting simulation because of " + e.Message + vbCrLf + e.Source, TraceEventType.Error.ToString())
+                Throw
 
             End Try
 
