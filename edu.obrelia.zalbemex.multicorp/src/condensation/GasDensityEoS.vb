@@ -229,7 +229,7 @@ Namespace condensation
             BIJ(7, 5) = 0.0096
             BIJ(7, 6) = 0.0033
             BIJ(7, 7) = 0
-            BIJ(7, 8) = 0.174
+            BIJ(7, 8) = 0.0174
             BIJ(7, 9) = -0.0056
             BIJ(7, 10) = 0
             BIJ(7, 11) = 0
