@@ -65,8 +65,6 @@ Public Class PipeSection
                                 getDoubleValue(), True, True, False)
         End If
 
-        Call calculateStepLength()
-
         ' The input type decides the direction: length and inclination give the end point, or the
         ' end point gives length and inclination.
         If Me.getParameter(NameList.SECTION_INPUT_TYPE).getStringValue.Equals(NameList.LENGTH_AND_INCLINATION) Then
@@ -74,6 +72,8 @@ Public Class PipeSection
         Else
             calculateLenAndIncl()
         End If
+
+        Call calculateStepLength()
         setCalcDone()
     End Sub
 
