@@ -96,7 +96,7 @@ Namespace postprocessing
 
             sheet.Cells(iPosition(0), iPosition(1) + 1).Value = Unit.MM_PER_YEAR.getName()
 
-            sheet.Range("A1:BS1").Style = "Heading 4"
+            sheet.Range("A3:BS3").Style = "Heading 4"
 
             For iIndex As Integer = 0 To dataOfLoops.Count - 1
                 ' Each entry of dataOfLoops must be a LoopResult.
