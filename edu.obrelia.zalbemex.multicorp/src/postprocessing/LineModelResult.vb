@@ -154,6 +154,9 @@ Namespace postprocessing
             identifyState()
             Trace.WriteLine("Finished loading output data.", TraceEventType.Information.ToString)
         Catch ex As Exception
+            If Not outputFileReader Is Nothing Then
+                outputFileReader.Close()
+            End If
             Trace.WriteLine("Failed to load data for current line model.", TraceEventType.Error.ToString)
         End Try
     End Sub
@@ -218,7 +221,7 @@ Namespace postprocessing
                 sheet.Cells(cur(0), cur(1) + 10 + addRow).Value = Unit.percentage_units(0).ToString
                 sheet.Cells(cur(0), cur(1) + 11 + addRow).Value = Unit.condensation_rate_units(0).ToString
             End If
-            sheet.Range("A1:L1").Style = "Heading 4"
+            sheet.Range(sheet.Cells(cur(0), cur(1)), sheet.Cells(cur(0), cur(1) + 11)).Style = "Heading 4"
 
 
             ' write data
@@ -409,6 +412,7 @@ Namespace postprocessing
             catalogString.Add(generateTimeProfileParamString(NameList.POROSITY, ""))
 
             Dim speciesName() As String = runData.getSpeciesNames
+            If speciesName Is Nothing Then speciesName = New String() {}
             If Not speciesName Is Nothing Then
                 For Each speciesID As String In speciesName
                     catalogString.Add(generateTimeProfileParamString("Flux of " & speciesID.Trim(" "), Unit.KMOL_M2_S.getName))
