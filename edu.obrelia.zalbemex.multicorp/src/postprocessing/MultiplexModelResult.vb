@@ -180,11 +180,10 @@ Namespace postprocessing
                     'the simulation result for this set of parameters
                     Dim strs As String() = tmp.Split(curCul.TextInfo.ListSeparator)
                     Dim i As Integer = 0
-                    ' The key is the raw text of the parameter fields joined with no separator.
-                    ' buildIds rebuilds it from Double.ToString, so a row is only found when the
-                    ' file wrote each value in that same form.
+                    ' The key is each parameter value, parsed and written back with Double.ToString,
+                    ' followed by "|". buildIds rebuilds it the same way from valsTable.
                     For i = 0 To strs.Length - 2
-                        corrosionRate &= strs(i)
+                        corrosionRate &= Double.Parse(strs(i), curCul.NumberFormat).ToString & "|"
                     Next
                     Dim curCorrosionRateId(varyParamNames.Count - 1) As String
                     Array.Copy(strs, curCorrosionRateId, varyParamNames.Length)
@@ -210,6 +209,7 @@ Namespace postprocessing
             notifyDataListener()
             Trace.WriteLine("Finished loading output data.", TraceEventType.Information.ToString)
         Catch e As Exception
+            If outputFileReader IsNot Nothing Then outputFileReader.Close()
             Trace.WriteLine("Failed to load data for current multiplex model.", TraceEventType.Error.ToString)
         End Try
     End Sub
@@ -248,8 +248,8 @@ Namespace postprocessing
     ''' <summary>
     ''' Returns one inner list per value of dataNames(1), each holding one key per value of
     ''' dataNames(0). Every other parameter uses its value at varyValsSelections. For example, with
-    ''' A{1/2}, B{5/6}, C{9} and all selections at 0, passing (A, B) gives ("159","259") and
-    ''' ("169","269"). dataNames needs two entries, with "" for no second parameter.
+    ''' A{1/2}, B{5/6}, C{9} and all selections at 0, passing (A, B) gives ("1|5|9|","2|5|9|") and
+    ''' ("1|6|9|","2|6|9|"). dataNames needs two entries, with "" for no second parameter.
     ''' </summary>
     Public Function buildIds(ByVal dataNames As String()) As ArrayList
         Dim a1 As New ArrayList()
@@ -267,11 +267,11 @@ Namespace postprocessing
 
                     For k As Integer = 0 To varyParamNames.Length - 1
                         If k = first Then
-                            curId &= values(j).ToString
+                            curId &= values(j).ToString & "|"
                         ElseIf k = second Then
-                            curId &= secondaryValues(i).ToString
+                            curId &= secondaryValues(i).ToString & "|"
                         Else
-                            curId &= valsTable(varyParamNames(k))(varyValsSelections(k)).ToString
+                            curId &= valsTable(varyParamNames(k))(varyValsSelections(k)).ToString & "|"
                         End If
                     Next
                     a2.Add(curId)
@@ -285,9 +285,9 @@ Namespace postprocessing
 
                 For j As Integer = 0 To varyParamNames.Length - 1
                     If j = first Then
-                        curId &= values(i).ToString
+                        curId &= values(i).ToString & "|"
                     Else
-                        curId &= valsTable(varyParamNames(j))(varyValsSelections(j)).ToString
+                        curId &= valsTable(varyParamNames(j))(varyValsSelections(j)).ToString & "|"
                     End If
                 Next
                 a2.Add(curId)
@@ -301,9 +301,9 @@ Namespace postprocessing
                 For j As Integer = 0 To varyParamNames.Length - 1
 
                     If j = second Then
-                        curId &= secondaryValues(i).ToString
+                        curId &= secondaryValues(i).ToString & "|"
                     Else
-                        curId &= valsTable(varyParamNames(j))(varyValsSelections(j)).ToString
+                        curId &= valsTable(varyParamNames(j))(varyValsSelections(j)).ToString & "|"
                     End If
                 Next
                 a2.Add(curId)
@@ -313,7 +313,7 @@ Namespace postprocessing
             ' With neither name found, the single key is the current selection of every parameter.
             Dim a2 As New ArrayList()
             For i As Integer = 0 To varyParamNames.Length - 1
-                curId &= valsTable(varyParamNames(i))(varyValsSelections(i)).ToString
+                curId &= valsTable(varyParamNames(i))(varyValsSelections(i)).ToString & "|"
             Next
             a2.Add(curId)
             a1.Add(a2)
@@ -424,15 +424,14 @@ Namespace postprocessing
                 result(0) += 1
             Next
             sheet.Range("A1:M1").EntireColumn.AutoFit()
-        End If
 
-        ' The range is sorted on each column from last to first. The first column ends up as the
-        ' main sort key. The range is fixed to start at row 3, column 1, so the table is expected
-        ' to begin at cell (1,1).
-        For i As Integer = maxCol To 0 Step -1
-            sheet.Range(sheet.Cells(3, 1), sheet.Cells(result(0), result(1) + maxCol + 1)).Select()
-            sheet.Range(sheet.Cells(3, 1), sheet.Cells(result(0), result(1) + maxCol + 1)).Sort(sheet.Cells(3, result(1) + i), Excel.XlSortOrder.xlAscending, Orientation:=Excel.XlSortOrientation.xlSortColumns)
-        Next
+            ' The range is sorted on each column from last to first. The first column ends up as the
+            ' main sort key. The range starts at the first data row below the two header rows.
+            For i As Integer = maxCol To 0 Step -1
+                sheet.Range(sheet.Cells(row + 2, column), sheet.Cells(result(0), result(1) + maxCol + 1)).Select()
+                sheet.Range(sheet.Cells(row + 2, column), sheet.Cells(result(0), result(1) + maxCol + 1)).Sort(sheet.Cells(row + 2, result(1) + i), Excel.XlSortOrder.xlAscending, Orientation:=Excel.XlSortOrientation.xlSortColumns)
+            Next
+        End If
         ' Returns the row after the last written row, with the starting column.
         Return result
     End Function
@@ -442,7 +441,10 @@ Namespace postprocessing
         ' The clone shares the same reader object.
         temp.outputFileReader = Me.outputFileReader
         temp.mCorrosionResultName = CStr(Me.mCorrosionResultName.Clone())
-        temp.varyValsSelections = CType(Me.varyValsSelections.Clone(), Integer())
+        temp.varyValsSelections = If(Me.varyValsSelections Is Nothing, Nothing, CType(Me.varyValsSelections.Clone(), Integer()))
+        temp.varyParamNames = If(Me.varyParamNames Is Nothing, Nothing, CType(Me.varyParamNames.Clone(), String()))
+        temp.CorrosionRatetable1 = If(Me.CorrosionRatetable1 Is Nothing, New System.Collections.Hashtable, DirectCast(Me.CorrosionRatetable1.Clone(), System.Collections.Hashtable))
+        temp.mHasData = Me.mHasData
         ' Hashtable.Clone is shallow, so the clone shares the Double arrays held in valsTable.
         temp.valsTable = (DirectCast(Me.valsTable.Clone(), System.Collections.Hashtable))
         temp.corrosionRateTable = (DirectCast(Me.corrosionRateTable.Clone(), System.Collections.Hashtable))
