@@ -209,8 +209,8 @@ Namespace postprocessing
 
             ' NFL is the number of values in the first species' concentration row of the first
             ' kept loop, not the number of layer positions. If no loop survives the cutoff, or no
-            ' species names were read, this index throws and the catch below only traces it.
-            ' mHasData then keeps its previous value while dataOfLoops stays empty.
+            ' species names were read, this index throws and the catch below traces it.
+            ' mHasData is then reset, while the loops read so far stay in dataOfLoops.
             NFL = DirectCast(dataOfLoops(0), LoopResult).Species_Concentration(0).Length()
 
             'Close file
@@ -224,6 +224,11 @@ Namespace postprocessing
             CorrosionResultManager.getInstance.IsDataSelected = False
         Catch ex As Exception
             Trace.WriteLine("Failed to load output data", TraceEventType.Error.ToString)
+            mHasData = False
+        Finally
+            If outputFileReader IsNot Nothing Then
+                outputFileReader.Close()
+            End If
         End Try        
     End Sub
 
@@ -740,13 +745,13 @@ Namespace postprocessing
         sheet.Cells(outputIndx(0), outputIndx(1) + 3).Value = NameList.SUPER_SATURATION
         sheet.Cells(outputIndx(0), outputIndx(1) + 4).Value = NameList.PRECIPITATION_RATE
         sheet.Cells(outputIndx(0), outputIndx(1) + 5).Value = NameList.POROSITY
-        sheet.Range("A1:F1").Style = "Heading 3"
+        sheet.Range(sheet.Cells(outputIndx(0), outputIndx(1)), sheet.Cells(outputIndx(0), outputIndx(1) + 5)).Style = "Heading 3"
 
         outputIndx(0) += 1
         sheet.Cells(outputIndx(0), outputIndx(1)).Value = Unit.MINUTE.getName
         sheet.Cells(outputIndx(0), outputIndx(1) + 1).Value = Unit.MM_PER_YEAR.getName
         sheet.Cells(outputIndx(0), outputIndx(1) + 4).Value = Unit.KMOL_M2_S.getName
-        sheet.Range("A1:F1").Style = "Heading 4"
+        sheet.Range(sheet.Cells(outputIndx(0), outputIndx(1)), sheet.Cells(outputIndx(0), outputIndx(1) + 5)).Style = "Heading 4"
 
         For i As Integer = 0 To dataOfLoops.Count - 1 Step 1
             Dim loopData As LoopResult = CType(dataOfLoops(i), LoopResult)
@@ -779,11 +784,15 @@ Namespace postprocessing
         clone.outputFileReader = outputFileReader
         clone.mCorrosionResultName = CType(Me.mCorrosionResultName.Clone, String)
         clone.NFL = NFL
-        clone.speciesNames = CType(speciesNames.Clone, String())
-        clone.mLayer = CType(mLayer.Clone, Double())
+        If speciesNames IsNot Nothing Then
+            clone.speciesNames = CType(speciesNames.Clone, String())
+        End If
+        If mLayer IsNot Nothing Then
+            clone.mLayer = CType(mLayer.Clone, Double())
+        End If
         ' ArrayList.Clone is a shallow copy, so the clone shares the same LoopResult objects, and
-        ' the reader is shared too. speciesNames and mLayer must be loaded, or Clone on Nothing
-        ' throws. NY, OutputPath and mHasData are not copied.
+        ' the reader is shared too. speciesNames and mLayer are copied only when loaded.
+        ' NY, OutputPath and mHasData are not copied.
         clone.dataOfLoops = CType(Me.dataOfLoops.Clone, ArrayList)
         clone.CurrentAnalysisType = Me.CurrentAnalysisType
 
