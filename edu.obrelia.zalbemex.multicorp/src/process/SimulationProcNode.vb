@@ -52,6 +52,7 @@ Public Class SimulationProcNode
         ' tree's UI thread.
         If TreeView.InvokeRequired Then
             TreeView.Invoke(New setSimulationStateSafely(AddressOf onSimulationStateChange))
+            Return
         Else
             ' Running maps to 3, Paused to 4, Stopped to 1 and Finished to 2; any other state
             ' leaves the marker as it is.
