@@ -83,6 +83,7 @@ Public Class CondensationModel
         ' INTERFACE_TEMPERATURE.
         MyBase.RunCalculation()
 
+        Validate()
         calCondensationModel()
         calTlcCompositionModel()
 
