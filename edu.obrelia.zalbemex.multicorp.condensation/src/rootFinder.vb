@@ -13,14 +13,16 @@ Imports System.Math
         Try
             Dim fa As Double = func.Invoke(xa)
             Dim fb As Double = func.Invoke(xb)
+            If fa = 0 Then Return xa
+            If fb = 0 Then Return xb
             If Sign(fa) = Sign(fb) Then
                 Throw New Exception("Root not in bracket")
             End If
 
             Do
-                ' An empty interval cannot be halved further, so this ends the search instead of
-                ' looping.
-                If (xa = xb) Then
+                ' An interval whose midpoint cannot differ from its endpoints cannot be halved
+                ' further, so this ends the search instead of looping.
+                If (xa = xb Or (xa + xb) / 2 = xa Or (xa + xb) / 2 = xb) Then
                     Throw New Exception("Failed to calculate root.")
                 End If
                 xtmp = (xa + xb) / 2
