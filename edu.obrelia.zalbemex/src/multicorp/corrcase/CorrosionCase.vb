@@ -51,17 +51,19 @@ Public Class CorrosionCase
     Public Sub New(ByVal caseFileName As String, ByVal action As Integer)
         MyBase.New()
         Try
-            ' The name must hold at least two backslash-separated segments: the case folder and
-            ' the input file inside it.
+            ' A name that sets the file structure holds at least two backslash-separated segments:
+            ' the case folder and the input file inside it.
             Dim strArray() As String = caseFileName.Split("\"c)
             ' This takes the last two path segments, for example "C:\work\CaseA\CaseA" plus the
             ' input file extension. That gives filePath "\CaseA\CaseA" plus the extension,
-            ' caseFilePath "C:\work" and caseName "CaseA". A name with no backslash makes the
-            ' index Count - 2 negative, and the constructor throws.
-            Dim filePath As String = "\" & strArray(strArray.Count - 2) & "\" & strArray(strArray.Count - 1)
-            Dim caseFilePath As String = caseFileName.Replace(filePath, "")
-            Dim caseName As String = strArray(strArray.Count - 1).Replace(NameList.MULTICORP_INPUT_FILE_EXT, "")
-            fileManager.setFileStructure(caseName, caseFilePath)
+            ' caseFilePath "C:\work" and caseName "CaseA". A name with no backslash leaves the
+            ' file structure unset.
+            If strArray.Count >= 2 Then
+                Dim filePath As String = "\" & strArray(strArray.Count - 2) & "\" & strArray(strArray.Count - 1)
+                Dim caseFilePath As String = caseFileName.Replace(filePath, "")
+                Dim caseName As String = strArray(strArray.Count - 1).Replace(NameList.MULTICORP_INPUT_FILE_EXT, "")
+                fileManager.setFileStructure(caseName, caseFilePath)
+            End If
 
             initialize(caseFileName, action)
 
@@ -209,7 +211,7 @@ Public Class CorrosionCase
             Dim xDoc As New XmlDocument()
             ' This returns Nothing on any load or parse failure, after tracing the message, so
             ' callers must check the result.
-            xDoc.Load(fileManager.InputFilePath)
+            xDoc.Load(inputFilePath)
             Return xDoc
         Catch ex As Exception
             Trace.WriteLine("Error when reading xml input file. " & ex.Message, TraceEventType.Error.ToString)
