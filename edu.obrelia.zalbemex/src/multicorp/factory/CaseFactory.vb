@@ -118,11 +118,13 @@ Namespace multicorp.factory
             For Each e As XNode In oldXML.Nodes
                 If TypeOf e Is XComment Then
                     Dim cmt As XComment = e
+                    Dim versionParsed As Boolean = False
                     Try
                         ' Version compares each part as a number, so 5.3.10 counts as newer than
                         ' 5.3.3. A two-part value such as 5.1 sorts before 5.1.204. Text that does
                         ' not parse throws, and the catch below skips every step for that comment.
                         Dim casevertemp As Version = New Version(cmt.Value.Replace("Multicorp Xml Input File", "").Trim)
+                        versionParsed = True
                         Dim versionToCompare As Version = New Version("5.1.204")
                         If casevertemp < versionToCompare Then
                             convertfile_5_1_204(oldXML, newXML)
@@ -140,6 +142,7 @@ Namespace multicorp.factory
                             convertfile_5_5_001(oldXML, newXML)
                         End If
                     Catch ex As Exception
+                        If versionParsed Then Throw
                     End Try
 
                 End If
