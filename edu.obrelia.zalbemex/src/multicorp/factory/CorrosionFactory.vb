@@ -147,6 +147,9 @@ Public NotInheritable Class CorrosionFactory
     ''' same model is returned.
     ''' </summary>
     Private Function manageCorrosionAllowance(ByVal model As CorrosionModel) As CorrosionModel
+        If model Is Nothing Then
+            Return Nothing
+        End If
         If model.getParameter(Global.edu.obrelia.zalbemex.modeling.globalresources.NameList.INHIBITOR_AVAILABILITY) IsNot Nothing Then
             model.getParameter(Global.edu.obrelia.zalbemex.modeling.globalresources.NameList.INHIBITOR_AVAILABILITY).IsVisible = False
         End If
