@@ -52,8 +52,11 @@ Public NotInheritable Class FlowFactory
     ''' </example>
     Public Function createModel(ByVal corrosionCase As AbstractCase, ByVal flowType As Integer) As FlowModel
         ' flowType must map to a prototype below. NONE or an unknown value gives Nothing, which is
-        ' then used without a check.
+        ' returned as is.
         Dim model As FlowModel = genFlowModelByType(flowType)
+        If model Is Nothing Then
+            Return Nothing
+        End If
         ' The case is linked before listenToPrerequisiteModels, the same order as in the other
         ' factories.
         model.setCorrosionCase(corrosionCase)
