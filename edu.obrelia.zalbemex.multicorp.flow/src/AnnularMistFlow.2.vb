@@ -151,6 +151,8 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
                 Dim tauI As Double = 0.5 * fi * rhoG * (Vc - VI) * System.Math.Abs(Vc - VI)
                 m_taul = 0.5 * fl * rhoL * m_Vl(0) ^ 2
                 Dim Si As Double = mGasLiquidModel.getSIAMAnnularMist(filmThicknessFraction)
+                m_SI = Si
+                m_Sl = mGasLiquidModel.getSFAnnularMist()
                 Dim Ac As Double = mGasLiquidModel.getACAnnularMist(filmThicknessFraction)
                 ' The core touches no wall here, so only interfacial shear and core weight set
                 ' the gradient.
