@@ -134,10 +134,22 @@ Public Class AnnularMistFlow
             End If
             Trace.WriteLine("Flow Characteristics calculation for annular mist flow finished.")
         Catch ex As Exception
-            ' The exception is swallowed. Fields set before the failure keep their new values
-            ' and the rest keep their old ones, so the getters can return a partly updated
-            ' mix.
+            ' The failure is traced and the fields are set to NaN, so no object is left
+            ' holding a partly updated mix of values.
             Trace.WriteLine("WARNING: Flow Characteristics for annular mist flow failed to calculate! " + ex.Message, TraceEventType.Error.ToString)
+            Me.m_FE = Double.NaN
+            Me.m_Rl = Double.NaN
+            Me.m_Vl = Double.NaN
+            Me.m_Vg = Double.NaN
+            Me.m_Dhl = Double.NaN
+            Me.m_taul = Double.NaN
+            Me.m_DPtotal = Double.NaN
+            Me.m_Sl = Double.NaN
+            Me.m_AK = Double.NaN
+            Me.m_tauI = Double.NaN
+            Me.m_SI = Double.NaN
+            Me.m_FilmThickness = Double.NaN
+            Me.m_FilmThicknessK = Double.NaN
         End Try
     End Sub
 
