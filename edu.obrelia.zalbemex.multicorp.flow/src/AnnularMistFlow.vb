@@ -167,8 +167,10 @@ Overrides Sub calculate()
             AL = A - AC
             m_AK = AL
             m_tauI = tauI
-            ' This branch does not set m_Sl or m_SI, so getLiquidLayerPerimeter and
-            ' getInterfacialPerimeter return whatever those fields already hold.
+            ' The liquid perimeter is the film wall perimeter and the interfacial perimeter
+            ' is that of the core.
+            m_Sl = mGasLiquidModel.getSFAnnularMist()
+            m_SI = SI
             m_FilmThicknessK = m_FilmThickness
         End If
         Trace.WriteLine("Flow Characteristics calculation for annular mist flow finished.")
@@ -434,7 +436,7 @@ Function fiAM(ByVal Kword As String, ByVal Y As Double, ByVal rhoC As Double, By
         Dim A, AG As Double
         A = Math.PI * D ^ 2 / 4
         AG = mGasLiquidModel.getAGStratified(Y)
-        VG = (A / AG * (Gsg + (Gsl * m_FE)))
+        VG = (A / AG * (Gsg + (Gsl * FE)))
         Dim solv As Solver = New Solver(Me)
         p(0) = Y
         p(1) = VG
