@@ -12,7 +12,7 @@ Imports System.Math
     Inherits GasLiquidFlowCharacteristics
 
     ''' <summary>
-    ''' Results are computed during construction; failures are only traced.
+    ''' Results are computed during construction; failures are traced and leave the results NaN.
     ''' </summary>
     Public Sub New(ByVal glf As GasLiquidFlow, ByRef section As PipeSection)
         MyBase.New(glf, section)
@@ -88,6 +88,12 @@ Imports System.Math
             Trace.WriteLine("Flow Characteristics calculation for bubble flow is finished.")
         Catch ex As Exception
             Trace.WriteLine("Flow Characteristics for bubble flow is not computed correctly!", TraceEventType.Error.ToString)
+            m_Rl = Double.NaN
+            m_Vg = Double.NaN
+            m_Vl = Double.NaN
+            m_taul = Double.NaN
+            m_DPtotal = Double.NaN
+            m_hL = Double.NaN
         End Try
     End Sub
 
