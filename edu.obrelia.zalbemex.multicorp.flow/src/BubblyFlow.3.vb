@@ -85,7 +85,13 @@ Public Class BubblyFlow
             m_taul = 1 / 2 * roc * FG * vm ^ 2
             Trace.WriteLine("Flow Characteristics calculation for bubbly flow is finished.")
         Catch ex As Exception
-            Trace.WriteLine("Flow Characteristics for bubbly flow is not computed correctly!", TraceEventType.Error.ToString)
+            Trace.WriteLine("Flow Characteristics for bubbly flow is not computed correctly! " & ex.Message, TraceEventType.Error.ToString)
+            m_Rl = Double.NaN
+            m_Vg = Double.NaN
+            m_Vl = Double.NaN
+            m_taul = Double.NaN
+            m_DPtotal = Double.NaN
+            m_hL = Double.NaN
         End Try
     End Sub
 
