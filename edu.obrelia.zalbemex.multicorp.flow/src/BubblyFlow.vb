@@ -83,8 +83,14 @@ Imports System.Math
             m_hL = D ' The height of liquid layer in this case is becoming invalidate
             Trace.WriteLine("Flow Characteristics calculation for bubble flow is finished.")
         Catch ex As Exception
-            ' On any exception the fields keep their earlier values, which are zero on the
-            ' first run.
+            ' On any exception the fields are set to NaN so the getters do not report them as
+            ' valid results.
+            m_Rl = Double.NaN
+            m_Vg = Double.NaN
+            m_Vl = Double.NaN
+            m_DPtotal = Double.NaN
+            m_hL = Double.NaN
+            m_taul = Double.NaN
             Trace.WriteLine("Flow Characteristics for bubble flow is not computed correctly!", TraceEventType.Error.ToString)
         End Try
 
