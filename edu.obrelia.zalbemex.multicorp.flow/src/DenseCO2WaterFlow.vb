@@ -704,8 +704,8 @@ Public Class DenseCO2WaterFlow
         ' Cap Dh_L to Dh_P
         Dh_L = Enumerable.Min(New Double() {Dh_L, _D})
 
-        ' Cap Dh_co2 to _D if greater than 1
-        If Dh_co2 > 1 Then Dh_co2 = _D
+        ' Cap Dh_co2 to _D
+        Dh_co2 = Enumerable.Min(New Double() {Dh_co2, _D})
 
         Return (Dh_L, Dh_co2)
 
@@ -815,7 +815,7 @@ Public Class DenseCO2WaterFlow
             Dim f_co2 As Double = tuple_f.Item2
 
             ' Calculate the mean droplet diameter
-            Dim d_mean As Double = calcDMean(f_co2, U_co2, epsilon_diffusivity)
+            Dim d_mean As Double = calcDMean(f_co2, U_co2, calcLiquidHoldup(A_L, A_P))
 
             ' Validate d_mean
             If Double.IsNaN(d_mean) OrElse d_mean <= 0 Then
