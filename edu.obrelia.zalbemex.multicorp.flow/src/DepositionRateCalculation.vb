@@ -9,7 +9,7 @@ Imports System.Math
     Dim ID As Double ' internaldiameter, m
     Dim densityL, densityG, viscosityL, viscosityG, surfaceTension As Double
     Dim meanMW As Double
-    Dim totalPressure, bulkGasTemperature As Double ' Pa for pressure and K for temperature
+    Dim totalPressure, bulkGasTemperature As Double ' bar for pressure and K for temperature
     Public Sub New()
 
     End Sub
@@ -356,27 +356,27 @@ Imports System.Math
             fL = 16 / NRel
         ElseIf NRel > 2000 And NRel <= 2500 Then
             z3 = 16 / NRel
-            z4 = 4 / (-2 * Log(ka / (3.7 * id) - 4.518 / NRel * Log((ka / (3.7 * id)) ^ 1.11 + 6.9 / NRel))) ^ 2
+            z4 = 1 / (4 * (-2 * Log10(ka / (3.7 * id) - 4.518 / NRel * Log10((ka / (3.7 * id)) ^ 1.11 + 6.9 / NRel))) ^ 2)
             If z3 >= z4 Then
                 fL = z3
             Else
                 fL = z4
             End If
         ElseIf NRel > 2500 Then
-            fL = 4 / (-2 * Log(ka / (3.7 * id) - 4.518 / NRel * Log((ka / (3.7 * id)) ^ 1.11 + 6.9 / NRel))) ^ 2
+            fL = 1 / (4 * (-2 * Log10(ka / (3.7 * id) - 4.518 / NRel * Log10((ka / (3.7 * id)) ^ 1.11 + 6.9 / NRel))) ^ 2)
         End If
         If NReg < 2000 Then
             fg = 16 / NReg
         ElseIf NReg > 2000 And NReg <= 2500 Then
             z3 = 16 / NReg
-            z4 = 4 / (-2 * Log(ka / (3.7 * id) - 4.518 / NReg * Log((ka / (3.7 * id)) ^ 1.11 + 6.9 / NReg))) ^ 2
+            z4 = 1 / (4 * (-2 * Log10(ka / (3.7 * id) - 4.518 / NReg * Log10((ka / (3.7 * id)) ^ 1.11 + 6.9 / NReg))) ^ 2)
             If z3 >= z4 Then
                 fg = z3
             Else
                 fg = z4
             End If
         ElseIf NReg > 2500 Then
-            fg = 4 / (-2 * Log(ka / (3.7 * id) - 4.518 / NReg * Log((ka / (3.7 * id)) ^ 1.11 + 6.9 / NReg))) ^ 2
+            fg = 1 / (4 * (-2 * Log10(ka / (3.7 * id) - 4.518 / NReg * Log10((ka / (3.7 * id)) ^ 1.11 + 6.9 / NReg))) ^ 2)
         End If
 
         'Calculate alpha Equation 3.4-17
@@ -402,13 +402,13 @@ Imports System.Math
                 alphal = 0.25 * GussedhL ^ 0.5
             End If
 
-            p = alphal / (3.7 * id) - 4.518 / NReg * Log(alphal / ((3.7 * id) ^ 1.11) + 6.9 / NReg)
+            p = alphal / (3.7 * id) - 4.518 / NReg * Log10((alphal / (3.7 * id)) ^ 1.11 + 6.9 / NReg)
             ' Falls back to 0.0142 when the log argument is not positive, since Log would be
             ' undefined there.
             If p <= 0 Then
                 frictionWG = 0.0142
             Else
-                frictionWG = 4 / (-2 * Log(alphal / (3.7 * id) - 4.518 / NReg * Log(alphal / ((3.7 * id) ^ 1.11) + 6.9 / NReg))) ^ 2
+                frictionWG = 1 / (4 * (-2 * Log10(alphal / (3.7 * id) - 4.518 / NReg * Log10((alphal / (3.7 * id)) ^ 1.11 + 6.9 / NReg))) ^ 2)
             End If
 
         ElseIf id < 0.127 Then
