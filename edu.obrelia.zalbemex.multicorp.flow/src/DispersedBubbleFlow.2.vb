@@ -12,8 +12,8 @@ Imports System.Math
 
     ''' <summary>
     ''' Runs calculate at once, so the result fields are set when construction returns.
-    ''' Exceptions are caught and traced inside calculate, so construction never throws. Fields
-    ''' assigned before a failing step keep their new values.
+    ''' Exceptions are caught and traced inside calculate, so construction never throws. On
+    ''' failure all result fields are set to NaN.
     ''' </summary>
     Public Sub New(ByVal glf As GasLiquidFlow, ByRef section As PipeSection)
         MyBase.New(glf, section)
@@ -103,6 +103,12 @@ Imports System.Math
 
         Catch ex As Exception
             Trace.WriteLine("Flow Characteristics for dispersed bubble flow are not computed correctly!", TraceEventType.Error.ToString)
+            m_Rl = Double.NaN
+            m_Vg = Double.NaN
+            m_Vl = Double.NaN
+            m_taul = Double.NaN
+            m_hL = Double.NaN
+            m_DPtotal = Double.NaN
         End Try
     End Sub
 
