@@ -49,9 +49,8 @@ Public Class DispersedBubbleFlow
     ''' <remarks></remarks>
     Public Overrides Sub calculate()
 
-        ' Any exception is only traced. Fields assigned before the failure keep their new
-        ' values and the rest keep earlier ones, so the getters still return numbers after a
-        ' failed run.
+        ' Any exception is traced and the fields are set to NaN, so callers do not go on with
+        ' values from a failed run.
         Try
             '---------------------------------------------------------------------------------------------------------
             '                                       Define local Variables
@@ -120,6 +119,12 @@ Public Class DispersedBubbleFlow
 
         Catch ex As Exception
             Trace.WriteLine("Flow Characteristics for dispersed bubble flow are not computed correctly!", TraceEventType.Error.ToString())
+            m_Rl = Double.NaN
+            m_Vg = Double.NaN
+            m_Vl = Double.NaN
+            m_taul = Double.NaN
+            m_hL = Double.NaN
+            m_DPtotal = Double.NaN
         End Try
 
     End Sub
