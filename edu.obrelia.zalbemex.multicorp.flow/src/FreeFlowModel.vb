@@ -68,10 +68,10 @@ Public Class FreeFlowModel
 
     Dim reynoldsNumber As Double = waterDensity * internalDiameter * getParameter(modeling.globalresources.NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue / waterViscosity
     ' Blasius-type smooth-pipe friction factor. Re = 100000 gives 0.046 * 0.1 = 0.0046. Zero
-    ' velocity gives Re = 0, an infinite factor and a NaN stress.
+    ' velocity gives Re = 0 and an infinite factor; the stress is then taken as zero.
     Dim waterFricionFactor As Double = 0.046 * Pow(reynoldsNumber, -0.2)
     ' Wall shear stress is 0.5 * rho * f * v². rho = 1000, f = 0.0046 and v = 1 give 2.3.
-    Dim waterPhaseWSS As Double = 0.5 * waterDensity * waterFricionFactor * Pow(getParameter(modeling.globalresources.NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue, 2)
+    Dim waterPhaseWSS As Double = If(reynoldsNumber = 0, 0, 0.5 * waterDensity * waterFricionFactor * Pow(getParameter(modeling.globalresources.NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue, 2))
 
     getParameter(modeling.globalresources.NameList.WSS_IN_WATER_LAYER).CheckHardLimit = False
     getParameter(modeling.globalresources.NameList.WSS_IN_WATER_LAYER).setValue(waterPhaseWSS, True, True)
