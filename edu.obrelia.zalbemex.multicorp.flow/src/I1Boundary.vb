@@ -109,7 +109,7 @@ Public Class I1Boundary
                 End If
                 ' The step grows with each decade of VSL. It is 0.00025 below 0.001, 0.0025 up to
                 ' 0.01, 0.01 up to 0.1, 0.05 up to 1, 0.5 up to 10 and 2.5 beyond.
-                If (input >= mVSLLowBoundPlot) And (input < 0.001) Then
+                If input < 0.001 Then
                     deltaStep = stepSize / 20 / 2
                 ElseIf (input >= 0.001) And (input < 0.01) Then
                     deltaStep = stepSize / 2 / 2
