@@ -152,8 +152,8 @@ Public Class I2Boundary
     End Function
 
     ''' <summary>
-    ''' I2 exists only above cutoffInclination. It then also needs either no T1 intersection with
-    ''' I1, or a T1 intersection lying below the I1/I2 intersection. A missing I1/I2 intersection
+    ''' I2 exists only above cutoffInclination. It then also needs the I1/I2 intersection and either
+    ''' no T1 intersection with I1, or a T1 intersection lying below it. A missing I1/I2 intersection
     ''' while T1 has one gives False.
     ''' </summary>
     Public Overrides Function isExist() As Boolean
@@ -171,7 +171,7 @@ Public Class I2Boundary
             Dim i1i2 As IntersectionI1I2 = New IntersectionI1I2(Me.getBoundarybyTypeName(I1Boundary.Name), Me, mGasLiquidModel)
             Dim intersection As Point2D = i1i2.getIntersectionPoint
             If intersectionT1 Is Nothing Then
-                below_i2_i1_intersect = True
+                below_i2_i1_intersect = Not intersection Is Nothing
             Else
                 If Not intersection Is Nothing Then
                     If intersectionT1.getY < intersection.getY Then
