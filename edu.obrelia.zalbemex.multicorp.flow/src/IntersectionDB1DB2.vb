@@ -44,7 +44,7 @@ Public Class IntersectionDB1DB2
         ' The search runs over the VSL calculation bounds.
         inputValue = mobjBSolver.getSingleSolution(values, "VSG")
         If mobjBSolver.isConverge Then
-            Return New Point2D(inputValue, mDB1DB2Boundary.getDB2Value(inputValue, "VSL"))
+            Return New Point2D(mDB1DB2Boundary.getDB2Value(inputValue, "VSL"), inputValue)
         Else
             ' Without convergence there is no intersection, and DB1DB2Boundary.getValue cannot
             ' be used.
