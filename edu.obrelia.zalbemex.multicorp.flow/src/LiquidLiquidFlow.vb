@@ -918,6 +918,7 @@ Imports edu.obrelia.zalbemex.util.plot
         ' and pressure gradient all belong to the same thickness.
         Me.llMomentum(h)
         Me.getParameter(NameList.WATER_LAYER_VELOCITY).setValue(UW)
+        m_OilLayerVelocity = UO
         m_WallShearStress_WaterLayer = Me.TauW
         Me.getParameter(NameList.WSS_IN_WATER_LAYER).setValue(m_WallShearStress_WaterLayer)
         m_DPTotal = Me.DPtotal
