@@ -234,7 +234,7 @@ Public Class OilWaterSolidWWPRCI
 		' The control point is plotted only when the current inputs lie inside the window.
 		' Concentration is scaled by 100 to match the percentage axis.
 		If tempusL >= YLowerBound AndAlso tempusL <= YUpperBound _
-			AndAlso tempsca >= XLowerBound AndAlso tempsca <= XUpperBound Then
+			AndAlso tempsca >= XLowerBound * 100.0 AndAlso tempsca <= XUpperBound * 100.0 Then
 			Dim pos As New ArrayList
 			pos.Add(New Point2D(tempsca, tempusL))
 			Dim ps As New Series(pos, NameList.CONTROL_POINT)
@@ -788,7 +788,7 @@ Public Class OilWaterSolidWWPRCI
 			DW = Dh
 		End If
 
-		If halfAngle1 > 1 Then
+		If halfAngle1 > Dh Then
 			halfAngle1 = Dh
 		End If
 
