@@ -490,7 +490,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
             [DO] = 4 * ao / sw
         End If
         If DW > SectionD Then DW = SectionD
-        If [DO] > 1 Then [DO] = SectionD
+        If [DO] > SectionD Then [DO] = SectionD
 
         Dim ReW As Double = rhow * UW * DW / muw
         Dim ReO As Double = rhoo * UO * [DO] / muo
@@ -1480,10 +1480,10 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
         Dim dc_deformation As Double
         Dim Um_def As Double = calcCritMixVelDef(Ews, IP, rhoo, muo, rhow, muw, Tsi, inclination, D, pr)
         Dim Um_turb As Double = calcCritMixVelTurbulent(Ews, IP, rhoo, muo, rhow, muw, Tsi, inclination, D, pr)
-        Dim Um_DropSize As Double = calcCritMixVelDropSize(Ews, IP, rhow, muw, rhoo, muo, Tsi, inclination, D, pr)
+        Dim Um_DropSize As Double = calcCritMixVelDropSize(Ews, IP, rhoo, muo, rhow, muw, Tsi, inclination, D, pr)
         Dim Um_Conc As Double = calcCritMixVelConc(Ews, IP, rhoo, muo, rhow, muw, Tsi, inclination, D, pr)
         If Um > Um_Conc Then
-            If Um_turb < Um < Um_def And Math.Abs(inclination) < inclinationStratifiedChurn * Math.PI / 180 Then
+            If Um_turb < Um And Um < Um_def And Math.Abs(inclination) < inclinationStratifiedChurn * Math.PI / 180 Then
                 ''' Dc calculation for only inverted disperssed flow which covers high viscosity and emulsion viscosity calculation models!
 
                 'Calculates the critical droplet size Dc
@@ -1512,7 +1512,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
                 End While
                 dc_deformation = d_m
                 dc = dc_deformation
-            ElseIf Um_turb < Um < Um_DropSize Then
+            ElseIf Um_turb < Um And Um < Um_DropSize Then
                 dc = d_DropSize
             Else
                 dc = dcr
