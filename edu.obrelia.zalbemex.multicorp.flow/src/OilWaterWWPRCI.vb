@@ -857,7 +857,7 @@ Public Class OilWaterWWPRCI
             DW = Dpipe
         End If
 
-        If [DO] > 1 Then
+        If [DO] > Dpipe Then
             [DO] = Dpipe
         End If
 
@@ -2235,7 +2235,7 @@ Public Class OilWaterWWPRCI
         dlimit = 0.2 * D_
         uilimit = calcCritMixVelDef(Ews, IP, rhoo, muo, rhow, muw, Sig, Beta, D_, Epr)
         Dim uicri_turb As Double = calcCritMixVelTurbulent(Ews, IP, rhoo, muo, rhow, muw, Sig, Beta, D_, Epr)
-        Dim uivd_c As Double = calcCritMixVelDropSize(Ews, IP, rhow, muw, rhoo, muo, Sig, Beta, D_, Epr)
+        Dim uivd_c As Double = calcCritMixVelDropSize(Ews, IP, rhoo, muo, rhow, muw, Sig, Beta, D_, Epr)
         Dim uicri_Semi As Double = calcCritMixVelConc(Ews, IP, rhoo, muo, rhow, muw, Sig, Beta, D_, Epr)
 
         'Partial dispersed : weber_number >= crit_weber_number
