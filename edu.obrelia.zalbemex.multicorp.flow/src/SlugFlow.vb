@@ -115,8 +115,7 @@ Public Class SlugFlow
         MyBase.New(glf, section)
         ReDim m_Vl(2)
         ' m_Vl needs three slots (indices 0 to 2) before calculate writes m_Vl(1) and m_Vl(2).
-        ' Without this ReDim those writes throw, and the Catch leaves the results at their
-        ' defaults.
+        ' Without this ReDim those writes throw, and the Catch sets the results to NaN.
         calculate()
     End Sub
 
@@ -127,7 +126,7 @@ Public Class SlugFlow
     ''' <remarks></remarks>
     Public Overrides Sub calculate()
 
-        ' Exceptions are only traced; fields already assigned keep their values.
+        ' Exceptions are traced and the results set to NaN.
         Try
 
             '--------------------------------------------------------------------------------------------------------
@@ -437,6 +436,21 @@ Public Class SlugFlow
             Trace.WriteLine("Flow Characteristics calculation for slug flow is finished.")
         Catch ex As Exception
             Trace.WriteLine("Flow Characteristics for slug flow are not computed correctly!", TraceEventType.Error.ToString())
+            m_hL = Double.NaN
+            m_hLfilm = Double.NaN
+            m_Rl = Double.NaN
+            m_Vg = Double.NaN
+            m_DPtotal = Double.NaN
+            m_taul = Double.NaN
+            m_Dhl = Double.NaN
+            m_Betalength = Double.NaN
+            m_SlugFreq = Double.NaN
+            m_RlLS = Double.NaN
+            m_Sl = Double.NaN
+            m_taulF = Double.NaN
+            m_AK = Double.NaN
+            m_AlF = Double.NaN
+            m_Vl = New Double() {Double.NaN, Double.NaN, Double.NaN}
         End Try
     End Sub
 
@@ -688,8 +702,8 @@ Public Class SlugFlow
         Dim Wetted_Perimeter As Double
         ' The film part Acos(1 - 2 * hL / D) is weighted by 1 - m_Betalength, and the full
         ' wall PI by the slug fraction. hL = D / 2 and m_Betalength 0.4 give 0.5 * PI * 0.6 +
-        ' PI * 0.4 = 0.7 * PI. hL here is m_hL, the averaged layer, not the film.
-        Wetted_Perimeter = System.Math.Acos(1.0 - ((2.0 * Me.getLiquidLayerThickness()) / _
+        ' PI * 0.4 = 0.7 * PI. hL here is m_hLfilm, the film thickness.
+        Wetted_Perimeter = System.Math.Acos(1.0 - ((2.0 * Me.getLiquidFilmThickness()) / _
                                         mFlowModel.getParameter(NameList.SECTION_DIAMETER). _
                                             getDoubleValue())) * (1.0 - m_Betalength) + PI * m_Betalength
         Return Wetted_Perimeter
