@@ -102,7 +102,7 @@ Public Class StratifiedFlow
     ''' <remarks></remarks>
     Public Overrides Sub calculate()
 
-        ' Exceptions are only traced; fields assigned before the failure keep their values.
+        ' Exceptions are traced and the results set to NaN.
         Try
             '---------------------------------------------------------------------------------------------------------
             '                                       Define local Variables
@@ -180,6 +180,17 @@ Public Class StratifiedFlow
 
         Catch ex As Exception
             Trace.WriteLine("Flow Characteristics for stratified flow are not computed correctly!", TraceEventType.Error.ToString())
+            m_hL = Double.NaN
+            m_Dhl = Double.NaN
+            m_Rl = Double.NaN
+            m_Vg = Double.NaN
+            m_Vl = Double.NaN
+            m_taul = Double.NaN
+            m_tauI = Double.NaN
+            m_DPtotal = Double.NaN
+            m_Sl = Double.NaN
+            m_AK = Double.NaN
+            m_SI = Double.NaN
         End Try
 
     End Sub
