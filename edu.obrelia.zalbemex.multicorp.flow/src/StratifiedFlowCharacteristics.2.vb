@@ -16,7 +16,7 @@ End Sub
 
 
 ''' <summary>
-''' Any exception is only traced, and the result fields keep whatever values they already had.
+''' Any exception is traced and the result fields are set to NaN.
 ''' </summary>
 Public Overrides Sub calculate()
     Try
@@ -86,6 +86,17 @@ Public Overrides Sub calculate()
     Catch ex As Exception
         Trace.WriteLine("Flow Characteristics for stratified flow are not computed correctly!", _
                         TraceEventType.Error.ToString)
+        m_hL = Double.NaN
+        m_Dhl = Double.NaN
+        m_Rl = Double.NaN
+        m_Vg = Double.NaN
+        m_Vl = Double.NaN
+        m_taul = Double.NaN
+        m_DPtotal = Double.NaN
+        m_Sl = Double.NaN
+        m_AK = Double.NaN
+        m_tauI = Double.NaN
+        m_SI = Double.NaN
     End Try
 
 
