@@ -123,6 +123,17 @@ Public Class StratifiedFlowCharacteristics
 
         Catch e As Exception
             Trace.WriteLine("Flow Characteristics for stratified flow are not computed correctly!", TraceEventType.Error.ToString)
+            m_hL = Double.NaN
+            m_Rl = Double.NaN
+            m_DPtotal = Double.NaN
+            m_Vg = Double.NaN
+            m_Vl = Double.NaN
+            m_taul = Double.NaN
+            m_Dhl = Double.NaN
+            m_Sl = Double.NaN
+            m_SI = Double.NaN
+            m_AK = Double.NaN
+            m_tauI = Double.NaN
         End Try
     End Sub
 
