@@ -520,12 +520,17 @@ Public Class ThreePhaseShaleFlow
 
         ' Dcrit above was computed from the friction velocity at the actual roughness. The
         ' lift criterion then uses a friction velocity recomputed with zero roughness. The
-        ' zero stays set on the sub-model for every later call.
-        If mGasWaterModel.getParameter(NameList.PIPE_ROUGHNESS).getDoubleValue > 0 Then
+        ' actual roughness is put back on the sub-model afterwards.
+        Dim roughness As Double = mGasWaterModel.getParameter(NameList.PIPE_ROUGHNESS).getDoubleValue
+        If roughness > 0 Then
             mGasWaterModel.getParameter(NameList.PIPE_ROUGHNESS).setValue(0, False, True, False, False)
             mGasWaterModel.calFlowCharacterstics()
         End If
         Ufric = calcFrictionVel()
+        If roughness > 0 Then
+            mGasWaterModel.getParameter(NameList.PIPE_ROUGHNESS).setValue(roughness, False, True, False, False)
+            mGasWaterModel.calFlowCharacterstics()
+        End If
         Dim Dlift As Double = calcCritDropSizeLift(Dmax, Ufric)
         calcLiquidVelocityDlift = Dcrit - Dlift
 
