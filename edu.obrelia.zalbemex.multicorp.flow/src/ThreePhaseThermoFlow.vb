@@ -212,8 +212,8 @@ Public Class ThreePhaseThermoFlow
 
         ' Only the thermocomposition chemistry model supplies the property names this class
         ' copies.
-        If CompModel.ModelName <> NameList.MODEL_NAME_THERMOCOMPOSITION Then
-            Trace.WriteLine($"Chemistry model with name {CompModel.ModelName} is invalid for the ThermoFlow model.", TraceEventType.Error.ToString())
+        If CompModel Is Nothing OrElse CompModel.ModelName <> NameList.MODEL_NAME_THERMOCOMPOSITION Then
+            Trace.WriteLine($"Chemistry model with name {CompModel?.ModelName} is invalid for the ThermoFlow model.", TraceEventType.Error.ToString())
             Throw New Exception
         End If
 
@@ -311,7 +311,7 @@ Public Class ThreePhaseThermoFlow
                 param.setValue("", True, True)
             End If
         Next
-        Dim importStrings As String() = {NameList.WETTING_PHASE, NameList.FLOW_PATTERN, NameList.PRESSURE_GRADIENT}
+        Dim importStrings As String() = {NameList.WETTING_PHASE, NameList.FLOW_PATTERN, NameList.PRESSURE_GRADIENT, NameList.SINGLE_WALL_SHEAR}
         For Each imp As String In importStrings
             If mSinglePhaseModel.getParameter(imp) IsNot Nothing Then
                 If TypeOf mSinglePhaseModel.getParameter(imp) Is StringParameter Then
@@ -445,6 +445,14 @@ Public Class ThreePhaseThermoFlow
         Next
 
         mLiquidLiquidModel.calculating()
+
+        For Each param As AbstractParameter In getParamGroup(NameList.FLOW_OUTPUT).getAllParameters
+            If TypeOf param Is Parameter Then
+                param.setValue(Double.NaN, True, True)
+            ElseIf TypeOf param Is StringParameter Then
+                param.setValue("", True, True)
+            End If
+        Next
 
         ' Copies every sub-model flow output that has a same-named parameter here. Outputs without
         ' a match are ignored.
