@@ -530,16 +530,17 @@ Public Class ThreePhaseWWFlow : Inherits AbstractGasFlowModel : Implements Solva
         Dim mrCont = Me.getParameter(NameList.WATER_VISCOSITY).getDoubleValue
         Dim dmax = mWaterOilModel.calcMaxDropSize(sfT, rhoDisc, mrDisc, rhoCont, mrCont, EM, Cbulk)
         Dim Dcr = calcCritDropSizeGravity(dmax, Ufric, hLk)
+        Dim roughness As Double = mGasWaterModel.getParameter(NameList.PIPE_ROUGHNESS).getDoubleValue
         If mGasWaterModel.getParameter(NameList.PIPE_ROUGHNESS).getDoubleValue > 0 Then
-            ' The zero roughness persists: it is only reset while positive, so after the first
-            ' call mGasWaterModel keeps zero roughness for every later solver evaluation until
-            ' configureGasWaterModel builds a new model. Dcr above was computed before this,
-            ' with the rough-wall friction velocity.
+            ' The roughness is zeroed only for the lift diameter and set back afterwards, so
+            ' later solver evaluations see the pipe roughness again. Dcr above was computed
+            ' before this, with the rough-wall friction velocity.
             mGasWaterModel.getParameter(NameList.PIPE_ROUGHNESS).setValue(0, False, True, False, False)
             mGasWaterModel.calFlowCharacterstics()
         End If
         Ufric = calcFrictionVel()
         Dim Dl = calcCritDropSizeLift(dmax, Ufric)
+        mGasWaterModel.getParameter(NameList.PIPE_ROUGHNESS).setValue(roughness, False, True, False, False)
         ' The result is zero where the gravity-critical diameter equals the lift diameter.
         Return Dcr - Dl
     End Function
@@ -771,13 +772,16 @@ Public Class ThreePhaseWWFlow : Inherits AbstractGasFlowModel : Implements Solva
             Me.getParameter(NameList.PHASE_WETTING_MECHANISM).setValue(NameList.PW_MECHANISM_BOTTOM_COALESCENCE, True, True, False, False)
             Exit Sub
         ElseIf angle > PI / 2 Then 'hydrophobic pipe wall, droplet lift off
-            ' This zeroes roughness on mGasWaterModel for all later use of that model. Dcrit
-            ' was computed earlier with the rough-wall friction velocity, while Dl0 uses the
-            ' smooth-wall one.
+            ' This zeroes roughness on mGasWaterModel while Dl0 is found, then sets it back.
+            ' Dcrit was computed earlier with the rough-wall friction velocity, while Dl0 uses
+            ' the smooth-wall one.
+            Dim roughness As Double = mGasWaterModel.getParameter(NameList.PIPE_ROUGHNESS).getDoubleValue
             mGasWaterModel.getParameter(NameList.PIPE_ROUGHNESS).setValue(0, False, True, False, False)
             mGasWaterModel.calFlowCharacterstics()
             Ufric = Me.calcFrictionVel
             Dim Dl0 = Me.calcCritDropSizeLift(dmax, Ufric)
+            mGasWaterModel.getParameter(NameList.PIPE_ROUGHNESS).setValue(roughness, False, True, False, False)
+            mGasWaterModel.calFlowCharacterstics()
             ' The wall is oil-wet when the gravity-critical diameter exceeds the lift
             ' diameter; it is re-entrainment when both are within dmax.
             If Dcrit > Dl0 Then
