@@ -273,9 +273,9 @@ Public Class ThreePhaseWWShellFlow
                 ' dmv is the Kolmogorov length (nu^3 / eps)^0.25 of the oil.
                 Dim dmv As Double = Math.Pow(Math.Pow(oilVisco / oilDensity, 3) / eps, 0.25)
                 dm = Math.Pow(72 / (Math.Pow(Math.PI, 2) * (3 * waterDensity / oilDensity + 2)), 0.6) * Math.Pow(sigma / oilDensity, 0.6) * Math.Pow(eps, -0.4) * Co  'use4/3 ref.21 1985&2005 newest 3P model,   Co*6^0.6=1.407=1.45/1.059(Yeung2005)
-                If dm / dmv > 1.3 < 13 Then
+                If dm / dmv > 1.3 And dm / dmv < 13 Then
                     dm = Math.Pow(48 / (Math.Pow(Math.PI, 2) * (3 * waterDensity / oilDensity + 2)), 0.6) * Math.Pow(sigma / oilDensity, 0.6) * Math.Pow(eps, -0.4) * Co
-                ElseIf dm <= 1.3 Then
+                ElseIf dm / dmv <= 1.3 Then
                     dm = Math.Pow(48 * oilVisco / (Math.Pow(Math.PI, 2) * oilDensity * (3 * waterDensity / oilDensity + 2)), 1 / 3) * Math.Pow(sigma / oilDensity, 1 / 3) * Math.Pow(eps, -1 / 3) * Co
                 End If
         End Select
@@ -804,6 +804,7 @@ Public Class ThreePhaseWWShellFlow
                 ' only when both sizes fall within dmaxK.
                 If dcK > dlK Then
                     Me.getParameter(NameList.WETTING_PHASE).setValue(NameList.PHASE_WETTING_OILWETTING, True, True, False, False)
+                    Me.getParameter(NameList.WATER_CONCENTRATION_BOTTOM).setValue(CbmaxK, True, True, False, False)
                     If dlK < dmaxK And dcK <= dmaxK Then
                         Me.getParameter(NameList.PHASE_WETTING_MECHANISM).setValue(NameList.PW_MECHANISM_DROPLET_REENTRAINMENT, True, True, False, False)
                     Else
