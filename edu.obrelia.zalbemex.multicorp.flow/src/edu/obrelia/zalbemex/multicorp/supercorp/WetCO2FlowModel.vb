@@ -58,8 +58,8 @@ Public Class WetCO2FlowModel
     ''' 
     Public Overrides Sub calculating()
         Dim message As String
-        ' Any failure is traced and swallowed, so the done message is still logged and
-        ' PRESSURE_DROP may keep an earlier value.
+        ' Any failure is traced and passed on to the caller, so the done message is not logged
+        ' and no earlier PRESSURE_DROP value is taken as this section's result.
         Try
 
             Call MyBase.calculating()
@@ -78,6 +78,7 @@ Public Class WetCO2FlowModel
         Catch ex As Exception
             Me.TraceError("CO2 wet flow calculation was aborted. Reason is " & ex.Message _
                           & vbNewLine & ex.StackTrace)
+            Throw
 
         End Try
 
