@@ -47,6 +47,10 @@ Public Class RegisterForm
     ''' </summary>
     Private Sub bw_RunWorkerCompleted(ByVal sender As System.Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
         Me.ProgressBar1.Visible = False
+        If e.Error IsNot Nothing Then
+            enableDisbaleInput(True)
+            MessageBox.Show("An error occured during registration: " & e.Error.Message)
+        End If
     End Sub
 
     Private Sub bw_DoWork(ByVal sender As System.Object, ByVal e As System.ComponentModel.DoWorkEventArgs)
