@@ -99,6 +99,7 @@ Class Tick
                 tmp.AddString(str, mTickLabelFont, CInt(FontStyle.Regular), 12, New PointF(0, 0), StringFormat.GenericDefault)
                 ' The label is raised 13 units, a little more than the 12-unit font size.
                 g.AddString(str, mTickLabelFont, CInt(FontStyle.Regular), 12, New PointF(tickLine(1).X - tmp.GetBounds().Width - 4, tickLine(1).Y - 13), StringFormat.GenericDefault)
+                tmp.Dispose()
             Else
                 ' On a secondary axis the label goes 4 units to the right of the mark instead of
                 ' to its left.
@@ -220,6 +221,10 @@ Public Class Coordinate
         ' The width is measured before the axis is added, so only the title counts toward
         ' centring.
         callXAxisLabelPosition(dX.GetBounds().Width)
+        dX.Reset()
+        If x_AxisLabel IsNot Nothing Then
+            dX.AddString(x_AxisLabel, mCoordinateLabelFont, CInt(FontStyle.Regular), AXIS_LABEL_FONT_SIZE, x_LabelStartPoint, StringFormat.GenericDefault)
+        End If
 
         dX.AddPath(x_Axis.getDrawList(), True)
 
@@ -242,9 +247,9 @@ Public Class Coordinate
 
         dY2.Reset()
         If hasSecY = True Then
-            ' When the Y title was drawn, this cancels its rotation, so the secondary title gets
+            ' This clears any rotation left from the Y title, so the secondary title gets
             ' only its own +90 degrees.
-            mx.RotateAt(-1 * y_LabelRotationAngle, y_LabelStartPoint)
+            mx.Reset()
             If secY_AxisLabel IsNot Nothing Then
                 Dim ySecLabel As GraphicsPath = New GraphicsPath()
                 ySecLabel.AddString(secY_AxisLabel, mCoordinateLabelFont, CInt(FontStyle.Regular), AXIS_LABEL_FONT_SIZE, secY_LabelStartPoint, StringFormat.GenericDefault)
@@ -335,10 +340,12 @@ Public Class Coordinate
     End Sub
 
     Sub setCanvasWidth(ByVal w As Double)
+        mCanvasWidth = w
         x_Axis.setLength(w)
     End Sub
 
     Sub setCanvasHeight(ByVal h As Double)
+        mCanvasHeight = h
         y_Axis.setLength(h)
 
         If hasSecY = True Then
