@@ -329,8 +329,8 @@ Public Class Draw2DPanel : Inherits FlowLayoutPanel : Implements Drawable2D
 
         For scaleID = 0 To noOfScalePlots - 1
             Dim currentTable As ArrayList = New ArrayList(targetTable(scaleID))
-            Dim values(targetTable(scaleID).Values.Count - 1) As PointF
-            targetTable(scaleID).Values.CopyTo(values, 0)
+            Dim values(targetTable(scaleID).Keys.Count - 1) As PointF
+            targetTable(scaleID).Keys.CopyTo(values, 0)
             Dim point As PointF
             For Each point In values
                 ' This draws a 2 by 2 circle centred on the point, for example from (9, 19) to
@@ -609,7 +609,7 @@ Public Class Draw2DPanel : Inherits FlowLayoutPanel : Implements Drawable2D
                 ' an exception.
                 Dim tXscale As Double = ((mDrawCanvas.drawRectangle.Width - mDrawCanvas.getOriginMargin().X) * (1.0 - (mDrawCanvas.GraphBorderGap))) / (boundingBox(i).Width)
                 viewTransform(i) = New Drawing2D.Matrix()
-                viewTransform(i).Scale(tXscale, current_scale(i).Y)
+                viewTransform(i).Scale(tXscale, -Math.Abs(current_scale(i).Y))
                 ' The signs of the previous scale are re-applied, so an existing mirror survives
                 ' refitting one axis.
                 If (tX < 0) Then
@@ -634,7 +634,7 @@ Public Class Draw2DPanel : Inherits FlowLayoutPanel : Implements Drawable2D
                 Dim tY As Double = current_scale(i).Y
                 Dim tYscale As Double = ((mDrawCanvas.drawRectangle.Height - mDrawCanvas.getOriginMargin().Y) * (1.0 - (mDrawCanvas.GraphBorderGap))) / (boundingBox(i).Height)
                 viewTransform(i) = New Drawing2D.Matrix()
-                viewTransform(i).Scale(current_scale(i).X, -tYscale)
+                viewTransform(i).Scale(Math.Abs(current_scale(i).X), -tYscale)
                 If (tX < 0) Then
                     viewTransform(i).Scale(-1, 1)
                 End If
@@ -843,6 +843,7 @@ Public Class Draw2DPanel : Inherits FlowLayoutPanel : Implements Drawable2D
                 ' by a zero-size box from empty data.
                 boundingBox(scaleID) = New RectangleF(0, 0, 1, 1)
             End If
+            tempPath.Dispose()
 
             ' With origin alignment the box is stretched to reach the data origin. A box at X=2
             ' with width 5 becomes X=0 with width 7, covering 0 to 7.
@@ -947,10 +948,17 @@ Public Class Draw2DPanel : Inherits FlowLayoutPanel : Implements Drawable2D
         Set(ByVal value As Control)
             ' The value must not be Nothing. From then on, every resize of that control resizes
             ' and refits this panel.
+            If mPanelContainer IsNot Nothing Then
+                RemoveHandler mPanelContainer.SizeChanged, AddressOf panelContainer_SizeChanged
+            End If
             mPanelContainer = value
-            AddHandler mPanelContainer.SizeChanged, AddressOf updateSize
+            AddHandler mPanelContainer.SizeChanged, AddressOf panelContainer_SizeChanged
         End Set
     End Property
+
+    Private Sub panelContainer_SizeChanged(ByVal sender As Object, ByVal e As EventArgs)
+        updateSize()
+    End Sub
 
     Public Property Canvas() As Draw2DCanvas
         Get
