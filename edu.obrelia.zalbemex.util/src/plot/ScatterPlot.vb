@@ -215,8 +215,9 @@ Public Class ScatterPlot : Inherits ViewObject
                 minY = Math.Min(s.getYMinimum, minY)
             Next
             ' The box spans every series' extremes. A series with no points reports 0 for each
-            ' extreme, so it pulls the box toward the origin. With no series at all, the extremes
-            ' keep their Double limits.
+            ' extreme, so it pulls the box toward the origin. With no series at all, no box is
+            ' computed here and the handling below applies.
+            If mSeriesGroup.Count = 0 Then Throw New InvalidOperationException("No series to bound.")
             mBoundingBox = New RectangleF(minX, minY, maxX - minX, maxY - minY)
             ' A width or height under 0.01 is widened to 0.01 about its centre, so a series of
             ' equal values still gets a drawable box. Example: if every X equals 5, X becomes
