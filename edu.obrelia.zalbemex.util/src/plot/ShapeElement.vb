@@ -119,8 +119,8 @@ Public Class ShapeElement
             Select Case mShapeType
                 Case ShapeType.GraphicPath
                     ' The stored path itself is returned, not a copy, so a transform applied by
-                    ' drawShape changes this element. The other shapes build a new path on each
-                    ' call.
+                    ' a caller changes this element; drawShape transforms a copy. The other shapes
+                    ' build a new path on each call.
                     Return mGraphicsPath
                 Case ShapeType.Line
 
@@ -169,6 +169,9 @@ Public Class ShapeElement
 
         Dim currentPath As GraphicsPath = toGraphicPath.Clone
         Dim outP(0) As PointF
+        Dim inT() As Byte = currentPath.PathTypes
+        Dim outT(0) As Byte
+        Dim i As Integer = 0
         Dim c As Integer = 0
         ' PointF is a structure, so changing p alters only the copy; the kept points are collected
         ' in outP. Points with a non-positive coordinate are dropped.
@@ -178,10 +181,13 @@ Public Class ShapeElement
                 p.Y = CSng(Math.Log10(p.Y))
                 ReDim Preserve outP(c)
                 outP(c) = p
+                ReDim Preserve outT(c)
+                outT(c) = inT(i)
                 c = c + 1
             End If
+            i = i + 1
         Next
-        Dim newPath As New GraphicsPath(outP, currentPath.PathTypes)
+        Dim newPath As New GraphicsPath(outP, outT)
         Dim nN As New ShapeElement(newPath)
         With nN
             .mSize = mSize
@@ -197,19 +203,33 @@ Public Class ShapeElement
 
     Public Sub drawShape(ByVal g As Graphics, ByVal M As Matrix)
         mGraphics = g
+        If mShapeType <> ShapeType.GraphicPath AndAlso mGraphicsPath IsNot Nothing Then mGraphicsPath.Dispose()
         mGraphicsPath = toGraphicPath()
         If mGraphicsPath Is Nothing Then
             Throw New Exception("Empty graphics path exception, from ShapeElement.vb")
 
         End If
 
-        mGraphicsPath.Transform(M)
-        drawShape()
+        Dim stored As GraphicsPath = Nothing
+        If mShapeType = ShapeType.GraphicPath Then
+            stored = mGraphicsPath
+            mGraphicsPath = CType(stored.Clone(), GraphicsPath)
+        End If
+        Try
+            mGraphicsPath.Transform(M)
+            drawShape()
+        Finally
+            If stored IsNot Nothing Then
+                mGraphicsPath.Dispose()
+                mGraphicsPath = stored
+            End If
+        End Try
 
     End Sub
 
     Public Sub drawShape(ByVal g As Graphics)
         mGraphics = g
+        If mShapeType <> ShapeType.GraphicPath AndAlso mGraphicsPath IsNot Nothing Then mGraphicsPath.Dispose()
         mGraphicsPath = toGraphicPath()
         drawShape()
     End Sub
@@ -235,6 +255,9 @@ Public Class ShapeElement
                 mGraphics.FillEllipse(brush, mGraphicsPath.PathPoints(0).X - mSize / 2, mGraphicsPath.PathPoints(0).Y - mSize / 2, mSize, mSize)
             End If
         End If
+        brush.Dispose()
+        f.Dispose()
+        p.Dispose()
 
 
 
