@@ -43,7 +43,7 @@ Public Class Vector2D
         Dim vLength As Double = v1.length
         Dim theta As Double = angle(v1)
 
-        Return mLength ^ 2 + vLength ^ 2 - 2 * mLength * vLength * Math.Cos(theta)
+        Return mLength * vLength * Math.Cos(theta * Math.PI / 180)
     End Function
 
     Public Overrides Function getDrawList() As System.Collections.Generic.List(Of ShapeElement)
