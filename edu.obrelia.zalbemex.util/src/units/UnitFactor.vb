@@ -75,7 +75,7 @@ Public Class UnitFactor
             Case "/"
                 Return factor / value
             Case "-"
-                Return value + factor
+                Return factor - value
             Case Else
                 Return value
         End Select
