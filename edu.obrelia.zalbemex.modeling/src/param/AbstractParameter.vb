@@ -383,7 +383,7 @@ Namespace param
                 Me.IsParametric = Boolean.Parse(row("isParametric"))
             End If
 
-            If row.Table.Columns.Contains("showInTable") AndAlso row("showInTable") IsNot DBNull.Value Then
+            If row.Table.Columns.Contains("showInTable") AndAlso row("showInTable") IsNot DBNull.Value AndAlso row("showInTable").ToString() <> "" Then
                 ' The text is lower-cased before Enum.Parse, which matches names case-sensitively,
                 ' so the option names must be lower case. For example, "True" becomes "true".
                 Me.ShowInTable = System.Enum.Parse(GetType(AbstractModel.ShowInTableOptions), row("showInTable").ToLower())
