@@ -402,11 +402,11 @@ Namespace param
 
         'clone all the properties of the OptionParameter class
         Public Sub cloneProperties(ByVal p As OptionParameter)
-            ' The arrays are assigned by reference, so the clone and the source share the same
-            ' option and enabled arrays.
+            ' The option names are shared; the clone gets its own copy of the enabled flags, so
+            ' enabling or disabling an option on one does not change the other.
             p.mCurrentIndex = Me.mCurrentIndex
             p.mOptions = Me.mOptions
-            p.mOptionEnabled = Me.mOptionEnabled
+            p.mOptionEnabled = CType(Me.mOptionEnabled.Clone(), Boolean())
             p.DisplayOrder = Me.DisplayOrder
             p.mParamInputNode = Me.mParamInputNode
             p.mToolTips = Me.mToolTips
