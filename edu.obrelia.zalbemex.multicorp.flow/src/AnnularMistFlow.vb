@@ -175,9 +175,23 @@ Overrides Sub calculate()
         End If
         Trace.WriteLine("Flow Characteristics calculation for annular mist flow finished.")
     Catch ex As Exception
-        ' A failure is only traced; fields not reached keep their earlier values, zero after
-        ' construction, and the getters return them.
+        ' On a failure the fields are set to NaN so the getters do not report them as valid
+        ' results.
         Trace.WriteLine("WARNING: Flow Characteristics for annular mist flow failed to calculate! " + ex.Message, TraceEventType.Error.ToString)
+        m_FilmThickness = Double.NaN
+        m_Rl = Double.NaN
+        m_DPtotal = Double.NaN
+        m_FE = Double.NaN
+        m_Vg = Double.NaN
+        m_taul = Double.NaN
+        m_Dhl = Double.NaN
+        m_Sl = Double.NaN
+        m_FilmThicknessK = Double.NaN
+        m_AK = Double.NaN
+        m_tauI = Double.NaN
+        m_SI = Double.NaN
+        m_Vl(0) = Double.NaN
+        m_Vl(1) = Double.NaN
     End Try
 End Sub
 Function calcEntrainmentFraction(ByVal Input As String) As Double

@@ -71,9 +71,15 @@ Imports edu.obrelia.zalbemex.modeling.globalresources
             m_DPtotal = p1 + p2
             Trace.WriteLine("Flow Characteristics calculation for dispersed bubble flow is finished.")
         Catch ex As Exception
-            ' A failure is only traced. Fields keep their previous values, which are zero if the
-            ' first run fails.
+            ' On a failure the fields are set to NaN so the getters do not report them as valid
+            ' results.
             Trace.WriteLine("Flow Characteristics for dispersed bubble flow are not computed correctly!", TraceEventType.Error.ToString)
+            m_Rl = Double.NaN
+            m_Vg = Double.NaN
+            m_Vl = Double.NaN
+            m_taul = Double.NaN
+            m_DPtotal = Double.NaN
+            m_hL = Double.NaN
         End Try
     End Sub
 

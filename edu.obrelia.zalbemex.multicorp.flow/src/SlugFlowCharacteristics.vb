@@ -11,8 +11,7 @@ Public Class SlugFlowCharacteristics : Inherits GasLiquidFlowCharacteristics
 
     ''' <summary>
     ''' All results are computed once, by calculate() from the constructor. The getters only
-    ''' return these fields, so after a failed calculation they hold whatever was assigned
-    ''' before the failure.
+    ''' return these fields, so after a failed calculation they hold NaN.
     ''' </summary>
     Private m_Vg As Double ' In situ gas velocity
     ''' <summary>
@@ -300,8 +299,27 @@ Public Class SlugFlowCharacteristics : Inherits GasLiquidFlowCharacteristics
             m_AlF = AlF
             Trace.WriteLine("Flow Characteristics calculation for slug flow is finished.")
         Catch e As Exception
-            ' The exception is only traced, not rethrown.
+            ' The exception is only traced, not rethrown; the fields are set to NaN so the getters
+            ' do not report them as valid results.
             Trace.WriteLine("Flow Characteristics for slug flow are not computed correctly!", TraceEventType.Error.ToString)
+            m_Vg = Double.NaN
+            m_taul = Double.NaN
+            m_taulsf = Double.NaN
+            m_Rl = Double.NaN
+            m_DPtotal = Double.NaN
+            m_SlugFreq = Double.NaN
+            m_hL = Double.NaN
+            m_hLfilm = Double.NaN
+            m_Dhl = Double.NaN
+            m_RlLS = Double.NaN
+            m_AK = Double.NaN
+            m_Sl = Double.NaN
+            m_taulF = Double.NaN
+            m_AlF = Double.NaN
+            m_Betalength = Double.NaN
+            For i As Integer = 0 To m_Vl.Length - 1
+                m_Vl(i) = Double.NaN
+            Next
         End Try
     End Sub
 
