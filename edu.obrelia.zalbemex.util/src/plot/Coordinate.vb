@@ -239,6 +239,7 @@ Public Class Coordinate
 
             yLabel.Transform(mx)
             dY.AddPath(yLabel, False)
+            yLabel.Dispose()
         End If
 
         ' After the -90 degree rotation, the bounds height is the length of the title text.
@@ -256,6 +257,7 @@ Public Class Coordinate
                 mx.RotateAt(secY_LabelRotationAngle, secY_LabelStartPoint)
                 ySecLabel.Transform(mx)
                 dY2.AddPath(ySecLabel, False)
+                ySecLabel.Dispose()
             End If
             callSecYAxisLabelPosition(dY2.GetBounds().Height)
             dY2.AddPath(secY_Axis.getDrawList(), True)

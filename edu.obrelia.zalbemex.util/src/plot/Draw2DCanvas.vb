@@ -390,12 +390,12 @@ Public Class Draw2DCanvas
 
                         If .targetTable(plotIndex) Is Nothing Then Exit Try
                         Dim targetValues As ArrayList = New ArrayList(.targetTable(plotIndex))
-                        Dim tableSize As Integer = .targetTable(plotIndex).Values.Count
+                        Dim tableSize As Integer = .targetTable(plotIndex).Keys.Count
                         If tableSize = 0 Then
                             Exit Try
                         End If
                         Dim valueArr(tableSize - 1) As PointF
-                        .targetTable(plotIndex).Values.CopyTo(valueArr, 0)
+                        .targetTable(plotIndex).Keys.CopyTo(valueArr, 0)
                         ' valueArr(0) is taken as the nearest point, so the comparator must order
                         ' points by closeness to newPoint. The whole table is sorted for each plot
                         ' on every refresh.

@@ -121,6 +121,7 @@ Public Class ShapeElement
                     ' The stored path itself is returned, not a copy, so a transform applied by
                     ' a caller changes this element; drawShape transforms a copy. The other shapes
                     ' build a new path on each call.
+                    gp.Dispose()
                     Return mGraphicsPath
                 Case ShapeType.Line
 
