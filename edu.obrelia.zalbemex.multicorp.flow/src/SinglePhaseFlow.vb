@@ -140,7 +140,7 @@ Public Class SinglePhaseFlow
         DPgravity = -Den_Water * GRAVACCELERATION * Sin(beta * PI / 180)
         ' This equals -4 tau / D with the tau set in CalSingleWallShear; e.g. f = 0.005, 1000
         ' kg/m^3, 1 m/s and 0.1 m give -100 Pa/m.
-        DPfriction = -2 * Fw * Den_Water * vsw ^ 2 / Dm
+        DPfriction = If(NReWater = 0, 0, -2 * Fw * Den_Water * vsw ^ 2 / Dm)
         DPtotal = DPgravity + DPfriction
         ' Both parameters receive the same per-length value.
         getParameter(NameList.PRESSURE_DROP).setValue(DPtotal, True, True, False, False)
@@ -160,7 +160,7 @@ Public Class SinglePhaseFlow
         NReWater = Den_Water * vsw * Dm / Vis_Water
         fwater = calcFrictionFactor(NReWater)
         ' e.g. f = 0.005, 1000 kg/m^3 and 1 m/s give 2.5 Pa.
-        getParameter(NameList.SINGLE_WALL_SHEAR).setValue(fwater * Den_Water * vsw ^ 2 / 2, True, True, False, False)
+        getParameter(NameList.SINGLE_WALL_SHEAR).setValue(If(NReWater = 0, 0, fwater * Den_Water * vsw ^ 2 / 2), True, True, False, False)
     End Sub
 
 

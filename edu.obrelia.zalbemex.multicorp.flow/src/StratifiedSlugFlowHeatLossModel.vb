@@ -177,6 +177,7 @@ Public Class StratifiedSlugFlowHeatLossModel
                     mFlow.flowModel.getParameter(NameList.FLOW_PATTERN).getStringValue() = NameList.FLOW_PATTERN_STRATIFIED Or _
                     mFlow.flowModel.getParameter(NameList.FLOW_PATTERN).getStringValue() = NameList.FLOW_PATTERN_STRATIFIED_WAVY) Then
                     hL = mFlow.getWaterAndOilLayerThickness()
+                    arc = calcArc(hL)
                 End If
             End If
         End If
