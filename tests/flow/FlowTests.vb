@@ -43,6 +43,7 @@ Public Class FlowTests
         Assert.InRange(v(slow, N.WATER_VISCOSITY), 0.0008, 0.001)
         Assert.InRange(v(slow, N.WSS_IN_WATER_LAYER), 0.3, 1.5)
         Assert.True(v(fast, N.WSS_IN_WATER_LAYER) > 5 * v(slow, N.WSS_IN_WATER_LAYER))
+        Assert.Equal(0.0, v(run(1, N.SUPERFICIAL_WATER_VELOCITY, 0.0), N.WSS_IN_WATER_LAYER))
     End Sub
 
     <Fact>
@@ -50,7 +51,7 @@ Public Class FlowTests
         Dim low = run(2, N.SUPERFICIAL_WATER_VELOCITY, 0.1, N.SUPERFICIAL_OIL_VELOCITY, 0.4)
         Assert.Equal(N.FLOW_PATTERN_STRATIFIED, s(low, N.FLOW_PATTERN))
         Assert.InRange(v(low, N.WATER_LAYER_THICKNESS), 0.001, 0.05)
-        Assert.True(v(low, N.PRESSURE_GRADIENT) < 0 AndAlso v(low, N.WATER_LAYER_VELOCITY) > 0)
+        Assert.True(v(low, N.PRESSURE_GRADIENT) < 0 AndAlso v(low, N.WATER_LAYER_VELOCITY) > 0 AndAlso v(low, N.OIL_LAYER_VELOCITY) > 0)
         Dim high = run(2, N.SUPERFICIAL_WATER_VELOCITY, 2.0, N.SUPERFICIAL_OIL_VELOCITY, 8.0)
         Assert.Equal(N.FLOW_PATTERN_WATER_IN_OIL_DISPERSED, s(high, N.FLOW_PATTERN))
         Assert.Equal(N.PHASE_WETTING_OILWETTING, s(high, N.WETTING_PHASE))

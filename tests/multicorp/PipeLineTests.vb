@@ -37,6 +37,10 @@ Public Class PipeLineTests
         s1.doCalculation()
         Assert.Equal(100.0, value(s1, NameList.SECTION_LENGTH), 3)
         Assert.Equal(90.0, value(s1, NameList.SECTION_INCLINATION), 3)
+        ' A moved end point gives the new length, which the step length follows.
+        s1.getParameter(NameList.END_Y_PARAMETER).setValue(250.0, False)
+        s1.doCalculation()
+        Assert.Equal(200.0 / value(s1, NameList.PIPESECTION_NUMBER_STEP), value(s1, NameList.STEP_LENGTH), 3)
         line.removeSection(s1)
         line.removeSection(s0)
         Assert.Equal(1, line.getAllSections().Length)

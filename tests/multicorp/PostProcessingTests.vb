@@ -42,6 +42,20 @@ Public Class PostProcessingTests
     End Sub
 
     <Fact>
+    Public Sub ParametricOutputFileIsRead()
+        Dim result As New MultiplexModelResult(AppTests.newCase())
+        CorrosionResultManager.setCorrosionResult(result)
+        Dim f As String = Path.GetTempFileName()
+        ' The rows (1, 12) and (11, 2) join to the same text without a separator.
+        File.WriteAllLines(f, {"#Culture", "en-US", "#", NameList.TEMPERATURE & "{1/11}," & NameList.TOTAL_PRESSURE & "{2/12}," & NameList.CORROSION_RATE,
+            "1,2,1.5", "11,2,2.5", "1,12,3.5", "11,12,4.5"})
+        result.doLoadData(f)
+        Dim sets = result.getDataSet({NameList.TEMPERATURE, NameList.TOTAL_PRESSURE})
+        Assert.Equal(New Object() {1.5, 2.5}, sets(0).getYValues().ToArray())
+        Assert.Equal(New Object() {3.5, 4.5}, sets(1).getYValues().ToArray())
+    End Sub
+
+    <Fact>
     Public Sub TransientResultGoesToSeriesAndSheet()
         Dim result As New FreePostProcessingResult(AppTests.newCase())
         result.setSpecies({"Fe2+"})
