@@ -39,7 +39,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
             Dim muL As Double = mFlowModel.getParameter(NameList.WATER_VISCOSITY).getDoubleValue
             Dim muC As Double = mFlowModel.getParameter(NameList.GAS_VISCOSITY).getDoubleValue
             ' A fixed g of 9.81 assumes SI inputs throughout.
-            Dim g As Double = 9.81
+            Dim g As Double = GRAVACCELERATION
             Dim solverobj As Solver = New Solver(Me)
 
             ' Both sides are in radians. inclinationStratifiedAnnular is in degrees, as
@@ -353,7 +353,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
             Dim VI As Double = mGasLiquidModel.calcInterfacialVel(second, FE, "Horizontal")
             dpFredL = 1 / 2 * fiG * rhoCore * (AG - VI) * System.Math.Abs(AG - VI)
             ' Buoyancy from the film-core density difference, zero for a horizontal line.
-            dpAcc = (rhoL - rhoCore) * 9.81 * Math.Sin(beta)
+            dpAcc = (rhoL - rhoCore) * GRAVACCELERATION * Math.Sin(beta)
             ' Film and core momentum balances are subtracted so the pressure gradient cancels.
             ' The root is the x at which the shear forces and the buoyancy term (rhoL -
             ' rhoCore)*g*sin(beta) balance.
@@ -361,7 +361,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
 
         Else
             Dim kword As String
-            Dim g As Double = 9.81
+            Dim g As Double = GRAVACCELERATION
             Dim beta As Double = mFlowModel.getParameter(NameList.SECTION_INCLINATION).getDoubleValue / 180 * Math.PI
             Y = result
             Dim FE As Double = calcEntrainmentFraction("Display")

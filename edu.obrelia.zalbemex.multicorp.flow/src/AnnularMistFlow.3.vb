@@ -40,7 +40,7 @@ Public Class AnnularMistFlow
             Dim rog As Double = CDbl(mFlowModel.getParameter(NameList.GAS_DENSITY).getDoubleValue)
             Dim mul As Double = CDbl(mFlowModel.getParameter(NameList.WATER_VISCOSITY).getDoubleValue)
             Dim mug As Double = CDbl(mFlowModel.getParameter(NameList.GAS_VISCOSITY).getDoubleValue)
-            Dim g As Double = 9.81
+            Dim g As Double = GRAVACCELERATION
 
             'declare variables that will be used in calculation throughout function AnnularFlowR1
             Dim Rl, rogc, vcam, dhl, recam, fe, dpfi, taul, AG, AL, SI, ksi As Double
@@ -248,11 +248,11 @@ Public Class AnnularMistFlow
             Dim taui As Double = 1 / 2 * FI * rog * (vsgs - vsls) * Abs(vsgs - vsls)
 
             'Check Results
-            Return ((taul * sl / al) - (taug * sg / ag) - (taui * si * (1 / al + 1 / ag)) + (rol - dgc) * 9.81 * Sin(inclination))
+            Return ((taul * sl / al) - (taug * sg / ag) - (taui * si * (1 / al + 1 / ag)) + (rol - dgc) * GRAVACCELERATION * Sin(inclination))
 
         Else 'calc Liquid Holdup
             Dim inclination As Double = CDbl(mFlowModel.getParameter(NameList.SECTION_INCLINATION).getDoubleValue) / 180 * PI
-            Dim g As Double = 9.81
+            Dim g As Double = GRAVACCELERATION
 
             ' Combined film and core momentum balance: film wall shear minus interfacial shear
             ' over both areas, plus buoyancy from the density difference along the
@@ -433,7 +433,7 @@ Public Class AnnularMistFlow
         Dim sigma As Double = CDbl(mFlowModel.getParameter(NameList.GAS_LIQUID_SURFACE_TENSION).getDoubleValue)
         Dim vSg As Double = CDbl(mFlowModel.getParameter(NameList.SUPERFICIAL_GAS_VELOCITY).getDoubleValue)
         Dim vSl As Double = CDbl(mFlowModel.getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue)
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
 
         'Final Entrainment Fraction
         Dim noneEF As Double

@@ -78,7 +78,7 @@ Imports System.Math
             m_taul = 0.5 * rho_m * f * Vm ^ 2
 
             ' Gravity term. It is negative for upward inclination.
-            dpdx_g = -rho_m * 9.81 * Math.Sin(incl)
+            dpdx_g = -rho_m * GRAVACCELERATION * Math.Sin(incl)
             dpdx_fg = -4 * m_taul / diameter
             m_DPtotal = dpdx_g + dpdx_fg
 
@@ -126,7 +126,7 @@ Imports System.Math
 
         ' Same rise velocity as the dispersed bubble model, about 0.245 for rho_l 1000, rho_g
         ' 50, sigma 0.07.
-        V_0 = 1.53 * ((rho_l - rho_g) * 9.81 * sigma / (rho_l ^ 2)) ^ 0.25
+        V_0 = 1.53 * ((rho_l - rho_g) * GRAVACCELERATION * sigma / (rho_l ^ 2)) ^ 0.25
 
         Return Vsg / (1 - Rl) - C0 * Vm - V_0 * Math.Sin(incl) * Math.Sqrt(Rl)
     End Function

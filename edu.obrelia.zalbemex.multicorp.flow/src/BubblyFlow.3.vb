@@ -74,7 +74,7 @@ Public Class BubblyFlow
             ' A zero holdup divides by zero and yields Infinity rather than an exception.
             m_Vl = vSl / m_Rl
 
-            ZG = -roc * 9.81 * Sin(inclination)
+            ZG = -roc * GRAVACCELERATION * Sin(inclination)
             ' Friction gradient in Fanning form, 2*f*rho*v^2/d.
             Z = -2 * FG * roc * vm ^ 2 / d
             m_DPtotal = ZG + Z
@@ -111,7 +111,7 @@ Public Class BubblyFlow
         a = 1.15
         b = vSg + vSl
         ' Bubble rise velocity, 1.53*((rol-rog)*g*sigma/rol^2)^0.25.
-        Dco = 1.53 * ((rol - rog) * 9.81 * o / rol ^ 2) ^ 0.25
+        Dco = 1.53 * ((rol - rog) * GRAVACCELERATION * o / rol ^ 2) ^ 0.25
 
         ' Drift-flux residual: gas velocity = 1.15 * mixture velocity + bubble rise velocity *
         ' sin(inclination) * sqrt(RL). RL = 1 divides by zero.

@@ -93,7 +93,7 @@ Imports System.Math
 
             ' Gravity term, with g = 9.81. It is negative for upward inclination, adding to
             ' the pressure loss.
-            dpdx_g = -rho_m * 9.81 * Math.Sin(incl)
+            dpdx_g = -rho_m * GRAVACCELERATION * Math.Sin(incl)
             ' Force balance on a full circular section: perimeter pi*D over area pi*D^2/4
             ' gives 4/D.
             dpdx_fg = -4 * m_taul / diameter
@@ -118,7 +118,7 @@ Imports System.Math
     ''' </summary>
     Public Function calcDeltaVel(ByVal Usg As Double, ByVal Usl As Double, ByVal Rl As Double) As Double
 
-        Dim H As Double = 9.81
+        Dim H As Double = GRAVACCELERATION
         Dim diameter As Double = mFlowModel.getParamValue(NameList.SECTION_DIAMETER)
         Dim incl As Double = mFlowModel.getParameter(NameList.SECTION_INCLINATION).getDoubleValue / 180 * PI
         Dim rho_l As Double = mFlowModel.getParameter(NameList.WATER_DENSITY).getDoubleValue

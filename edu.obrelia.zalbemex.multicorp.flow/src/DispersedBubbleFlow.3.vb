@@ -110,7 +110,7 @@ Public Class DispersedBubbleFlow
 
             ' Gravity term with mixture density; an upward section (positive angle) makes it
             ' negative.
-            DPacceleration = -RhoM * 9.81 * Sin(xita)
+            DPacceleration = -RhoM * GRAVACCELERATION * Sin(xita)
             ' Wall shear times perimeter PI * D, over area PI * D^2 / 4, gives 4 * tau / D.
             DPfriction = -4 * m_taul / D
             m_DPtotal = DPacceleration + DPfriction
@@ -141,7 +141,7 @@ Public Class DispersedBubbleFlow
         ' Residual for the holdup solver. It reduces to Usl / Rl - Usg / (1 - Rl) + Vb *
         ' Sin(xita), which is zero when the gas outruns the liquid by the component of bubble
         ' rise velocity along the pipe. Rl equal to 0 or 1 divides by zero.
-        Dim g As Double = 9.81
+        Dim g As Double = GRAVACCELERATION
         Dim D As Double = mFlowModel.getParamValue(NameList.SECTION_DIAMETER)
         Dim xita As Double = mFlowModel.getParameter(NameList.SECTION_INCLINATION).getDoubleValue() / 180 * PI
         Dim Rhol As Double = mFlowModel.getParameter(NameList.WATER_DENSITY).getDoubleValue()

@@ -54,7 +54,7 @@ Imports System.Math
             Dim dpdx_fg As Double
 
             ' Gravity term, negative for upward inclination.
-            dpdx_g = -rho * 9.81 * Math.Sin(incl)
+            dpdx_g = -rho * GRAVACCELERATION * Math.Sin(incl)
             dpdx_fg = -4 * tau_w / diameter
             m_DPtotal = dpdx_g + dpdx_fg
 

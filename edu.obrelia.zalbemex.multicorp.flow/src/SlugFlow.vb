@@ -145,7 +145,7 @@ Public Class SlugFlow
             '                                   Read known variables
             '   Read the known variables that have been passed from other models or are known from the problem set up
             '--------------------------------------------------------------------------------------------------------
-            Dim Gravity As Double = 9.81
+            Dim Gravity As Double = GRAVACCELERATION
             Dim Usl As Double = mFlowModel.getParameter(NameList.SUPERFICIAL_WATER_VELOCITY).getDoubleValue()
             Dim Usg As Double = mFlowModel.getParameter(NameList.SUPERFICIAL_GAS_VELOCITY).getDoubleValue()
             Dim theta As Double = mFlowModel.getParameter(NameList.SECTION_INCLINATION).getDoubleValue()

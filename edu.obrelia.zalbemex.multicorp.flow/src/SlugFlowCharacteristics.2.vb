@@ -21,7 +21,7 @@ End Sub
 ''' </summary>
 Public Overrides Sub calculate()
     Try
-        Dim g As Double = 9.81, mVSL As Double, mVSG As Double
+        Dim g As Double = GRAVACCELERATION, mVSL As Double, mVSG As Double
         Dim RhoG As Double, SectionInc As Double, D As Double
         Dim mAreaCir As Double, RhoL As Double, mViscL As Double
         Dim mReL As Double, mFrq As Double, mViscG As Double, mFrL As Double

@@ -167,7 +167,7 @@ Public Class StratifiedFlow
             ' The gradient comes from the gas-layer balance. Gravity therefore uses gas
             ' density, and friction is the gas wall shear plus interface shear over the gas
             ' area.
-            DPacceleration = -RhoG * 9.81 * Sin(xita)
+            DPacceleration = -RhoG * GRAVACCELERATION * Sin(xita)
             m_DPtotal = DPacceleration + DPfriction
 
             ' Stored for flow-pattern mapping and for the perimeter, area and shear getters.

@@ -21,7 +21,7 @@ End Sub
 Public Overrides Sub calculate()
     Try
 
-        Dim g As Double = 9.81, mVSL As Double, mVSG As Double
+        Dim g As Double = GRAVACCELERATION, mVSL As Double, mVSG As Double
         Dim RhoG As Double, Ag As Double, SectionInc As Double
         Dim D As Double
         Dim tauG As Double, tauI As Double, AL As Double, SL As Double, SG As Double, SI As Double

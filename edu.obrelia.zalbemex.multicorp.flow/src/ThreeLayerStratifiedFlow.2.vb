@@ -93,8 +93,8 @@ Imports edu.obrelia.zalbemex.multicorp.basemodel
         ' friction factor is never below 0.0142.
         tauOW = (Math.Max(fio, 0.0142)) * 0.5 * po * (UO - UW) * Math.Abs(UO - UW)
         ' Inclination is in degrees.
-        gravF = (pg - po) * 9.81 * Math.Sin(ia * Math.PI / 180)
-        gravG = (po - pw) * 9.81 * Math.Sin(ia * Math.PI / 180)
+        gravF = (pg - po) * GRAVACCELERATION * Math.Sin(ia * Math.PI / 180)
+        gravG = (po - pw) * GRAVACCELERATION * Math.Sin(ia * Math.PI / 180)
         ' funcF is the gas-oil balance the bisection drives to zero; funcG is the oil-water
         ' balance checked by the sweep.
         funcF = tauG * SG / AG - tauO * SL / APW + tauI1 * SI1 * (1 / APW + 1 / AG) - tauOW * SI / APW + gravF
