@@ -243,7 +243,7 @@ Public Class SlugFlowCharacteristics : Inherits GasLiquidFlowCharacteristics
                 Vg = Vtb + (VSM - Vtb) * (1 - CLK) / (1 - RlF) ' in situ gas velocity, m/s
                 m_Vg = Vg
                 Betalf = 1 - (vsg - VSM * (1 - CLK)) / (Vg * (1 - RlF) - VSM * (1 - CLK)) ' relative length of slug
-                ' a negative relative slug length falls back to half, as in the stratified branch
+                ' A negative relative slug length falls back to half, as in the stratified branch.
                 If Betalf < 0 Then Betalf = 0.5
                 m_Betalength = Betalf
                 m_Rl = CLK * Betalf + RlF * (1 - Betalf)

@@ -207,7 +207,7 @@ Namespace postprocessing
                 sheet.Cells(cur(0), cur(1) + 10 + addRow).Value = NameList.MEG_DEG
                 sheet.Cells(cur(0), cur(1) + 11 + addRow).Value = NameList.MEG_CONDENSATION_RATE
             End If
-            sheet.Range("A1:L1").Style = "Heading 3"
+            sheet.Range(sheet.Cells(cur(0), cur(1)), sheet.Cells(cur(0), cur(1) + 11)).Style = "Heading 3"
 
             ' set units
             cur(0) += 1

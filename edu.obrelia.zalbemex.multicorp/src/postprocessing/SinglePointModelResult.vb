@@ -223,12 +223,9 @@ Namespace postprocessing
             CorrosionResultManager.getInstance.IsGraphDisplayed = False
             CorrosionResultManager.getInstance.IsDataSelected = False
         Catch ex As Exception
+            If outputFileReader IsNot Nothing Then outputFileReader.Close()
             Trace.WriteLine("Failed to load output data", TraceEventType.Error.ToString)
             mHasData = False
-        Finally
-            If outputFileReader IsNot Nothing Then
-                outputFileReader.Close()
-            End If
         End Try        
     End Sub
 
