@@ -420,10 +420,10 @@ Public Class condRateDiff
 		MEGcondensationrate = Kc(12) * MixedVaporDensityAtmeanT * (MassFractionAtTb(12) - MassFractionAtTi(12)) / MEGLiquidDensity * 1000000
 		Dim QcondMEG As Double = MEGcondensationrate * MEGLiquidDensity * MEGLiqHeatofVap / 1000000
 
-		MEGcontentTop = 0
+		Me.MEGcontentTop = 0
 		' Percentage of MEG among the MEG and water rates; for example, MEG 1 and water 9 give 10.
 		' Both rates at 0 gives NaN.
-		MEGcontentTop = (MEGcondensationrate / (MEGcondensationrate + CondensationrateH2o)) * 100
+		Me.MEGcontentTop = (MEGcondensationrate / (MEGcondensationrate + CondensationrateH2o)) * 100
 
 		' This sum is compared with QfromOutside in calcCondRateDiff.
 		QcondTotal = Qdiff + QcondHCAtTb.Sum + Qcondh2o + QcondMEG
@@ -683,7 +683,7 @@ Public Class condRateDiff
 		Dim mDensityAir As Double = 101325 * mMolarWeightAir / (8.314 * OutsideTempKelvin)
 		Dim mDensityH2O As Double = 0.00002 * (OutsideTempKelvin - 273.15) ^ 3 - 0.006 * (OutsideTempKelvin - 273.15) ^ 2 + 0.0209 * (OutsideTempKelvin - 273.15) + 1000.1
 		Dim mCpAir As Double = (28960.0 + 9390.0 * (3012.0 / OutsideTempKelvin / ((Math.Exp(3012.0 / OutsideTempKelvin) - Math.Exp(-3012.0 / OutsideTempKelvin)) / 2.0)) ^ 2.0 + 7580.0 * (1484.0 / OutsideTempKelvin / ((Math.Exp(1484.0 / OutsideTempKelvin) + Math.Exp(-1484.0 / OutsideTempKelvin)) / 2.0)) ^ 2.0) / (mMolarWeightAir * 1000)
-		Dim mCpH2O As Double = h2oLiquidHeatCapacity(OutsideTempKelvin)
+		Dim mCpH2O As Double = h2oLiquidHeatCapacity(OutsideTempKelvin) / MolecularWeight(3)
 		Dim mMu_inf As Double = 3.617
 		Dim mTk As Double = 97.0
 		Dim mReduce_Tempe As Double = OutsideTempKelvin / mTk

@@ -10,9 +10,10 @@ Public Class CondensationTests
     ''' <summary>
     ''' A new case turned top-of-line (corrosion type 2) with gas-water flow (flow type 3), which
     ''' joins the condensation model to the case's pipeline: 60 C, 10 bar (1 bar CO2, 8 bar CH4),
-    ''' the pipe in air at tOut. The case's pre-calculations run.
+    ''' the pipe in air at tOut, with the MEG fraction given in the liquid at the bottom. The case's
+    ''' pre-calculations run.
     ''' </summary>
-    Private Function model(tOut As Double) As CondensationModel
+    Private Function model(tOut As Double, Optional meg As Double = 0) As CondensationModel
         cc = AppTests.newCase()
         cc.selectFlowType(3, False)
         cc.selectCorrosionType(2)
@@ -22,6 +23,7 @@ Public Class CondensationTests
         Dim cm As CondensationModel = cc.getModel(NameList.MODEL_TYPE_CONDENSATION)
         cm.getParameter(NameList.ENVIRONMENT_TYPE).setValue(2, False)
         cm.getParameter(NameList.OUTSIDE_TEMPERATURE).setValue(tOut, False)
+        cm.getParameter(NameList.MEG_DEG).setValue(meg, False)
         cc.preCalculate()
         Return cm
     End Function
@@ -33,6 +35,13 @@ Public Class CondensationTests
     <Fact>
     Public Sub ColderOutsideCondensesMore()
         Assert.True(value(model(0.0), NameList.CONDENSATION_RATE) > 1.1 * value(model(20.0), NameList.CONDENSATION_RATE))
+    End Sub
+
+    <Fact>
+    Public Sub MegAtTheBottomCondensesAtTheTop()
+        Dim cm = model(10.0, 0.5)
+        Assert.True(value(cm, NameList.MEG_CONDENSATION_RATE) > 0)
+        Assert.InRange(value(cm, NameList.MEG_CONTENT_TOP), 0.0001, 1)
     End Sub
 
     <Fact>
