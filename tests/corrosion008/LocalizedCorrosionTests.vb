@@ -33,8 +33,35 @@ Public Class LocalizedCorrosionTests
     ' plots finite ratios and names the condition of the maximum ratio.
     <Fact>
     Public Sub AutomatonGivesPittingRatioAndConditionFromUniformRate()
-        ' A single run (simulation type 1, which a new case leaves disabled), joined by the case's
-        ' own handler: the uniform model, with the localized model listening to it.
+        Dim canvas As New Canvas()
+        Dim pitting = automaton(canvas)
+        pitting.simulate()
+
+        Assert.NotEmpty(canvas.Ratios)
+        Assert.All(canvas.Ratios, Sub(r) Assert.True(r >= 1 AndAlso r < 1000, "ratio " & r))
+        Dim maxRatio As Double = pitting.getParameter(NameList.MAX_PITTING_RATIO).getDoubleValue()
+        Assert.Equal(canvas.Ratios.Max(), maxRatio)
+        Dim expected As String = If(maxRatio < 3, "No Pitting Expected", If(maxRatio <= 5, "Pitting Possible", "Pitting Probable"))
+        Assert.Equal(expected, pitting.getParameter(NameList.PITTING_CONDITION).getStringValue())
+        ' early rates are floored at the uniform rate
+        Assert.True(pitting.getParameter(NameList.CORROSION_RATE).getDoubleValue() >= 2)
+    End Sub
+
+    <Fact>
+    Public Sub FailedAutomatonIsNotReportedAsSuccess()
+        ' A canvas 10 high is too short for the automaton's grid, and the run fails.
+        Dim pitting = automaton(New Canvas())
+        pitting.DefaultAnimationHeight = 10
+        pitting.simulate()
+        Assert.Equal(CorrosionModel.SIMULATION_STATE.IDLE, pitting.SimulationState)
+    End Sub
+
+    ''' <summary>
+    ''' A single run (simulation type 1, which a new case leaves disabled), joined by the case's
+    ''' own handler: the uniform model, with the localized model listening to it and drawing on the
+    ''' canvas (20 x 400).
+    ''' </summary>
+    Private Shared Function automaton(canvas As Canvas) As LocalizedCorrosionModel
         Dim cc = AppTests.newCase()
         CType(cc.getParameter(NameList.SIMU_TYPE), OptionParameter).CurrentOption = 1
         cc.onSimulationTypeChanged()
@@ -48,19 +75,9 @@ Public Class LocalizedCorrosionTests
 
         pitting.DefaultAnimationWidth = 20
         pitting.DefaultAnimationHeight = 400
-        Dim canvas As New Canvas()
         pitting.registerListener(canvas)
         uniform.changeSimulationState(CorrosionModel.SIMULATION_STATE.SUCCESS)
-        pitting.simulate()
-
-        Assert.NotEmpty(canvas.Ratios)
-        Assert.All(canvas.Ratios, Sub(r) Assert.True(r >= 1 AndAlso r < 1000, "ratio " & r))
-        Dim maxRatio As Double = pitting.getParameter(NameList.MAX_PITTING_RATIO).getDoubleValue()
-        Assert.Equal(canvas.Ratios.Max(), maxRatio)
-        Dim expected As String = If(maxRatio < 3, "No Pitting Expected", If(maxRatio <= 5, "Pitting Possible", "Pitting Probable"))
-        Assert.Equal(expected, pitting.getParameter(NameList.PITTING_CONDITION).getStringValue())
-        ' early rates are floored at the uniform rate
-        Assert.True(pitting.getParameter(NameList.CORROSION_RATE).getDoubleValue() >= 2)
-    End Sub
+        Return pitting
+    End Function
 
 End Class

@@ -921,6 +921,8 @@ end_time_loops:
                     Me.SimulateMulticorpV3Model()
                 End If
             Next
+            ' A failed run has set the state back to IDLE and reported the failure.
+            If mSimuState = SIMULATION_STATE.IDLE Then Return
             simulationfinished()
             Trace.WriteLine(DisplayName & " completed successfully.", TraceEventType.Information.ToString)
         End Sub
