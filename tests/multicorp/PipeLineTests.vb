@@ -46,6 +46,16 @@ Public Class PipeLineTests
         Assert.Equal(1, line.getAllSections().Length)
     End Sub
 
+    <Fact>
+    Public Sub SectionsAreAddedBeforeAndAfterTheSelectedOne()
+        Dim line = newLine()
+        line.addSection()
+        line.setSelectedPipeSection("Section 0")
+        line.addSectionAfter()
+        line.addSectionBefore()
+        Assert.Equal({"Section 3", "Section 0", "Section 2", "Section 1"}, line.getAllSections().Select(Function(s) s.ModelName).ToArray())
+    End Sub
+
     Private Shared ReadOnly rows()() As String = {
         New String() {"Flowline", "Length and Inclination", "0", "1000", "20", "", "", "0.2", "45", "0.012", "45", "Sea", "5", "0.5", "50", "1", "1.5", "Coating\Concrete", "0.005\0.05", "0.3\1.5"},
         New String() {"Bend", "Length and Inclination", "steep", "50", "5", "", "", "0.2", "45", "0.012", "45", "Sea", "5", "0.5", "50", "1", "1.5", "Coating", "0.005", "0.3"},

@@ -528,14 +528,13 @@ Namespace linetopography
         Public Overrides Sub calculating()
             Trace.WriteLine(String.Format(Messages.TRACE_MODEL_CALCULATION_STARTED, NameList.MODEL_NAME_PIPELINE), TraceEventType.Start.ToString)
             ' Sections are calculated and state updated before the corrosion model runs. The
-            ' corrosion model is skipped when the case has none.
-            calculate()
-            mIsCalculationDone = True
+            ' corrosion model is skipped when the case has none or a section failed.
+            mIsCalculationDone = calculate()
             updateState()
 
             Dim corrosionModel As CorrosionModel = DataController.getCorrosionCase.getModel(NameList.MODEL_TYPE_CORROSION_MODEL)
 
-            If corrosionModel IsNot Nothing Then
+            If corrosionModel IsNot Nothing AndAlso mIsCalculationDone Then
                 corrosionModel.calculating()
             End If
 
@@ -552,20 +551,21 @@ Namespace linetopography
         ''' Fills values such as Mass Flow Rate, Pressure, Velocity, Air temperatue, etc.
         ''' runs a branch calulation.
         ''' </example>
-        Private Sub calculate()
+        Private Function calculate() As Boolean
             Try
                 ' Each section gets its inputs and outputs set just before its own calculation. A
-                ' failure stops the remaining sections and is only traced, not rethrown.
+                ' failure stops the remaining sections, is traced, not rethrown, and gives False.
                 For i As Integer = 0 To getAllSections.Count - 1
                     getSection(i).setInputsAndOutputs()
                     getSection(i).calculating()
                 Next
+                Return True
             Catch ex As Exception
 
                 Trace.WriteLine("ERROR: " & NameList.MODEL_TYPE_PIPELINE & " calculation failed!", TraceEventType.Error.ToString)
-
+                Return False
             End Try
-        End Sub
+        End Function
 
         ''' <summary>
         ''' Starts at 1, so the result is one more than the sum of step counts. Sections with 10 and
@@ -672,6 +672,16 @@ Namespace linetopography
 
                     prt = getParamGroup(NameList.PIPELINE_CONTROL_PANEL)
                     precedSelectedSec = prt.addNewRow(modelName)
+                Else
+                    ' The new section takes the selected one's place (before) or the next place
+                    ' (after), and the sections from that place on move down one place.
+                    Dim order As Integer = selectedSec.DisplayOrder + If(pos = ParamTable.Placement.After, 1, 0)
+                    For Each sec As ParamGroup In getAllSections()
+                        If sec.DisplayOrder >= order Then sec.DisplayOrder += 1
+                    Next
+                    prt = getParamGroup(NameList.PIPELINE_CONTROL_PANEL)
+                    precedSelectedSec = prt.addNewRow(modelName)
+                    precedSelectedSec.DisplayOrder = order
                 End If
 
                 ' Set display name
