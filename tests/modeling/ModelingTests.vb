@@ -1,4 +1,5 @@
 Imports edu.obrelia.zalbemex
+Imports edu.obrelia.zalbemex.modeling.basemodel
 Imports edu.obrelia.zalbemex.modeling.controller
 Imports edu.obrelia.zalbemex.modeling.globalization
 Imports edu.obrelia.zalbemex.modeling.globalresources
@@ -68,6 +69,18 @@ Public Class ModelingTests
         Next
     End Sub
 
+    ''' <summary>Temperature is held in C with hard limits 0 to 250 C; 400 F is 204.4 C, 500 F is 260 C.</summary>
+    <Fact>
+    Public Sub ValueInAnotherUnitIsCheckedAgainstLimitsInBaseUnit()
+        Dim cc = AppTests.newCase()
+        Dim t As Parameter = cc.getParameter(NameList.TEMPERATURE)
+        t.setValue(400.0, util.units.Unit.FAHRENHEIT, False)
+        Assert.Equal(204.44, t.getDoubleValue(), 2)
+        Assert.Throws(Of OutOfHardLimitsException)(Sub() t.setValue(500.0, util.units.Unit.FAHRENHEIT, False))
+        t.CurrentUnitIndex = 1
+        Call New LinearRangeParameter(cc, t, 400.0, 400.0, 0).ValidateRange()
+    End Sub
+
     <Fact>
     Public Sub TraceLogIsWrittenToItsFile()
         Dim cc = AppTests.newCase()
@@ -75,6 +88,9 @@ Public Class ModelingTests
         DataController.TraceManager.SaveCollection()
         Dim log = cc.fileManager.mtempFolderPath & NameList.TRACE & NameList.MULTICORP_TRACE_FILE_EXT
         Assert.Contains("modeling trace check", File.ReadAllText(log))
+        Dim reader As New modeling.tracer.TraceCollectionWriter()
+        reader.Deserialize()
+        Assert.Contains(reader.Items, Function(m) m.Message = "modeling trace check")
     End Sub
 
     <Fact>
@@ -86,6 +102,10 @@ Public Class ModelingTests
         ds.Tables("t").Rows.Add("2", "b")
         Dim file = Path.GetTempFileName()
         Call New CSVWriter().Write(file, ds, "t")
+        ds.Tables("t").Rows.Add("3", "c, ""d""")
+        Dim quoted = Path.GetTempFileName()
+        Call New CSVWriter().Write(quoted, ds, "t")
+        Assert.Equal("3,""c, """"d""""""", IO.File.ReadAllLines(quoted).Last())
         Dim back = New CSVReader().read(file, "t", ",").Tables("t")
         Assert.Equal({"x", "y"}, back.Columns.Cast(Of DataColumn).Select(Function(c) c.ColumnName))
         Assert.Equal({"1", "a", "2", "b"}, back.Rows.Cast(Of DataRow).SelectMany(Function(r) r.ItemArray.Cast(Of String)))

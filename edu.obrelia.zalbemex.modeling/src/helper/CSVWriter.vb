@@ -10,8 +10,8 @@ Public Class CSVWriter
     End Sub
 
     ''' <summary>
-    ''' Values are written without quoting, so a comma inside a value shifts the columns. The comma
-    ''' after the last value of a line is dropped.
+    ''' A value holding a comma, a quote or a line break is quoted, with its quotes doubled. The
+    ''' comma after the last value of a line is dropped.
     ''' </summary>
     Public Sub Write(ByVal mFile As String, ByVal mDataset As DataSet, ByVal mTablename As String)
         ' An existing file at mFile is overwritten.
@@ -21,14 +21,14 @@ Public Class CSVWriter
         Dim stmp As String = ""
 
         For Each col As DataColumn In mDataset.Tables(mTablename).Columns
-            stmp = stmp & col.ColumnName + ","
+            stmp = stmp & quote(col.ColumnName) + ","
         Next
         sw.WriteLine(stmp.Remove(stmp.Length - 1))
 
         For Each iRow As DataRow In mDataset.Tables(mTablename).Rows
             stmp = ""
             For Each col As DataColumn In mDataset.Tables(mTablename).Columns
-                stmp = stmp & iRow.Item(col).ToString + ","
+                stmp = stmp & quote(iRow.Item(col).ToString) + ","
             Next
             sw.WriteLine(stmp.Remove(stmp.Length - 1))
         Next
@@ -38,6 +38,11 @@ Public Class CSVWriter
         sw.Dispose()
         End Try
     End Sub
+
+    Private Function quote(ByVal value As String) As String
+        If value.IndexOfAny({","c, """"c, ControlChars.Cr, ControlChars.Lf}) < 0 Then Return value
+        Return """" & value.Replace("""", """""") & """"
+    End Function
 
 End Class
 End Namespace

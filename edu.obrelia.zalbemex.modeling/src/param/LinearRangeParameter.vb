@@ -153,7 +153,7 @@ Namespace param
         Dim e As OutOfHardLimitsException
         If mParam IsNot Nothing Then
             Try
-                mParam.getValidityAgainstHardLimits(mStartValue, mParam.getCurrentUnit, True)
+                mParam.getValidityAgainstHardLimits(mParam.convertToPramaValue(mStartValue, mParam.getCurrentUnit), mParam.getCurrentUnit, True)
             Catch ex As OutOfHardLimitsException
                 e = ex
                 isValidParam = False
@@ -164,7 +164,7 @@ Namespace param
                 ' The end value is recomputed here and overwrites any value given to setEndValue,
                 ' e.g. start 10, interval 2, stepCount 3 gives 16.
                 mEndValue = mStartValue + mInterval * mStepCount
-                mParam.getValidityAgainstHardLimits(mEndValue, mParam.getCurrentUnit, True)
+                mParam.getValidityAgainstHardLimits(mParam.convertToPramaValue(mEndValue, mParam.getCurrentUnit), mParam.getCurrentUnit, True)
             Catch ex As OutOfHardLimitsException
                 e = ex
                 isValidParam = False

@@ -268,7 +268,7 @@ Namespace param
             If Not CheckHardLimit Then
                 checkLimit = False
             End If
-            getValidityAgainstHardLimits(value, currentUnit, checkLimit)
+            getValidityAgainstHardLimits(convertToPramaValue(value, currentUnit), currentUnit, checkLimit)
 
 
             Dim doubleValue As Double

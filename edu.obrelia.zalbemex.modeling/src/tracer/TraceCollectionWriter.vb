@@ -55,9 +55,8 @@ Public Class TraceCollectionWriter
 
     Public Sub Deserialize()
         Dim FileName As String = getPath()
-        ' Reads only when Items already holds messages, and then replaces the list instead of
-        ' merging.
-        If FileName Is Nothing OrElse (Items Is Nothing Or Items.Count = 0) Then
+        ' The read replaces the list instead of merging.
+        If FileName Is Nothing Then
             Return
         End If
         Dim reader As New System.Xml.Serialization.XmlSerializer(GetType(List(Of TraceMessage)))
