@@ -20,8 +20,7 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
         ' Slot 0 holds the film velocity and slot 1 the mean in-situ liquid velocity Vsl/Rl.
         ' The array must exist before calculate fills it.
         ReDim m_Vl(1)
-        ' All getters return fields set here. If calculate fails they keep whatever value they
-        ' had before.
+        ' All getters return fields set here. If calculate fails they are NaN.
         calculate()
     End Sub
     Public Overrides Sub calculate()
@@ -166,9 +165,23 @@ Imports edu.obrelia.zalbemex.multicorp.linetopography
 
             Trace.WriteLine("Flow Characteristics calculation for annular mist flow finished.")
         Catch ex As Exception
-            ' The exception is only logged. Fields assigned before the failure keep their new
-            ' values and the rest stay as they were.
+            ' On a failure the fields are set to NaN so the getters do not report them as valid
+            ' results.
             Trace.WriteLine("WARNING: Flow Characteristics for annular mist flow failed to calculate! " + ex.Message, TraceEventType.Error.ToString)
+            m_FilmThickness = Double.NaN
+            m_Rl = Double.NaN
+            m_DPtotal = Double.NaN
+            m_FE = Double.NaN
+            m_Vg = Double.NaN
+            m_taul = Double.NaN
+            m_Dhl = Double.NaN
+            m_Sl = Double.NaN
+            m_FilmThicknessK = Double.NaN
+            m_AK = Double.NaN
+            m_tauI = Double.NaN
+            m_SI = Double.NaN
+            m_Vl(0) = Double.NaN
+            m_Vl(1) = Double.NaN
         End Try
     End Sub
     Public Function calcEntrainmentFraction(ByVal Input As String) As Double
